@@ -1,0 +1,653 @@
+Imports System.IO
+Imports System.Runtime.InteropServices
+Imports System.Text
+
+Partial Friend Module DLLGXFileAccessFkt
+
+    ''' <summary>
+    ''' Reads a channel's alarm bytes. num is 1 entry byte for event files and 2 otherwise, so
+    ''' alarmNum 25 on a display file gives an array of 50 bytes. On any exception the error is
+    ''' logged and the function returns Nothing.
+    ''' </summary>
+    Friend Function DllGXFAGetAlarmDataEx(ByVal handle As Long, ByVal chIdx As Long, ByVal beginAlarmIdx As Long, ByVal alarmNum As Long, ByRef realNum As Long, Optional ByVal bEventfile As Boolean = True) As Byte()
+        ' The log text starts with the function name so an event log entry shows where it came
+        ' from. The error line and exception are added only when something fails.
+        Dim sbLogText As New StringBuilder
+        Dim i As Integer
+        sbLogText.Append("DLLGXFileAccessFkt.DllGXFAGetAlarmDataEx").AppendLine
+        Try
+            Dim num As Integer
+            Dim k As Integer
+            ' The library fills this buffer from element 0. 10 * num + 1 elements hold a full
+            ' block of 10 entries: 11 for event files, 21 otherwise.
+            Dim alarmData() As Byte
+            Dim l As Long
+20:         If bEventfile Then
+30:             num = 1
+40:
+            Else
+50:             num = 2
+60:
+            End If
+70:         ReDim alarm(alarmNum * num - 1)
+80:         ReDim alarmData(10 * num)
+
+90:         k = 0
+100:        i = 0
+110:        While (k < dataNum)
+120:            DLLGXFileAccess.num = 10
+                ' read the last block
+130:            If (dataNum - k < DLLGXFileAccess.num) Then
+140:                DLLGXFileAccess.num = alarmNum - k
+150:
+                End If
+160:            l = DllGXFAGetAlarmData(CInt(handle), CInt(chIdx), k, DLLGXFileAccess.num, alarmData(0), realNum)
+
+170:            For j = 0 To realNum * num - 1
+180:                i = j + k * num
+190:                alarm(i) = alarmData(j)
+200:
+                Next
+210:            k = k + DLLGXFileAccess.num
+220:
+            End While
+
+230:        realNum = UBound(alarm)
+240:        Return alarm
+        Catch ex As Exception
+            ' Err.Erl reports the last numbered label reached before the exception. That is why
+            ' the body carries labels 20 to 240, and renumbering them changes what the log shows.
+            sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+            sbLogText.Append(ex.ToString).AppendLine()
+            ' Writes the collected text to the program's event log as an error entry. The
+            ' exception is not passed on to the caller.
+            Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+
+    End Function
+    ''' <summary>
+    ''' Reads on/off values one entry per call, not in blocks. k runs from beginDataIdx up to
+    ''' dataNum, so dataNum is the end index here. With beginDataIdx 0, all dataNum entries are
+    ''' read.
+    ''' </summary>
+    Friend Function DllGXFAGetBoolDataEx(ByVal handle As Long, ByVal chIdx As Long, ByVal beginDataIdx As Long, ByVal dataNum As Long, ByRef realNum As Int32, Optional ByVal bEventfile As Boolean = True) As Boolean()
+        Dim sbLogText As New StringBuilder
+        sbLogText.Append("DLLGXFileAccessFkt.DllGXFAGetBoolDataEx").AppendLine
+        Try
+            ' 1 value per entry for event files, 2 otherwise. In the 2-value case entry j fills
+            ' boolData(2j) and boolData(2j+1).
+            Dim num As Integer
+            Dim boolBuffer As Boolean()
+            ' realNum ends as UBound + 1, which is the element count. dataNum 4 on a display file
+            ' gives 8. The block readers below return the last index instead.
+            Dim l As Long
+
+20:         If bEventfile Then
+30:             num = 1
+40:
+            Else
+50:             num = 2
+60:
+            End If
+
+70:         ReDim boolBuffer(dataNum * num)
+80:         ReDim boolData(dataNum * num - 1)
+
+90:         Dim k As Integer = beginDataIdx
+100:        j = 0
+
+110:        While (k < dataNum)
+
+120:            l = DllGXFAGetBoolData(CInt(handle), CInt(chIdx), k, num, boolBuffer(0), realNum)
+
+130:            If bEventfile Then
+140:                boolData(j) = boolBuffer(0)
+150:
+                Else
+160:                boolData(j * num) = boolBuffer(0)
+170:                boolData(j * num + 1) = boolBuffer(1)
+180:
+                End If
+190:            j = j + 1
+192:            k = k + 1
+200:
+            End While
+
+210:        realNum = UBound(boolData) + 1
+        Catch ex As Exception
+            sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+            sbLogText.Append(ex.ToString).AppendLine()
+            Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+
+        ' The return sits after the Try, so a caught error still returns whatever boolData holds
+        ' at that point.
+        Return boolData
+
+    End Function
+    ''' <summary>
+    ''' Reads short values in blocks of up to 10 entries. realNum is handed to each library call and
+    ''' holds that block's count, which limits the copy. At the end it is overwritten with
+    ''' UBound(shortData). The array has dataNum * num + 1 elements, so dataNum 25 on an event file
+    ''' ends with realNum 25.
+    ''' </summary>
+    Friend Function DllGXFAGetShortDataEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginDataIdx As Integer, ByVal dataNum As Integer, ByRef realNum As Integer, Optional ByVal bEventfile As Boolean = True) As Short()
+        Dim sbLogText As New StringBuilder
+        sbLogText.Append("DLLGXFileAccessFkt.DllGXFAGetShortDataEx").AppendLine
+        Try
+            Dim num As Integer
+            ' Each block lands at offset k * num. On a display file the block at k = 10 copies
+            ' buffer 0 to 19 into 20 to 39.
+            Dim k As Integer
+            Dim l As Integer
+            ' 10 * num + 1 elements hold one full block of 10 entries.
+            Dim shortBuffer() As Integer
+20:         If bEventfile Then
+30:             num = 1
+40:
+            Else
+50:             num = 2
+60:
+            End If
+
+70:         ReDim shortData(dataNum * num)
+
+80:         ReDim shortBuffer(10 * num)
+90:         k = 0
+100:        Dim i As Integer = 0
+110:        While (k < dataNum)
+120:            DLLGXFileAccess.num = 10
+                ' read the last block
+130:            If (dataNum - k < DLLGXFileAccess.num) Then
+140:                DLLGXFileAccess.num = dataNum - k
+150:
+                End If
+160:            l = DLLGXFileAccess.DllGXFAGetShortData(handle, chIdx, k, DLLGXFileAccess.num, shortBuffer(0), realNum)
+
+170:            For j = 0 To realNum * num - 1
+180:                i = j + k * num
+190:                shortData(i) = shortBuffer(j)
+200:
+                Next
+210:            k = k + DLLGXFileAccess.num
+220:
+            End While
+
+230:        realNum = UBound(shortData)
+240:        Return shortData
+        Catch ex As Exception
+            sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+            sbLogText.Append(ex.ToString).AppendLine()
+            ' On an exception the function returns Nothing, because nothing after the Try returns
+            ' a value.
+            Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+
+    End Function
+    ''' <summary>
+    ''' Reads long values in blocks of 10 entries. The last block holds only what is left: dataNum
+    ''' 25 reads 10, 10, then 5. The block size is kept in DLLGXFileAccess.num, not a local, so that
+    ''' field changes on every call.
+    ''' </summary>
+    Friend Function DllGXFAGetLongDataEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginDataIdx As Integer, ByVal dataNum As Integer, ByRef realNum As Integer, Optional ByVal bEventfile As Boolean = True) As Integer()
+        Dim sbLogText As New StringBuilder
+        sbLogText.Append("DLLGXFileAccessFkt.DllGXFAGetLongDataEx").AppendLine
+        Try
+            Dim num As Integer
+            ' One full block of 10 entries, with num values each, fits in 10 * num + 1 elements.
+            Dim longbuffer() As Integer
+            Dim k As Integer
+            Dim l As Integer
+            ' i = j + k * num is the target index. On an event file the block at k = 20 copies
+            ' buffer 0 to 4 into 20 to 24.
+            Dim i As Integer
+20:         If bEventfile Then
+30:             num = 1
+40:
+            Else
+50:             num = 2
+60:
+            End If
+
+70:         ReDim longData(dataNum * num)
+
+80:         ReDim longbuffer(10 * num)
+
+90:         k = 0
+100:        i = 0
+110:        While (k < dataNum)
+120:            DLLGXFileAccess.num = 10
+                ' read the last block
+130:            If (dataNum - k < DLLGXFileAccess.num) Then
+140:                DLLGXFileAccess.num = dataNum - k
+150:
+                End If
+160:            l = DLLGXFileAccess.DllGXFAGetLongData(handle, chIdx, k, DLLGXFileAccess.num, longbuffer(0), realNum)
+
+170:            For j = 0 To realNum * num - 1
+180:                i = j + k * num
+190:                longData(i) = longbuffer(j)
+200:
+                Next
+210:            k = k + DLLGXFileAccess.num
+220:
+            End While
+
+230:        realNum = UBound(longData)
+        Catch ex As Exception
+            sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+            sbLogText.Append(ex.ToString).AppendLine()
+            Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+
+        ' Returned even after a caught error, in whatever state the copy reached.
+        Return longData
+
+    End Function
+
+    ''' <summary>
+    ''' Reads status values in blocks like the short and long readers. realNum ends as
+    ''' UBound(status), the last index, and the function returns Nothing on an exception.
+    ''' </summary>
+    Friend Function DllGXFAGetStatusEx(ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginStatusIdx As Integer, ByVal statusNum As Integer, ByRef realNum As Integer, Optional ByVal bEventfile As Boolean = True) As Integer()
+        Dim sbLogText As New StringBuilder
+        sbLogText.Append("DLLGXFileAccessFkt.DllGXFAGetStatusEx").AppendLine
+        Try
+            Dim num As Integer
+            ' Sized for one full block of 10 entries with num values each.
+            Dim statusBuffer() As Integer
+            Dim k As Integer
+            Dim l As Integer
+            Dim i As Integer
+
+20:         If bEventfile Then
+30:             num = 1
+40:
+            Else
+50:             num = 2
+60:
+            End If
+
+70:         ReDim status(statusNum * num)
+
+80:         ReDim statusBuffer(10 * num)
+90:         k = 0
+100:        i = 0
+110:        While (k < dataNum)
+120:            DLLGXFileAccess.num = 10
+                ' read the last block
+130:            If (dataNum - k < DLLGXFileAccess.num) Then
+140:                DLLGXFileAccess.num = statusNum - k
+150:
+                End If
+160:            l = DllGXFAGetStatus(handle, chIdx, k, DLLGXFileAccess.num, statusBuffer(0), realNum)
+
+170:            For j = 0 To realNum * num - 1
+180:                i = j + k * num
+190:                status(i) = statusBuffer(j)
+200:
+                Next
+210:            k = k + DLLGXFileAccess.num
+220:
+            End While
+
+230:        realNum = UBound(status)
+240:        Return status
+        Catch ex As Exception
+            sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+            sbLogText.Append(ex.ToString).AppendLine()
+            Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+
+    End Function
+
+
+    ''' <summary>
+    ''' Builds one cls_ListLog per operation log entry. The file is opened here only when lhandle is
+    ''' 0, and only then closed again after the Try, so a handle from the caller stays open. An
+    ''' error is logged and the list built so far is returned.
+    ''' </summary>
+    Friend Function GXGetLogInfoEx(ByVal lhandle As Integer, ByVal sFileName As String, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListLog)
+10:     Dim i As Integer
+        Dim oListLog As cls_ListLog
+
+20:     Dim lList As New List(Of cls_ListLog)
+        Dim sLogsubstr As String
+        Dim uName As String
+        Dim sLogStrEn As String
+        Dim alarmHandle As Integer
+        Dim logSerial As Integer
+        Dim logTimeMSec As Integer
+        ' Only logTime.low is passed to the time conversion below; the high part is not read.
+        Dim logTime As DLLGXFileAccess.GXFATime64
+        Dim logFactor As Integer
+        Dim subLogNum As Integer
+        Dim pReadTime As DateTime
+        ' Takes the entry count from DllGXFAGetLogNum and bounds the loop, so a count of 0 gives
+        ' an empty list.
+        Dim recTimeOffset As Integer
+
+        sLogsubstr = ""
+        uName = ""
+        sLogStrEn = ""
+30:     Dim sbLogText As New StringBuilder
+40:     sbLogText.Append("DLLGXFileAccessFkt.GXGetLogInfoEx").AppendLine
+50:     sbLogText.Append(sFileName).AppendLine
+60:
+70:     Try
+80:         recTimeOffset = 0
+110:        alarmHandle = lhandle
+120:        If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, alarmHandle)
+            'Message Number
+130:        DLLGXFileAccess.DllGXFAGetLogNum(alarmHandle, DLLGXFileAccess.messageNum)
+140:        recTimeOffset = DLLGXFileAccess.messageNum
+
+150:        lList.Clear()
+
+160:        For i = 0 To recTimeOffset - 1
+170:            oListLog = New cls_ListLog
+180:            DllGXFAGetLogInfo(alarmHandle, i, logSerial, logTime, logTimeMSec, logFactor, DLLGXFileAccess.action, uName, subLogNum)
+
+                ' Reset for each entry, so an entry without sub-logs gets an empty text. Otherwise
+                ' the filtered sub-log texts are joined in order as "first | second | third".
+                oListLog.sLogSubStr = ""
+190:            If subLogNum > 0 Then
+200:                For j = 0 To subLogNum - 1
+210:                    DllGXFAGetSubLogInfo(alarmHandle, i, j, sLogsubstr)
+220:                    If j = 0 Then
+230:                        oListLog.sLogSubStr = DllDXFileAccess.fkt_StrFilter(sLogsubstr, " " & vbCrLf & vbTab, False)
+240:
+                        Else
+250:                        oListLog.sLogSubStr = oListLog.sLogSubStr & " | " & DllDXFileAccess.fkt_StrFilter(sLogsubstr, " " & vbCrLf & vbTab, False)
+260:
+                        End If
+270:
+                    Next
+290:
+                End If
+300:            oListLog.LogNo = i
+310:            oListLog.logSerial = logSerial
+320:            oListLog.lLogFactor = logFactor
+330:            Select Case logFactor
+                    ' The raw code stays in lLogFactor. Codes outside 0 to 8 read "unknown".
+                    Case 0
+                        oListLog.sLogFactor = "None"
+340:
+                    Case 1
+                        oListLog.sLogFactor = "Key entry"
+350:
+                    Case 2
+                        oListLog.sLogFactor = "Remote entry"
+360:
+                    Case 3
+                        oListLog.sLogFactor = "Communication entry"
+370:
+                    Case 4
+                        oListLog.sLogFactor = "Event entry"
+380:
+                    Case 5
+                        oListLog.sLogFactor = "System entry"
+381:
+                    Case 6
+                        oListLog.sLogFactor = "Serial entry"
+382:
+                    Case 7
+                        oListLog.sLogFactor = "External entry"
+390:
+                    Case 8
+                        oListLog.sLogFactor = "PC Software entry"
+400:
+                    Case Else
+                        oListLog.sLogFactor = "unknown"
+410:
+                End Select
+
+420:            oListLog.sLogStr = sLogStrEn
+430:            oListLog.sLogUser = uName
+440:            oListLog.lLogAction = DLLGXFileAccess.action
+450:            Select Case DLLGXFileAccess.action
+                    ' The raw code stays in lLogAction. There is no Case Else, so a code outside 0
+                    ' to 66 leaves sLogAction as cls_ListLog set it.
+                    Case 0 'PowerOn
+                        oListLog.sLogAction = "Power on"
+                    Case 1 'PowerOff
+                        oListLog.sLogAction = "Power off"
+                    Case 2 'Login
+                        oListLog.sLogAction = "Login"
+                    Case 3 'Logout
+                        oListLog.sLogAction = "Logout"
+                    Case 4 'NewTime
+                        oListLog.sLogAction = "New time"
+                    Case 5 'ChangeTime
+                        oListLog.sLogAction = "Change time"
+                    Case 6 'ChangeSntpTime
+                        oListLog.sLogAction = "Change SNTP time"
+                    Case 7 'DstStart
+                        oListLog.sLogAction = "DST start"
+                    Case 8 'DstEnd
+                        oListLog.sLogAction = "DST end"
+                    Case 9 'StartToChangeTime
+                        oListLog.sLogAction = "Start to change time"
+                    Case 10 'TerminateToChgTime
+                        oListLog.sLogAction = "Terminate to change time"
+                    Case 11 'ErrorAction
+                        oListLog.sLogAction = "Error"
+                    Case 12 'CorrectAD
+                        oListLog.sLogAction = "Correct A/D"
+                    Case 13 'DisableUser
+                        oListLog.sLogAction = "Disable user"
+                    Case 14 'MoveMode
+                        oListLog.sLogAction = "Move mode"
+                    Case 15 'ChangePassword
+                        oListLog.sLogAction = "Change password"
+                    Case 16 'IllegalAccessAck
+                        oListLog.sLogAction = "Illegal access ack"
+                    Case 17 'AlarmAck
+                        oListLog.sLogAction = "Alarm ack"
+                    Case 18 'WriteMsg
+                        oListLog.sLogAction = "Write message"
+                    Case 19 'StartToRec
+                        oListLog.sLogAction = "Start to record"
+                    Case 20 'StopRec
+                        oListLog.sLogAction = "Stop to record"
+                    Case 21 'ManualSample
+                        oListLog.sLogAction = "Manual sample"
+                    Case 22 'StartToMath
+                        oListLog.sLogAction = "Start to math"
+                    Case 23 'StopMath
+                        oListLog.sLogAction = "Stop to math"
+                    Case 24 'ResetMath
+                        oListLog.sLogAction = "Reset math"
+                    Case 25 'MathMissAck
+                        oListLog.sLogAction = "Math miss ack"
+                    Case 26 'StartToMail
+                        oListLog.sLogAction = "Start to mail"
+                    Case 27 'StopMail
+                        oListLog.sLogAction = "Stop to mail"
+                    Case 28 'ManualReset
+                        oListLog.sLogAction = "Manual reset Modbus"
+                    Case 29 'SaveDisp
+                        oListLog.sLogAction = "Save display data"
+                    Case 30 'SaveEvent
+                        oListLog.sLogAction = "Save event data"
+                    Case 31 'SaveManual
+                        oListLog.sLogAction = "Save manual data"
+                    Case 32 'SnapShot
+                        oListLog.sLogAction = "Snap shot"
+                    Case 33 'SetBatchNo
+                        oListLog.sLogAction = "Set batchNo"
+                    Case 34 'SetLotNo
+                        oListLog.sLogAction = "Set lotNo"
+                    Case 35 'SetBatchTextField
+                        oListLog.sLogAction = "Set batch text field"
+                    Case 36 'ChangeDispRate
+                        oListLog.sLogAction = "Change display rate"
+                    Case 37 'ResetTimer
+                        oListLog.sLogAction = "Reset timer"
+                    Case 38 'ResetMatchTimer
+                        oListLog.sLogAction = "Reset match timer"
+                    Case 39 'WriteComCha
+                        oListLog.sLogAction = "Write communicate channel"
+                    Case 40 'WriteDOCha
+                        oListLog.sLogAction = "Write DO channel"
+                    Case 41 'WriteIVCha
+                        oListLog.sLogAction = "Write int-switch channel"
+                    Case 42 'SaveConfig
+                        oListLog.sLogAction = "Save configuration"
+                    Case 43 'LoadConfig
+                        oListLog.sLogAction = "Load configuration"
+                    Case 44 'GenerateKey
+                        oListLog.sLogAction = "Generate key"
+                    Case 45 'InstallCert
+                        oListLog.sLogAction = "Install certification"
+                    Case 46 'CreateCert
+                        oListLog.sLogAction = "Create certification"
+                    Case 47 'TouchPanel
+                        oListLog.sLogAction = "Adjust touch panel"
+                    Case 48 'Initialize
+                        oListLog.sLogAction = "Initialize"
+                    Case 49 'ChangeSetting
+                        oListLog.sLogAction = "Change setting"
+                    Case 50 'ChangeAlarmSetting
+                        oListLog.sLogAction = "Change alarm setting"
+                    Case 51 'ChangeAlarmDelaySetting
+                        oListLog.sLogAction = "Change alarm delay setting"
+                    Case 52 'CalCorrectMPSetting
+                        oListLog.sLogAction = "Calibration Correction Mode Point setting"
+                    Case 53 'CalCorrectValueSetting
+                        oListLog.sLogAction = "Calibration Correction Value setting"
+                    Case 54 'ChangeSaveDirectory
+                        oListLog.sLogAction = "Change the save directory"
+                    Case 55 'ChangeRecipientEmailAddress
+                        oListLog.sLogAction = "Change the recipient email address"
+                    Case 56 'ChangeSettingOfUserLogin
+                        oListLog.sLogAction = "Change the setting of user login"
+                    Case 57 'UpdateModule
+                        oListLog.sLogAction = "Update module"
+                    Case 58 'CuttingModule
+                        oListLog.sLogAction = "Cutting moduble"
+                    Case 59 'InstallModule
+                        oListLog.sLogAction = "Install moduble"
+                    Case 60 'ModuleInfo
+                        oListLog.sLogAction = "Moduble information"
+                    Case 61 'ActivateModule
+                        oListLog.sLogAction = "Activate moduble"
+                    Case 62 'Reconstruction
+                        oListLog.sLogAction = "Reconstruction"
+                    Case 63 'Signin
+                        oListLog.sLogAction = "Signin"
+                    Case 64 'Update
+                        oListLog.sLogAction = "Update"
+                    Case 65 'ChangeSenderEmailAddress
+                        oListLog.sLogAction = "Change the sender email address"
+                    Case 66 'ChangeTitle
+                        oListLog.sLogAction = "Change title"
+1590:
+                End Select
+1600:
+1610:           Call ConvertRecorderTimeInSecToDateTime(logTime.low, logTimeMSec, pReadTime, "", "", "")
+1620:           oListLog.sLogDate = pReadTime.ToShortDateString
+1630:           oListLog.sLogTime = pReadTime.ToLongTimeString
+1640:           oListLog.sLogTimeWithMsec = pReadTime.ToLongTimeString & "." & logTimeMSec.ToString("000")
+1650:           oListLog.lTimeInSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+1660:           oListLog.lTimeInMSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+
+1670:           lList.Add(oListLog)
+1680:
+            Next
+1690:
+        Catch ex As Exception
+1700:       sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+1710:       sbLogText.Append(ex.ToString).AppendLine()
+1720:       Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+1730:
+        End Try
+1740:   If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(alarmHandle)
+1750:   Return lList
+    End Function
+
+    ''' <summary>
+    ''' Builds one cls_ListSign per electronic signature. It opens and closes the file only when
+    ''' lhandle is 0, like GXGetLogInfoEx, and returns the list built so far after a logged error.
+    ''' </summary>
+    Friend Function GXGetSignEx(ByVal lhandle As Integer, ByVal sFileName As String, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListSign)
+10:     Dim oListSign As cls_ListSign
+
+20:     Dim lList As New List(Of cls_ListSign)
+        Dim signIndex As Integer
+        Dim signNum As Integer
+        Dim uName As String
+        Dim signComment As String
+        Dim sbLogText As StringBuilder
+        Dim logTime As DLLGXFileAccess.GXFATime64
+        Dim logTimeMSec As Integer
+        Dim signTime As DateTime
+        Dim signStatus As Short
+        ' Local j, so this loop does not touch the module's shared counter.
+        Dim j As Integer
+
+30:
+40:     uName = ""
+50:     signComment = ""
+60:
+70:
+80:
+90:     sbLogText = New StringBuilder
+100:    sbLogText.Append("DLLGXFileAccessFkt.GXGetSignEx").AppendLine
+110:    sbLogText.Append(sFileName).AppendLine
+120:
+130:    Try
+140:        signIndex = lhandle
+150:        If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, signIndex)
+160:        DLLGXFileAccess.DllGXFAGetSignatureNum(signIndex, signNum)
+170:        lList.Clear()
+
+
+180:        For j = 0 To signNum - 1
+190:            oListSign = New cls_ListSign
+200:            DLLGXFileAccess.DllGXFAGetSignatureInfo(signIndex, j, signStatus, uName, signComment, logTime, logTimeMSec)
+                ' Signatures are numbered from 1, while log entries keep their 0-based index in
+                ' LogNo.
+                oListSign.SignNo = j + 1
+210:            oListSign.lSignStatus = signStatus
+220:            Select Case signStatus
+                    ' Only -1, 1 and 2 have a text. Any other status, 0 included, reads "unknown",
+                    ' and the raw value stays in lSignStatus.
+                    Case -1
+                        oListSign.sSignStatus = "Unsigned"
+230:
+                    Case 1
+                        oListSign.sSignStatus = "Pass"
+240:
+                    Case 2
+                        oListSign.sSignStatus = "Fail"
+250:
+                    Case Else
+                        oListSign.sSignStatus = "unknown"
+260:
+                End Select
+270:            oListSign.sSignComment = signComment
+280:            oListSign.sSignUser = uName
+290:
+300:            Call ConvertRecorderTimeInSecToDateTime(logTime.low, logTimeMSec, signTime, "", "", "")
+310:            oListSign.sSignDate = signTime.ToShortDateString
+320:            oListSign.sSignTime = signTime.ToLongTimeString
+330:            oListSign.sSignTimeWithMsec = signTime.ToLongTimeString & "." & logTimeMSec.ToString("000")
+340:            oListSign.lTimeInSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+350:            oListSign.lTimeInMSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+
+360:            lList.Add(oListSign)
+370:
+            Next
+380:
+        Catch ex As Exception
+390:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+400:        sbLogText.Append(ex.ToString).AppendLine()
+410:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+420:
+        End Try
+430:    If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(signIndex)
+440:    Return lList
+    End Function
+
+End Module
