@@ -156,6 +156,21 @@ Public Class PleaseWait
     ' Keep a reference to a location where the splash should be shown.
     Private waitLocation As Point
 
+    ' Shows the splash on a background STA thread and returns once its handle exists, so that
+    ' WriteStatus and Dispose can reach it.
+    Public Sub New(ByVal splash As Form, ByVal x As Integer, ByVal y As Integer)
+        waitSplash = splash
+        waitLocation = New Point(x, y)
+        Dim t As New Threading.Thread(AddressOf workerThread)
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.IsBackground = True
+        t.Start()
+        Dim watch As Stopwatch = Stopwatch.StartNew
+        While Not waitSplash.IsHandleCreated And watch.ElapsedMilliseconds < 10000
+            Threading.Thread.Sleep(10)
+        End While
+    End Sub
+
     ' The Dispose() method calls stopThread using Invoke(), which closes the splash after execution has returned to the main thread.
     Public Sub Dispose() Implements System.IDisposable.Dispose
         ' Invoke runs Close on the thread that owns the splash, and the caller waits until it has

@@ -1,0 +1,9 @@
+# make test: builds both libraries, the stand-ins in stubs/ included, and runs all tests.
+# Windows Forms needs a display (xvfb-run); times and cultures are fixed for the tests.
+export TZ = UTC
+export LANG = C.UTF-8
+export MONO_IOMAP = all
+
+test:
+	xvfb-run -a dotnet test 001_norviza/tests
+	xvfb-run -a dotnet test 002_galrania/tests
