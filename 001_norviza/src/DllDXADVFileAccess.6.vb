@@ -316,7 +316,7 @@ Partial Module DllDXADVFileAccess
 80:         ReDim sInfo(sLabelValue.Length \ 2 - 1, 1)
 90:         For i = 0 To sLabelValue.Length \ 2 - 1
 100:            sInfo(i, 0) = sLabelValue(2 * i)
-110:            sInfo(i, 1) = sLabelValue(2 * i + 1)
+110:            sInfo(i, 1) = Trim(sLabelValue(2 * i + 1))
 120:            If obj_lstview IsNot Nothing Then
                     obj_lstview.Items.Add(sInfo(i, 0) & ": " & sInfo(i, 1))
                 End If
