@@ -1,9 +1,14 @@
-# make test: builds both libraries, the stand-ins in stubs/ included, and runs all tests.
+# make test: builds both libraries, their examples and the stand-ins in stubs/, and runs all tests.
 # Windows Forms needs a display (xvfb-run); times and cultures are fixed for the tests.
 export TZ = UTC
 export LANG = C.UTF-8
 export MONO_IOMAP = all
 
-test:
+test: build
 	xvfb-run -a dotnet test 001_norviza/tests
 	xvfb-run -a dotnet test 002_galrania/tests
+
+build:
+	dotnet build 002_galrania/example
+
+.PHONY: test build
