@@ -44,6 +44,7 @@ Public Class cls_FileUtilities
     Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Private Declare Function DeletePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal Section As String, ByVal NoKey As Integer, ByVal NoSetting As Integer, ByVal FileName As String) As Integer
+    Private Declare Function DeletePrivateProfileKey Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal Section As String, ByVal Key As String, ByVal NoSetting As Integer, ByVal FileName As String) As Integer
 
     <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)> Public Structure LVFINDINFO
         Dim flags As Integer
@@ -200,7 +201,7 @@ Public Class cls_FileUtilities
 
             Dim mText As String = My.Computer.FileSystem.ReadAllText(mfile, System.Text.Encoding.Default)
 
-            Dim MyLines() As String = mText.Split(New Char() {ControlChars.CrLf})
+            Dim MyLines() As String = mText.Split(New String() {ControlChars.CrLf}, StringSplitOptions.None)
             ErrLine = 30
 
             If line > 0 Then
@@ -843,7 +844,7 @@ Public Class cls_FileUtilities
 
                 tmpext = Format(zLen / 1024, "0.00") & " KB"
 
-            Case Is > 1024 ^ 3
+            Case Is >= 1024 ^ 3
 
                 tmpext = Format(zLen / (1024 ^ 3), "0.00") & " GB"
 
@@ -989,7 +990,7 @@ Public Class cls_FileUtilities
     End Sub
 
     Public Sub INIDeleteKey(ByVal FileName As String, ByVal Section As String, ByVal Key As String)
-        WritePrivateProfileString(Section, Key, Nothing, FileName)
+        DeletePrivateProfileKey(Section, Key, 0, FileName)
     End Sub
 
     Public Function INIReadAllSection(ByVal FileName As String, Optional ByVal Section As String = "") As List(Of String)

@@ -157,6 +157,7 @@ Public Module modString
             mTransform = mTripleDES.CreateEncryptor
             mInput = System.Text.Encoding.UTF7.GetBytes(sIn)
             EncryptTripleDES = Convert.ToBase64String(mTransform.TransformFinalBlock(mInput, 0, mInput.Length))
+            bStatus = True
         Catch ex As Exception
             EncryptTripleDES = ""
         End Try
