@@ -49,7 +49,7 @@ Friend Class DL850APIPublic
         ByVal handle As IntPtr, _
         ByVal trace As Integer, _
         ByVal index As Integer, _
-        ByRef bitName As System.Text.StringBuilder) _
+        ByVal bitName As System.Text.StringBuilder) _
     As Integer
     End Function
     Friend Declare Function WdfGetTraceBlockNumber Lib "DL850" ( _
