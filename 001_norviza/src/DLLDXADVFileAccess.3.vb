@@ -748,16 +748,17 @@ Partial Module DllDXADVFileAccess
         aActualEvent.sEventTimeWithMsec = dtMsgTime.ToLongTimeString & "." & msgmsec.ToString("000")
         ' convert ok ----------------------------------------------
 370:
-        aActualEvent.lTimeInSec = CLng(msgmsec.ToString & msgmsec.ToString("000"))
+        aActualEvent.lTimeInSec = CLng(msgTime)
 380:
-        aActualEvent.lTimeInMSec = CLng(msgmsec.ToString & msgmsec.ToString("000"))
+        aActualEvent.lTimeInMSec = CLng(msgmsec)
 
         '      Time of action was initiated
         ' convert HEX Time to DateTime ----------------------------
 390:
-        ' Unlike the message time, the action time is split by DisplayTimeDXA. Milliseconds are
-        ' appended afterwards, padded to three digits.
-        DisplayTimeDXA(actTime, actmsec, "", aActualEvent.sEventActDate, aActualEvent.sEventActTime, "", "")
+        ' Unlike the message time, the action time is split by DisplayTimeDXA, which hands back
+        ' the time without milliseconds here. Milliseconds are appended afterwards, padded to
+        ' three digits.
+        DisplayTimeDXA(actTime, actmsec, "", aActualEvent.sEventActDate, "", aActualEvent.sEventActTime, "")
 
 400:
         aActualEvent.sEventActTime = aActualEvent.sEventActTime & "." & actmsec.ToString("000")

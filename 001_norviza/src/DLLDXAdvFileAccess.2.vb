@@ -196,8 +196,6 @@ Partial Friend Module DllDXADVFileAccess
         Dim lReturn As Integer
 
         Dim i As Integer
-        Dim sUser As String
-        Dim sSUser As String
         Dim sEndDate As String
         Dim sEndTimeMsec As String
 
@@ -331,7 +329,7 @@ Partial Friend Module DllDXADVFileAccess
                                   stopUser.Value,
                                   batchValidFlag)
 
-420:        sUser = DllDXFileAccess.fkt_StrFilter(startUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+420:        sStartUser = DllDXFileAccess.fkt_StrFilter(startUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
 
 430:        Select Case startAction
                 ' For the start action, code 0 means "[USER]". For the stop action further down,
@@ -360,7 +358,7 @@ Partial Friend Module DllDXADVFileAccess
 500:
             End Select
 
-510:        sSUser = DllDXFileAccess.fkt_StrFilter(stopUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+510:        sStopUser = DllDXFileAccess.fkt_StrFilter(stopUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
 
 520:        Select Case stopAction
                 ' Code 0 reads "[AUTO]" here but "[USER]" for the start action. Codes 1 to 5 read
@@ -440,6 +438,7 @@ Partial Friend Module DllDXADVFileAccess
 780:        lValidDataCount = dataNum
 
 790:        lAlarmNum = alarmEventNum
+            lAlarmLevels = alarmLevelNum
 
 800:        DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(trigTime,
                                                               trig_msec,
@@ -456,7 +455,7 @@ Partial Friend Module DllDXADVFileAccess
 850:            sSampleRate = Left(Trim(Str(interval)), Len(Trim(Str(interval))) - 3) & gl_sDecSeparator & Right(Trim(Str(interval)), 3)
 860:
             Else
-870:            sSampleRate = "0" & gl_sDecSeparator & Trim(Str(interval))
+870:            sSampleRate = "0" & gl_sDecSeparator & interval.ToString("000")
 880:
             End If
 
@@ -464,6 +463,8 @@ Partial Friend Module DllDXADVFileAccess
 
 900:        sGroupName = ""
 910:        DllDXADVGetGroupNumInfo(lhandleShort, groupNum, chNumPerGroup)
+            lGroupNum = groupNum
+            lChInGrpNum = chNumPerGroup
 920:        For i = 0 To groupNum - 1
 930:            name.Value = ""
 940:            DllDXADVGetGroupInfo(lhandleShort, i, name.Value, channelNumInGroup, groupNo, groupValidFlag)

@@ -163,7 +163,7 @@ Partial Module DllDXADVFileAccess
 630:
                         Call DllDXADVGetShortData(Handle, ch, 0, minmax, iValidNum, data(0), firstDataTime, firstDatamsec)
 640:
-                        If linScl = 4 Or linScl = 5 Then 'pow10
+                        If lArrayLinearScaleFlag(z) = 4 Or lArrayLinearScaleFlag(z) = 5 Then 'pow10
 650:
                             For tmpIterate = 0 To lLen_Array - 1
 660:
@@ -213,7 +213,7 @@ Partial Module DllDXADVFileAccess
 
             'valid values
 870:
-            ch = CInt(Val(sChIndex(1)))
+            ch = 0
 880:
             minmax = 0
 890:
@@ -221,8 +221,8 @@ Partial Module DllDXADVFileAccess
             For tmpIterate = 0 To CInt(iValidNum) - 1
 
 910:
-                ' Timestamps come only from the channel named in sChIndex(1), one sample per call
-                ' at offset tmpIterate.
+                ' Timestamps come only from the channel of column 1 (index 0, as in the data loop),
+                ' one sample per call at offset tmpIterate.
                 DllDXADVGetShortData(Handle, ch, tmpIterate, minmax, 1, data(0), firstDataTime, firstDatamsec)
 920:
                 DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(firstDataTime, firstDatamsec, tmp, "", "", "")
@@ -247,7 +247,7 @@ Partial Module DllDXADVFileAccess
                 DllDXFileAccess.fkt_MsecToTime(auxTime, sTimeEasyStart, sDate(0), sTime(0), sTimeEasy(0), sTimeMsec(0), "")
                 'Korrektur if time without MSec
 1000:
-                For z = 1 To iValidNum
+                For z = 1 To iValidNum - 1
 1010:
                     auxTime += auxMSec
 1020:
@@ -259,7 +259,7 @@ Partial Module DllDXADVFileAccess
 1050:
             dataNumber = iValidNum
 1060:
-            For z = 0 To dataNumber
+            For z = 0 To dataNumber - 1
 1070:
                 For tmpIterate = 1 To tmpGrp
 1080:

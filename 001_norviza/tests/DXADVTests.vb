@@ -67,10 +67,10 @@ Public Class DXADVTests
         sTime(0) = "36000000" : sEasy(0) = "10:00:00" : sMsec(0) = "1" & gl_sDecSeparator & "000"
         Dim vMin(n, 3), vMax(n, 3) As Double
         Dim sAlarm(n, 3) As String
-        Dim h1, h2 As Integer
-        DllDXADVFileAccess.DllDXADVOpenReadFile(f, h1) : DllDXADVFileAccess.DllDXADVCloseFile(h1)
+        Dim h1, h2, h As Integer
+        DllDXADVFileAccess.DllDXADVOpenReadFile(f, h) : h1 = h : DllDXADVFileAccess.DllDXADVCloseFile(h)
         DllDXADVFileAccess.DXADVGetMeasData(0, f, sCh, n, decs, sDate, sTime, sEasy, sMsec, vMin, vMax, types, sAlarm, lins)
-        DllDXADVFileAccess.DllDXADVOpenReadFile(f, h2) : DllDXADVFileAccess.DllDXADVCloseFile(h2)
+        DllDXADVFileAccess.DllDXADVOpenReadFile(f, h) : h2 = h : DllDXADVFileAccess.DllDXADVCloseFile(h)
         Assert.Equal(h1, h2)   ' the reader closed the file it opened
 
         Assert.Equal({5.0, 20.1, 25.1, 21.2}, {vMin(0, 1), vMin(1, 1), vMax(1, 1), vMin(12, 1)})
