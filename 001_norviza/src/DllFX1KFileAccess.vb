@@ -970,9 +970,9 @@ Module DllFX1KFileAccess
     End Sub
 
     ''' <summary>
-    ''' All messages of the file, each in the single group 0 "ALL". lTimeInSec and lTimeInMSec hold
-    ''' the message time as seconds followed by three digits of milliseconds. bDemoVersion is not
-    ''' used: messages are never masked.
+    ''' All messages of the file, each in the single group 0 "ALL"; lTimeInSec and lTimeInMSec are
+    ''' the seconds and milliseconds of the message time. bDemoVersion is not used: messages are
+    ''' never masked.
     ''' </summary>
     Friend Function FX1KGetEventInfoEx(ByVal lhandle As Long,
             ByVal sFileName As String, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListEvents)
@@ -1005,8 +1005,8 @@ Module DllFX1KFileAccess
 190:            aActualEvent.sEventActDataType = fkt_FX1KEntryText(action)
 200:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, aActualEvent.sEventDate,
                 aActualEvent.sEventTime, aActualEvent.sEventTimeWithMsec)
-210:            aActualEvent.lTimeInSec = CLng(msgTime.ToString & msgmsec.ToString("000"))
-220:            aActualEvent.lTimeInMSec = aActualEvent.lTimeInSec
+210:            aActualEvent.lTimeInSec = msgTime
+220:            aActualEvent.lTimeInMSec = msgmsec
 230:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtTime, aActualEvent.sEventActDate,
                 sTimeTime, aActualEvent.sEventActTime)
 240:            aActualEvent.lEventGroupID = 0
