@@ -123,6 +123,23 @@ Public Class FX1KTests
     End Sub
 
     <Fact>
+    Public Sub EventFileHasOneSeries()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "fx1k_event_" & Guid.NewGuid.ToString("N") & ".txt")
+        File.WriteAllText(sFile, "hardName=FX1004" & vbLf & "fileType=0x1" & vbLf & "channel.0.name=CH004" & vbLf &
+                          "channel.0.decPnt=1" & vbLf & "data.time=1714982400,1714982401" & vbLf & "data.0.min=12,34" & vbLf &
+                          "data.0.max=99,99" & vbLf)
+        Try
+            Dim sDate(), sTime(), sEasy(), sMsec() As String
+            Dim lst = FX1KGetMeasDataEx(0, sFile, sDate, sTime, sEasy, sMsec, Nothing, Nothing, False)
+            Assert.Equal(2, lst.Count)
+            Assert.Equal(3.4, lst(1).ValueMin, 6)
+            Assert.Equal(3.4, lst(1).ValueMax, 6)
+        Finally
+            File.Delete(sFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AlarmOfTheRecording()
         Dim lCh, lStart, lLevel As Integer
         Dim sDate As String = "", sTime As String = "", sType As String = "", sShort As String = "", sAction As String = ""
