@@ -10,240 +10,98 @@ Imports Microsoft.VisualBasic.Compatibility
 Module DllCXFileAccess
 
 #Region "DLL declare"
-    Friend Declare Function DllCXopenReadFile Lib "DllCXFileAccess" (ByVal Filename As String, ByRef Handle As Integer) As Integer
+    Friend Declare Function DllCXopenReadFile Lib "DllCXFileAccess" (ByVal Filename As String, _
+        ByRef Handle As Integer) As Integer
     Friend Declare Sub DllCXcloseReadFile Lib "DllCXFileAccess" (ByRef Handle As Integer)
-
     ' Header
-    Friend Declare Function DllCXGetCnctInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                   ByVal serialNo As String, _
-                                                                   ByRef startTime As Integer, _
-                                                                   ByRef startmsec As Integer, _
-                                                                   ByRef endTime As Integer, _
-                                                                   ByRef endmsec As Integer, _
-                                                                   ByRef fileType As Integer, _
-                                                                   ByRef timeChangeCnt As Integer) As Integer
+    Friend Declare Function DllCXGetCnctInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal serialNo As String, _
+        ByRef startTime As Integer, ByRef startmsec As Integer, ByRef endTime As Integer, ByRef endmsec As Integer, _
+        ByRef fileType As Integer, ByRef timeChangeCnt As Integer) As Integer
     Friend Declare Function DllCXGetCommonInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                     ByVal hardName As String, _
-                                                                     ByVal fileText As String, _
-                                                                     ByRef crcStatus As Integer) As Integer
+        ByVal hardName As String, ByVal fileText As String, ByRef crcStatus As Integer) As Integer
     Friend Declare Function DllCXGetSampleDataInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                         ByRef trigIdx As Integer, _
-                                                                         ByRef trigTime As Integer, _
-                                                                         ByRef trig_msec As Integer, _
-                                                                         ByRef interval As Integer, _
-                                                                         ByRef dataNum As Integer, _
-                                                                         ByRef channelNum As Integer, _
-                                                                         ByRef alarmEventNum As Integer, _
-                                                                         ByRef alarmLevelNum As Integer) As Integer
+        ByRef trigIdx As Integer, ByRef trigTime As Integer, ByRef trig_msec As Integer, ByRef interval As Integer, _
+        ByRef dataNum As Integer, ByRef channelNum As Integer, ByRef alarmEventNum As Integer, _
+        ByRef alarmLevelNum As Integer) As Integer
     Friend Declare Function DllCXGetCtrlEventNum Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByRef ctrlModeNum As Integer, _
-                                                                       ByRef tpvEventNum As Integer) As Integer
+        ByRef ctrlModeNum As Integer, ByRef tpvEventNum As Integer) As Integer
     ' Channels
     Friend Declare Function DllCXGetChannelNumInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                         ByRef totalNum As Integer, _
-                                                                         ByRef measChNum As Integer, _
-                                                                         ByRef mathChNum As Integer, _
-                                                                         ByRef extChNum As Integer, _
-                                                                         ByRef ctrlChNum As Integer) As Integer
-    Friend Declare Function DllCXGetChannelInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                      ByVal chIdx As Integer, _
-                                                                      ByRef chType As Integer, _
-                                                                      ByRef dataType As Integer, _
-                                                                      ByVal name As String, _
-                                                                      ByVal tag As String, _
-                                                                      ByVal unit As String, _
-                                                                      ByRef decPnt As Integer, _
-                                                                      ByRef min As Double, _
-                                                                      ByRef max As Double, _
-                                                                      ByRef color As Integer, _
-                                                                      ByRef yAxis As Integer, _
-                                                                      ByRef linScl As Integer, _
-                                                                      ByRef logMin As Integer, _
-                                                                      ByRef logMax As Integer) As Integer
+        ByRef totalNum As Integer, ByRef measChNum As Integer, ByRef mathChNum As Integer, ByRef extChNum As Integer, _
+        ByRef ctrlChNum As Integer) As Integer
+    Friend Declare Function DllCXGetChannelInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal chIdx As Integer, _
+        ByRef chType As Integer, ByRef dataType As Integer, ByVal name As String, ByVal tag As String, _
+        ByVal unit As String, ByRef decPnt As Integer, ByRef min As Double, ByRef max As Double, _
+        ByRef color As Integer, ByRef yAxis As Integer, ByRef linScl As Integer, ByRef logMin As Integer, _
+        ByRef logMax As Integer) As Integer
     ' Groups
     Friend Declare Function DllCXGetGroupNumInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByRef groupNum As Integer, _
-                                                                       ByRef chNumPerGroup As Integer) As Integer
-    Friend Declare Function DllCXGetGroupInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                    ByVal Index As Integer, _
-                                                                    ByVal name As String, _
-                                                                    ByRef channelNum As Integer, _
-                                                                    ByRef groupNo As Integer, _
-                                                                    ByRef groupValidFlag As Integer) As Integer
+        ByRef groupNum As Integer, ByRef chNumPerGroup As Integer) As Integer
+    Friend Declare Function DllCXGetGroupInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, _
+        ByVal name As String, ByRef channelNum As Integer, ByRef groupNo As Integer, _
+        ByRef groupValidFlag As Integer) As Integer
     Friend Declare Function DllCXGetGroupChInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                      ByVal groupIdx As Integer, _
-                                                                      ByVal chIdxInGr As Integer, _
-                                                                      ByRef chIdx As Integer) As Integer
+        ByVal groupIdx As Integer, ByVal chIdxInGr As Integer, ByRef chIdx As Integer) As Integer
     ' Batch
     Friend Declare Function DllCXGetBatchInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                    ByRef startAction As Integer, _
-                                                                    ByRef stopAction As Integer, _
-                                                                    ByVal startUser As String, _
-                                                                    ByVal stopUser As String, _
-                                                                    ByRef batchValidFlag As Integer) As Integer
+        ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As String, ByVal stopUser As String, _
+        ByRef batchValidFlag As Integer) As Integer
     Friend Declare Function DllCXGetBatchNames Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                     ByVal batchName As String, _
-                                                                     ByRef lotNo As Integer, _
-                                                                     ByVal application As String) As Integer
-    Friend Declare Function DllCXGetBatchLevel Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                     ByVal Index As Integer, _
-                                                                     ByVal level As String) As Integer
+        ByVal batchName As String, ByRef lotNo As Integer, ByVal application As String) As Integer
+    Friend Declare Function DllCXGetBatchLevel Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, _
+        ByVal level As String) As Integer
     Friend Declare Function DllCXGetBatchCommentNum Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                          ByRef num As Integer) As Integer
+        ByRef num As Integer) As Integer
     Friend Declare Function DllCXGetBatchComment Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByVal Index As Integer, _
-                                                                       ByRef CmtTime As Integer, _
-                                                                       ByRef Cmtmsec As Integer, _
-                                                                       ByVal userName As String, _
-                                                                       ByVal comment As String) As Integer
+        ByVal Index As Integer, ByRef CmtTime As Integer, ByRef Cmtmsec As Integer, ByVal userName As String, _
+        ByVal comment As String) As Integer
     ' Messages
     Friend Declare Function DllCXGetMessageNum Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                     ByRef messageNum As Integer) As Integer
-    Friend Declare Function DllCXGetMessage Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                  ByVal Index As Integer, _
-                                                                  ByRef dataIdx As Integer, _
-                                                                  ByVal userName As String, _
-                                                                  ByRef msgNo As Integer, _
-                                                                  ByVal msgStr As String, _
-                                                                  ByRef action As Integer, _
-                                                                  ByRef groupNo As Integer, _
-                                                                  ByRef msgTime As Integer, _
-                                                                  ByRef msgmsec As Integer) As Integer
+        ByRef messageNum As Integer) As Integer
+    Friend Declare Function DllCXGetMessage Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal Index As Integer, _
+        ByRef dataIdx As Integer, ByVal userName As String, ByRef msgNo As Integer, ByVal msgStr As String, _
+        ByRef action As Integer, ByRef groupNo As Integer, ByRef msgTime As Integer, _
+        ByRef msgmsec As Integer) As Integer
     ' Data
-    Friend Declare Function DllCXGetShortData Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                    ByVal chIdx As Integer, _
-                                                                    ByVal readDataIdx As Integer, _
-                                                                    ByVal minmax As Integer, _
-                                                                    ByVal dataNum As Integer, _
-                                                                    ByRef data As Short, _
-                                                                    ByRef firstDataTime As Integer, _
-                                                                    ByRef firstDatamsec As Integer) As Integer
-    Friend Declare Function DllCXGetLongData Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                   ByVal chIdx As Integer, _
-                                                                   ByVal readDataIdx As Integer, _
-                                                                   ByVal minmax As Integer, _
-                                                                   ByVal dataNum As Integer, _
-                                                                   ByRef data As Integer, _
-                                                                   ByRef firstDataTime As Integer, _
-                                                                   ByRef firstDatamsec As Integer) As Integer
-    Friend Declare Function DllCXGetAlarmData Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                    ByVal chIdx As Integer, _
-                                                                    ByVal readDataIdx As Integer, _
-                                                                    ByVal dataNum As Integer, _
-                                                                    ByRef alarmData As Byte) As Integer
+    Friend Declare Function DllCXGetShortData Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal chIdx As Integer, _
+        ByVal readDataIdx As Integer, ByVal minmax As Integer, ByVal dataNum As Integer, ByRef data As Short, _
+        ByRef firstDataTime As Integer, ByRef firstDatamsec As Integer) As Integer
+    Friend Declare Function DllCXGetLongData Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal chIdx As Integer, _
+        ByVal readDataIdx As Integer, ByVal minmax As Integer, ByVal dataNum As Integer, ByRef data As Integer, _
+        ByRef firstDataTime As Integer, ByRef firstDatamsec As Integer) As Integer
+    Friend Declare Function DllCXGetAlarmData Lib "DllCXFileAccess" (ByVal Handle As Integer, ByVal chIdx As Integer, _
+        ByVal readDataIdx As Integer, ByVal dataNum As Integer, ByRef alarmData As Byte) As Integer
     ' Alarms, control-mode records and time/PV events
     Friend Declare Function DllCXGetAlarmEventData Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                         ByVal Index As Integer, _
-                                                                         ByRef chIdx As Integer, _
-                                                                         ByRef level As Integer, _
-                                                                         ByRef alarmType As Integer, _
-                                                                         ByRef action As Integer, _
-                                                                         ByRef startDataNo As Integer, _
-                                                                         ByRef startTime As Integer, _
-                                                                         ByRef startmsec As Integer, _
-                                                                         ByRef endDataNo As Integer, _
-                                                                         ByRef endTime As Integer, _
-                                                                         ByRef endmsec As Integer, _
-                                                                         ByRef ackDataNo As Integer, _
-                                                                         ByRef ackTime As Integer, _
-                                                                         ByRef ackmsec As Integer, _
-                                                                         ByRef ackAction As Integer, _
-                                                                         ByRef ackUserFlag As Integer) As Integer
+        ByVal Index As Integer, ByRef chIdx As Integer, ByRef level As Integer, ByRef alarmType As Integer, _
+        ByRef action As Integer, ByRef startDataNo As Integer, ByRef startTime As Integer, ByRef startmsec As Integer, _
+        ByRef endDataNo As Integer, ByRef endTime As Integer, ByRef endmsec As Integer, ByRef ackDataNo As Integer, _
+        ByRef ackTime As Integer, ByRef ackmsec As Integer, ByRef ackAction As Integer, _
+        ByRef ackUserFlag As Integer) As Integer
     Friend Declare Function DllCXGetCtrlModeInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByVal Index As Integer, _
-                                                                       ByRef dataNo As Integer, _
-                                                                       ByRef modeTime As Integer, _
-                                                                       ByRef modemsec As Integer, _
-                                                                       ByRef progRun As Integer, _
-                                                                       ByRef hold As Integer, _
-                                                                       ByRef wait As Integer, _
-                                                                       ByRef adv As Integer, _
-                                                                       ByRef progExist As Integer, _
-                                                                       ByRef loopNo As Integer, _
-                                                                       ByRef run As Integer, _
-                                                                       ByVal changeMode As String, _
-                                                                       ByVal status As String, _
-                                                                       ByVal tag As String, _
-                                                                       ByVal comment As String, _
-                                                                       ByRef remote As Integer) As Integer
+        ByVal Index As Integer, ByRef dataNo As Integer, ByRef modeTime As Integer, ByRef modemsec As Integer, _
+        ByRef progRun As Integer, ByRef hold As Integer, ByRef wait As Integer, ByRef adv As Integer, _
+        ByRef progExist As Integer, ByRef loopNo As Integer, ByRef run As Integer, ByVal changeMode As String, _
+        ByVal status As String, ByVal tag As String, ByVal comment As String, ByRef remote As Integer) As Integer
     Friend Declare Function DllCXGetTPVEventInfo Lib "DllCXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByVal Index As Integer, _
-                                                                       ByRef onDataNo As Integer, _
-                                                                       ByRef onTime As Integer, _
-                                                                       ByRef onmsec As Integer, _
-                                                                       ByRef offDataNo As Integer, _
-                                                                       ByRef offTime As Integer, _
-                                                                       ByRef offmsec As Integer, _
-                                                                       ByRef eventType As Integer, _
-                                                                       ByRef level As Integer, _
-                                                                       ByRef loopNo As Integer, _
-                                                                       ByRef kind As Integer) As Integer
+        ByVal Index As Integer, ByRef onDataNo As Integer, ByRef onTime As Integer, ByRef onmsec As Integer, _
+        ByRef offDataNo As Integer, ByRef offTime As Integer, ByRef offmsec As Integer, ByRef eventType As Integer, _
+        ByRef level As Integer, ByRef loopNo As Integer, ByRef kind As Integer) As Integer
 #End Region
 
     ' Allowed characters of texts from the file.
     Private Const sTextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
 
     ' Work fields named after the native outputs.
-    Private startTime As Integer
-    Private startmsec As Integer
-    Private endTime As Integer
-    Private endmsec As Integer
-    Private fileType As Integer
-    Private timeChangeCnt As Integer
-    Private crcStatus As Integer
-    Private trigIdx As Integer
-    Private trigTime As Integer
-    Private trig_msec As Integer
-    Private interval As Integer
-    Private dataNum As Integer
-    Private channelNum As Integer
-    Private alarmEventNum As Integer
-    Private alarmLevelNum As Integer
-    Private ctrlModeNum As Integer
-    Private tpvEventNum As Integer
-    Private totalNum As Integer
-    Private measChNum As Integer
-    Private mathChNum As Integer
-    Private extChNum As Integer
-    Private ctrlChNum As Integer
-    Private chType As Integer
-    Private dataType As Integer
-    Private decPnt As Integer
-    Private chMin As Double
-    Private chMax As Double
-    Private chColor As Integer
-    Private yAxis As Integer
-    Private linScl As Integer
-    Private logMin As Integer
-    Private logMax As Integer
-    Private groupNum As Integer
-    Private chNumPerGroup As Integer
-    Private channelNumInGroup As Integer
-    Private groupNo As Integer
-    Private groupValidFlag As Integer
-    Private chIdx As Integer
-    Private startAction As Integer
-    Private stopAction As Integer
-    Private batchValidFlag As Integer
-    Private lotNo As Integer
-    Private commentNum As Integer
-    Private CmtTime As Integer
-    Private Cmtmsec As Integer
-    Private messageNum As Integer
-    Private dataIdx As Integer
-    Private msgNo As Integer
-    Private action As Integer
-    Private msgTime As Integer
-    Private msgmsec As Integer
-    Private alarmLevel As Integer
-    Private alarmType As Integer
-    Private startDataNo As Integer
-    Private endDataNo As Integer
-    Private ackDataNo As Integer
-    Private ackTime As Integer
-    Private ackmsec As Integer
-    Private ackAction As Integer
+    Private startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, crcStatus, trigIdx As Integer
+    Private trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum As Integer
+    Private ctrlModeNum, tpvEventNum, totalNum, measChNum, mathChNum, extChNum, ctrlChNum, chType As Integer
+    Private dataType, decPnt, chColor, yAxis, linScl, logMin, logMax, groupNum, chNumPerGroup As Integer
+    Private channelNumInGroup, groupNo, groupValidFlag, chIdx, startAction, stopAction, batchValidFlag As Integer
+    Private lotNo, commentNum, CmtTime, Cmtmsec, messageNum, dataIdx, msgNo, action, msgTime, msgmsec As Integer
+    Private alarmLevel, alarmType, startDataNo, endDataNo, ackDataNo, ackTime, ackmsec, ackAction As Integer
     Private ackUserFlag As Integer
+    Private chMin, chMax As Double
 
     ' Text buffers: each call gets .Value = "" (all spaces) and the library fills them.
     Private serialNo As New VB6.FixedLengthString(16)
@@ -365,18 +223,18 @@ Module DllCXFileAccess
     ''' and lUserInfo have no source in the file and are left as passed.
     ''' </summary>
     Friend Sub CXGetInfo(ByVal lhandle As Long, ByVal sFileName As String, ByRef lCRCStatus As Integer, _
-                         ByRef sFileType As String, ByRef sDeviceType As String, ByRef sSerialNo As String, _
-                         ByRef sFileMessage As String, ByRef lMeasChannelCount As Integer, _
-                         ByRef lMathChannelCount As Integer, ByRef lExtChannelCount As Integer, _
-                         ByRef lCtrlChannelCount As Integer, ByRef lValidDataCount As Integer, _
-                         ByRef sStartTime As String, ByRef sEndTime As String, ByRef sSampleRate As String, _
-                         ByRef sTimeCorrect As String, ByRef sTriggerDateTime As String, _
-                         ByRef sTriggerDate As String, ByRef sTriggerTime As String, ByRef lTriggerNo As Integer, _
-                         ByRef lUserInfo As Integer, ByRef sStartUser As String, ByRef sStopUser As String, _
-                         ByRef sStartedBy As String, ByRef sStoppedBy As String, ByRef lGroupNum As Integer, _
-                         ByRef lChInGrpNum As Integer, ByRef sGroupName As String, ByRef lAlarmNum As Integer, _
-                         ByRef lEventNum As Integer, ByRef lBlockNum As Integer, ByRef lAlarmON As Integer, _
-                         ByRef lAlarmLevels As Integer, ByRef lCtrlEventNum As Integer, ByRef lPVEventNum As Integer)
+        ByRef sFileType As String, ByRef sDeviceType As String, ByRef sSerialNo As String, _
+        ByRef sFileMessage As String, ByRef lMeasChannelCount As Integer, _
+        ByRef lMathChannelCount As Integer, ByRef lExtChannelCount As Integer, _
+        ByRef lCtrlChannelCount As Integer, ByRef lValidDataCount As Integer, _
+        ByRef sStartTime As String, ByRef sEndTime As String, ByRef sSampleRate As String, _
+        ByRef sTimeCorrect As String, ByRef sTriggerDateTime As String, _
+        ByRef sTriggerDate As String, ByRef sTriggerTime As String, ByRef lTriggerNo As Integer, _
+        ByRef lUserInfo As Integer, ByRef sStartUser As String, ByRef sStopUser As String, _
+        ByRef sStartedBy As String, ByRef sStoppedBy As String, ByRef lGroupNum As Integer, _
+        ByRef lChInGrpNum As Integer, ByRef sGroupName As String, ByRef lAlarmNum As Integer, _
+        ByRef lEventNum As Integer, ByRef lBlockNum As Integer, ByRef lAlarmON As Integer, _
+        ByRef lAlarmLevels As Integer, ByRef lCtrlEventNum As Integer, ByRef lPVEventNum As Integer)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim dtTime As Date
@@ -477,11 +335,11 @@ Module DllCXFileAccess
     ''' batch flag is set).
     ''' </summary>
     Friend Function CXGetBatchInfo(ByVal lhandle As Long, ByVal sFileName As String, ByRef lBatchFlag As Integer, _
-                                   ByRef sBatchName As String, ByRef lBatchNo As Integer, ByRef sBatchApplication As String, _
-                                   ByRef sBatchstartAction As String, ByRef sBatchStartUser As String, _
-                                   ByRef sBatchstopAction As String, ByRef sBatchStopUser As String, _
-                                   ByRef sBatchLevel1 As String, ByRef sBatchLevel2 As String, ByRef sBatchLevel3 As String, _
-                                   ByRef lBatchCommentCount As Integer) As List(Of cls_ListBatchData)
+        ByRef sBatchName As String, ByRef lBatchNo As Integer, ByRef sBatchApplication As String, _
+        ByRef sBatchstartAction As String, ByRef sBatchStartUser As String, _
+        ByRef sBatchstopAction As String, ByRef sBatchStopUser As String, _
+        ByRef sBatchLevel1 As String, ByRef sBatchLevel2 As String, ByRef sBatchLevel3 As String, _
+        ByRef lBatchCommentCount As Integer) As List(Of cls_ListBatchData)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim dtTime As Date
@@ -561,11 +419,11 @@ Module DllCXFileAccess
     ''' The channel number is the number in the channel name.
     ''' </summary>
     Friend Sub CXGetChDataInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal chIndex As Integer, _
-                               ByRef iChannelNo As Short, ByRef sChannelName As String, ByRef sChannelTag As String, _
-                               ByRef sChannelUnit As String, ByRef lChannelType As Integer, ByRef lChannelDecPoint As Integer, _
-                               ByRef lChannelColor As Integer, ByRef dChannelMin As Double, ByRef dChannelMax As Double, _
-                               ByRef lChannelyAxis As Integer, ByRef lChannellinScl As Integer, ByRef lChannellogMin As Integer, _
-                               ByRef lChannellogMax As Integer, ByRef lChannelDataType As Integer)
+        ByRef iChannelNo As Short, ByRef sChannelName As String, ByRef sChannelTag As String, _
+        ByRef sChannelUnit As String, ByRef lChannelType As Integer, ByRef lChannelDecPoint As Integer, _
+        ByRef lChannelColor As Integer, ByRef dChannelMin As Double, ByRef dChannelMax As Double, _
+        ByRef lChannelyAxis As Integer, ByRef lChannellinScl As Integer, ByRef lChannellogMin As Integer, _
+        ByRef lChannellogMax As Integer, ByRef lChannelDataType As Integer)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
 
@@ -646,12 +504,12 @@ Module DllCXFileAccess
     ''' name.
     ''' </summary>
     Friend Sub CXGetAlarmInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal alarmNo As Integer, _
-                              ByRef lAlarmChannelNo As Integer, ByRef lAlarmStartNo As Integer, _
-                              ByRef sAlarmStartDate As String, ByRef sAlarmStartTime As String, _
-                              ByRef sAlarmType As String, ByRef sAlarmTypeShort As String, ByRef lAlarmLevel As Integer, _
-                              ByRef sAlarmAction As String, ByRef lAlarmEndNo As Integer, ByRef sAlarmEndDate As String, _
-                              ByRef sAlarmEndTime As String, ByRef lAlarmAckNo As Integer, ByRef sAlarmAckDate As String, _
-                              ByRef sAlarmAckTime As String, ByRef sAlarmAckAction As String, ByRef sAlarmAckUserFlag As String)
+        ByRef lAlarmChannelNo As Integer, ByRef lAlarmStartNo As Integer, _
+        ByRef sAlarmStartDate As String, ByRef sAlarmStartTime As String, _
+        ByRef sAlarmType As String, ByRef sAlarmTypeShort As String, ByRef lAlarmLevel As Integer, _
+        ByRef sAlarmAction As String, ByRef lAlarmEndNo As Integer, ByRef sAlarmEndDate As String, _
+        ByRef sAlarmEndTime As String, ByRef lAlarmAckNo As Integer, ByRef sAlarmAckDate As String, _
+        ByRef sAlarmAckTime As String, ByRef sAlarmAckAction As String, ByRef sAlarmAckUserFlag As String)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
 
@@ -692,7 +550,7 @@ Module DllCXFileAccess
     ''' default) the records whose index ends in 0 or 5 are masked with "DEMO".
     ''' </summary>
     Friend Function CXGetAlarmInfoEx(ByVal lhandle As Long, ByVal sFileName As String, _
-                                     Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListAlarmValues)
+        Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListAlarmValues)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim retList As New List(Of cls_ListAlarmValues)
@@ -756,9 +614,9 @@ Module DllCXFileAccess
     ''' (1-based), text, user and the message's group.
     ''' </summary>
     Friend Sub CXGetEventInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal EventNo As Integer, _
-                              ByRef lEventScanNo As Integer, ByRef sEventDate As String, ByRef sEventTime As String, _
-                              ByRef sEventDataType As String, ByRef lEventMessageNo As Integer, _
-                              ByRef sEventStr As String, ByRef sEventUser As String, ByRef lEventGroupNo As Integer)
+        ByRef lEventScanNo As Integer, ByRef sEventDate As String, ByRef sEventTime As String, _
+        ByRef sEventDataType As String, ByRef lEventMessageNo As Integer, _
+        ByRef sEventStr As String, ByRef sEventUser As String, ByRef lEventGroupNo As Integer)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
 
@@ -794,7 +652,7 @@ Module DllCXFileAccess
     ''' ends in 0 or 5 have text, user and entry type masked with "DEMO".
     ''' </summary>
     Friend Function CXGetEventInfoEx(ByVal lhandle As Long, ByVal sFileName As String, _
-                                     Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListEvents)
+        Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListEvents)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim retList As New List(Of cls_ListEvents)
@@ -856,11 +714,11 @@ Module DllCXFileAccess
     ''' (bEventFile) have no max series. The times are those of the first column's channel.
     ''' </summary>
     Friend Sub CXGetMeasData(ByVal lhandle As Long, ByVal sFileName As String, ByRef sChIndex() As String, _
-                             ByRef iValidNum As Integer, ByRef iDecPoint() As Integer, ByRef sDate() As String, _
-                             ByRef sTime() As String, ByRef sTimeEasy() As String, ByRef sTimeMsec() As String, _
-                             ByRef dDatamin(,) As Double, ByRef dDatamax(,) As Double, ByRef lChannelDataType() As Integer, _
-                             ByRef sDataAlarmStatus(,) As String, ByRef lArrayLinearScaleFlag() As Integer, _
-                             Optional ByRef bEventFile As Boolean = False)
+        ByRef iValidNum As Integer, ByRef iDecPoint() As Integer, ByRef sDate() As String, _
+        ByRef sTime() As String, ByRef sTimeEasy() As String, ByRef sTimeMsec() As String, _
+        ByRef dDatamin(,) As Double, ByRef dDatamax(,) As Double, ByRef lChannelDataType() As Integer, _
+        ByRef sDataAlarmStatus(,) As String, ByRef lArrayLinearScaleFlag() As Integer, _
+        Optional ByRef bEventFile As Boolean = False)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim shortData() As Short
@@ -908,8 +766,9 @@ Module DllCXFileAccess
 230:                For w = 1 To iValidNum
 240:                    dValues(w, z) = AddDecimal(dValues(w, z), iDecPoint(z))
                     Next w
-250:                dValues(0, z) = Val(sChIndex(z))
                 Next minmax
+250:            dDatamin(0, z) = Val(sChIndex(z))
+            dDatamax(0, z) = Val(sChIndex(z))
 
 260:            DllCXGetAlarmData(lHandleLocal, z - 1, 0, iValidNum, alarmData(0))
 270:            For w = 0 To iValidNum - 1
@@ -942,8 +801,8 @@ Module DllCXFileAccess
     ''' milliseconds. Returns the seconds since 1970.
     ''' </summary>
     Friend Function DisplayTimeCX(ByVal timeSec As Integer, ByVal timemsec As Integer, Optional ByRef sDateTime As String = "", _
-                                  Optional ByRef sDate As String = "", Optional ByRef sTime As String = "", _
-                                  Optional ByRef sTimeEasy As String = "", Optional ByRef sTimeMsec As String = "") As Integer
+        Optional ByRef sDate As String = "", Optional ByRef sTime As String = "", _
+        Optional ByRef sTimeEasy As String = "", Optional ByRef sTimeMsec As String = "") As Integer
         Dim sb As New StringBuilder
         Dim dtTime As Date
 
@@ -1008,11 +867,11 @@ Module DllCXFileAccess
     ''' REMOTE/LOCAL.
     ''' </summary>
     Friend Sub CXGetCtrlModeInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal CtrlModeNo As Integer, _
-                                 ByRef lCtrlModeDataNo As Integer, ByRef sCtrlModeDate As String, ByRef sCtrlModeTime As String, _
-                                 ByRef sCtrlModeProgRun As String, ByRef sCtrlModeHold As String, ByRef sCtrlModeWait As String, _
-                                 ByRef sCtrlModeAdv As String, ByRef sCtrlModeProgExsit As String, ByRef lCtrlModeLoopNo As Integer, _
-                                 ByRef sCtrlModeRun As String, ByRef sCtrlModeChangeMode As String, ByRef sCtrlModeStatus As String, _
-                                 ByRef sCtrlModeTag As String, ByRef sCtrModeComment As String, ByRef sCtrlModeRemote As String)
+        ByRef lCtrlModeDataNo As Integer, ByRef sCtrlModeDate As String, ByRef sCtrlModeTime As String, _
+        ByRef sCtrlModeProgRun As String, ByRef sCtrlModeHold As String, ByRef sCtrlModeWait As String, _
+        ByRef sCtrlModeAdv As String, ByRef sCtrlModeProgExsit As String, ByRef lCtrlModeLoopNo As Integer, _
+        ByRef sCtrlModeRun As String, ByRef sCtrlModeChangeMode As String, ByRef sCtrlModeStatus As String, _
+        ByRef sCtrlModeTag As String, ByRef sCtrModeComment As String, ByRef sCtrlModeRemote As String)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim iFlags(8) As Integer
@@ -1058,10 +917,10 @@ Module DllCXFileAccess
     ''' alarm type text, level, loop number and the kind "TIME" or "PV".
     ''' </summary>
     Friend Sub CXGetTPVEventInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal EventNo As Integer, _
-                                 ByRef lEventOnDataNo As Integer, ByRef sEventOnDate As String, ByRef sEventOnTime As String, _
-                                 ByRef lEventOffDataNo As Integer, ByRef sEventOffDate As String, ByRef sEventOffTime As String, _
-                                 ByRef sEventType As String, ByRef lEventLevel As Integer, ByRef lEventLoopNo As Integer, _
-                                 ByRef sEventKind As String)
+        ByRef lEventOnDataNo As Integer, ByRef sEventOnDate As String, ByRef sEventOnTime As String, _
+        ByRef lEventOffDataNo As Integer, ByRef sEventOffDate As String, ByRef sEventOffTime As String, _
+        ByRef sEventType As String, ByRef lEventLevel As Integer, ByRef lEventLoopNo As Integer, _
+        ByRef sEventKind As String)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim iTimes(3) As Integer
@@ -1096,7 +955,7 @@ Module DllCXFileAccess
     ''' indexed by group index; an invalid group leaves its slot empty.
     ''' </summary>
     Friend Sub CXGetGroupInfo(ByVal lhandle As Long, ByVal sFileName As String, ByRef arGroupName() As String, _
-                              ByRef arGroupChannelCount() As Integer, ByRef arGroupChannel() As String)
+        ByRef arGroupChannelCount() As Integer, ByRef arGroupChannel() As String)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim i As Integer
@@ -1146,10 +1005,10 @@ Module DllCXFileAccess
     ''' is zeroed and its date and time texts read "DEMO".
     ''' </summary>
     Friend Function CXGetMeasDataEx(ByVal lhandle As Long, ByVal sFileName As String, ByRef sDate() As String, _
-                                    ByRef sTime() As String, ByRef sTimeEasy() As String, ByRef sTimeMsec() As String, _
-                                    Optional ByRef sIncludeChannel() As String = Nothing, _
-                                    Optional ByRef sExcludeChannel() As String = Nothing, _
-                                    Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListMeasurementValues)
+        ByRef sTime() As String, ByRef sTimeEasy() As String, ByRef sTimeMsec() As String, _
+        Optional ByRef sIncludeChannel() As String = Nothing, _
+        Optional ByRef sExcludeChannel() As String = Nothing, _
+        Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListMeasurementValues)
 10:     Dim sbError As New StringBuilder
         Dim clslist As New List(Of cls_ListMeasurementValues)
         Dim lHandleLocal As Integer
