@@ -1068,7 +1068,7 @@ Module DllCXFileAccess
             ReDim sTimeEasy(dataNum)
             ReDim sTimeMsec(dataNum)
 
-            ' The times of the first selected channel serve all channels.
+            ' The times of the first selected channel serve all channels (no times without one).
 200:        For w = 0 To IIf(lChIdx.Count > 0, dataNum, 0) - 1
 210:            DllCXGetShortData(lHandleLocal, lChIdx(0), w, 0, 1, shortData(0), firstDataTime, firstDatamsec)
 220:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(firstDataTime, firstDatamsec, dtTime, "", "", "")
