@@ -650,4 +650,244 @@ Partial Friend Module DLLGXFileAccessFkt
 440:    Return lList
     End Function
 
+    ''' <summary>
+    ''' Decodes a GX alarm record: level bits 1, 2, 4, 8 give levels 1 to 4 (other values 0), the
+    ''' DLLGXFA_ALMTYPE_* type gives a long and a short text, the DLLGXFA_ALMSTS_* status the action.
+    ''' </summary>
+    Private Sub sub_GXAlarmText(ByVal iLevel As Integer, ByVal iAlarmType As Integer, ByVal iAlarmStatus As Integer, ByRef lAlarmLevel As Integer, _
+                                ByRef sAlarmType As String, ByRef sAlarmTypeShort As String, ByRef sAlarmAction As String)
+        Select Case iLevel
+            Case DLLGXFA_ALMLEVEL_01
+                lAlarmLevel = 1
+            Case DLLGXFA_ALMLEVEL_02
+                lAlarmLevel = 2
+            Case DLLGXFA_ALMLEVEL_03
+                lAlarmLevel = 3
+            Case DLLGXFA_ALMLEVEL_04
+                lAlarmLevel = 4
+            Case Else
+                lAlarmLevel = 0
+        End Select
+        Select Case iAlarmType
+            Case DLLGXFA_ALMTYPE_Off
+                sAlarmType = "OFF"
+                sAlarmTypeShort = "O"
+            Case DLLGXFA_ALMTYPE_High
+                sAlarmType = "Absolute value High"
+                sAlarmTypeShort = "H"
+            Case DLLGXFA_ALMTYPE_Low
+                sAlarmType = "Absolute value Low"
+                sAlarmTypeShort = "L"
+            Case DLLGXFA_ALMTYPE_RateHigh
+                sAlarmType = "Rate of change High"
+                sAlarmTypeShort = "rH"
+            Case DLLGXFA_ALMTYPE_RateLow
+                sAlarmType = "Rate of change Low"
+                sAlarmTypeShort = "rL"
+            Case DLLGXFA_ALMTYPE_DelayHigh
+                sAlarmType = "Delay High"
+                sAlarmTypeShort = "tH"
+            Case DLLGXFA_ALMTYPE_DelayLow
+                sAlarmType = "Delay Low"
+                sAlarmTypeShort = "tL"
+            Case DLLGXFA_ALMTYPE_DiffHigh
+                sAlarmType = "Difference High"
+                sAlarmTypeShort = "dH"
+            Case DLLGXFA_ALMTYPE_DiffLow
+                sAlarmType = "Difference Low"
+                sAlarmTypeShort = "dL"
+            Case Else
+                sAlarmType = ""
+                sAlarmTypeShort = ""
+        End Select
+        Select Case iAlarmStatus
+            Case DLLGXFA_ALMSTS_On
+                sAlarmAction = "ON"
+            Case DLLGXFA_ALMSTS_Off
+                sAlarmAction = "OFF"
+            Case DLLGXFA_ALMSTS_Ack
+                sAlarmAction = "ACK"
+            Case Else
+                sAlarmAction = "UNKNOWN"
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Reads one alarm record by its zero-based alarmNo. The channel number follows the GX name
+    ''' rule (CHA 1000 + n, CHC 2000 + n). With lhandle 0 the file is opened and closed here.
+    ''' </summary>
+    Friend Sub GXGetAlarmInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal alarmNo As Integer, _
+                              ByRef lAlarmChannelNo As Integer, ByRef lAlarmStartNo As Integer, _
+                              ByRef sAlarmStartDate As String, ByRef sAlarmStartTime As String, _
+                              ByRef sAlarmType As String, ByRef sAlarmTypeShort As String, _
+                              ByRef lAlarmLevel As Integer, ByRef sAlarmAction As String)
+        Dim sbLogText As New StringBuilder
+        Dim intern_Handle As Integer
+        Dim dtTime As DateTime
+
+10:     sbLogText.Append("DLLGXFileAccessFkt.GXGetAlarmInfo").AppendLine()
+20:     sbLogText.Append(sFileName).AppendLine()
+30:     Try
+40:         intern_Handle = CInt(lhandle)
+50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
+60:         DLLGXFileAccess.DllGXFAGetAlarmInfo(intern_Handle, alarmNo, alarmSerial, alarmChIdx, alarmStatus, level, alarmType, dataIndex, alarmTimeSec, alarmTimeMsec)
+70:         DLLGXFileAccess.DllGXFAGetChannelInfo(intern_Handle, alarmChIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
+80:         lAlarmChannelNo = fkt_getlChannelNo(DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+90:         lAlarmStartNo = dataIndex
+100:        ConvertRecorderTimeInSecToDateTime(alarmTimeSec.low, alarmTimeMsec, dtTime, sAlarmStartDate, sAlarmStartTime, "")
+110:        sub_GXAlarmText(level, alarmType, alarmStatus, lAlarmLevel, sAlarmType, sAlarmTypeShort, sAlarmAction)
+120:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
+130:
+        Catch ex As Exception
+140:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+150:        sbLogText.Append(ex.ToString).AppendLine()
+160:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Lists every alarm record of the file. The end fields get the same values as the start
+    ''' fields, as in DXADV. With bDemoVersion (the default) the texts, dates and times of every
+    ''' alarm whose index ends in 0 or 5 read "DEMO". The list is returned as far as it got.
+    ''' </summary>
+    Friend Function GXGetAlarmInfoEx(ByVal lhandle As Long, ByVal sFileName As String, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListAlarmValues)
+        Dim sbLogText As New StringBuilder
+        Dim retList As New List(Of cls_ListAlarmValues)
+        Dim aActualAlarm As cls_ListAlarmValues
+        Dim intern_Handle As Integer
+        Dim ia As Integer
+        Dim dtTime As DateTime
+
+10:     sbLogText.Append("DLLGXFileAccessFkt.GXGetAlarmInfoEx").AppendLine()
+20:     sbLogText.Append(sFileName).AppendLine()
+30:     Try
+40:         intern_Handle = CInt(lhandle)
+50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
+60:         DLLGXFileAccess.DllGXFAGetAlarmNum(intern_Handle, alarmNum)
+70:         For ia = 0 To alarmNum - 1
+80:             aActualAlarm = New cls_ListAlarmValues
+90:             DLLGXFileAccess.DllGXFAGetAlarmInfo(intern_Handle, ia, alarmSerial, alarmChIdx, alarmStatus, level, alarmType, dataIndex, alarmTimeSec, alarmTimeMsec)
+100:            DLLGXFileAccess.DllGXFAGetChannelInfo(intern_Handle, alarmChIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
+110:            aActualAlarm.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+120:            aActualAlarm.lAlarmChannelNo = fkt_getlChannelNo(aActualAlarm.sAlarmChannelName)
+130:            aActualAlarm.lAlarmStartNo = dataIndex
+140:            aActualAlarm.lAlarmStartTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTimeSec.low, alarmTimeMsec, dtTime, aActualAlarm.sAlarmStartDate, aActualAlarm.sAlarmStartTime, aActualAlarm.sAlarmStartTimeWithMsec)
+150:            aActualAlarm.lAlarmEndTimeInSec = aActualAlarm.lAlarmStartTimeInSec
+160:            aActualAlarm.sAlarmEndDate = aActualAlarm.sAlarmStartDate
+170:            aActualAlarm.sAlarmEndTime = aActualAlarm.sAlarmStartTime
+180:            aActualAlarm.sAlarmEndTimeWithMsec = aActualAlarm.sAlarmStartTimeWithMsec
+190:            sub_GXAlarmText(level, alarmType, alarmStatus, aActualAlarm.lAlarmLevel, aActualAlarm.sAlarmType, aActualAlarm.sAlarmTypeShort, aActualAlarm.sAlarmAction)
+200:            If bDemoVersion And ia Mod 5 = 0 Then
+210:                aActualAlarm.sAlarmAction = "DEMO"
+220:                aActualAlarm.sAlarmChannelName = "DEMO"
+230:                aActualAlarm.sAlarmEndDate = "DEMO"
+240:                aActualAlarm.sAlarmEndTime = "DEMO"
+250:                aActualAlarm.sAlarmStartDate = "DEMO"
+260:                aActualAlarm.sAlarmStartTime = "DEMO"
+270:                aActualAlarm.sAlarmType = "DEMO"
+280:                aActualAlarm.sAlarmTypeShort = "DEMO"
+                End If
+290:            retList.Add(aActualAlarm)
+            Next
+300:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
+310:
+        Catch ex As Exception
+320:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+330:        sbLogText.Append(ex.ToString).AppendLine()
+340:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+350:    Return retList
+    End Function
+
+    ''' <summary>
+    ''' Reads one message by its zero-based EventNo. sEventTime and sEventActTime hold date and time
+    ''' together, as in DXADV; the action is decoded with the DLLGXFA_ACTION_* codes. With lhandle 0
+    ''' the file is opened and closed here.
+    ''' </summary>
+    Friend Sub GXGetEventInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal EventNo As Integer, _
+                              ByRef lEventScanNo As Integer, ByRef sEventDate As String, ByRef sEventTime As String, _
+                              ByRef sEventDataType As String, ByRef lEventMessageNo As Integer, ByRef lEventUserInfo As Integer, _
+                              ByRef sEventStr As String, ByRef sEventUser As String, ByRef sEventActDate As String, _
+                              ByRef sEventActTime As String, ByRef sEventActDataType As String)
+        Dim sbLogText As New StringBuilder
+        Dim intern_Handle As Integer
+        Dim dtTime As DateTime
+        Dim sTime As String = ""
+
+10:     sbLogText.Append("DLLGXFileAccessFkt.GXGetEventInfo").AppendLine()
+20:     sbLogText.Append(sFileName).AppendLine()
+30:     Try
+40:         intern_Handle = CInt(lhandle)
+50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
+60:         DLLGXFileAccess.DllGXFAGetMessageInfo(intern_Handle, EventNo, msgNo, msgSerial, dataIndex, action, msgGroupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, messageUser, message)
+70:         lEventScanNo = dataIndex
+            ' msgNo is zero-based in the file, and the number shown is one-based.
+80:         lEventMessageNo = msgNo + 1
+90:         sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(message, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+100:        sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+110:        lEventUserInfo = action
+120:        sEventDataType = fkt_getsActionType(action)
+130:        sEventActDataType = sEventDataType
+140:        ConvertRecorderTimeInSecToDateTime(dataTimeSec.low, dataTimeMsec, dtTime, sEventDate, sTime, "")
+150:        sEventTime = sEventDate & " " & sTime
+160:        ConvertRecorderTimeInSecToDateTime(actTimeSec.low, actTimeMsec, dtTime, sEventActDate, sTime, "")
+170:        sEventActTime = sEventActDate & " " & sTime
+180:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
+190:
+        Catch ex As Exception
+200:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+210:        sbLogText.Append(ex.ToString).AppendLine()
+220:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Lists every message of the file. lActDataSerial is the message's data serial, which
+    ''' GXGetMeasDataEx matches against startSerial + sample index. Every event is put in group 0,
+    ''' "ALL", as in DXADV; bDemoVersion is not used here (GXGetMeasDataEx masks events itself).
+    ''' The list is never Nothing and is returned as far as it got.
+    ''' </summary>
+    Friend Function GXGetEventInfoEx(ByVal lhandle As Integer, ByVal sFileName As String, Optional ByRef bDemoVersion As Boolean = True) As List(Of cls_ListEvents)
+        Dim sbLogText As New StringBuilder
+        Dim retList As New List(Of cls_ListEvents)
+        Dim aActualEvent As cls_ListEvents
+        Dim intern_Handle As Integer
+        Dim ia As Integer
+        Dim dtTime As DateTime
+
+10:     sbLogText.Append("DLLGXFileAccessFkt.GXGetEventInfoEx").AppendLine()
+20:     sbLogText.Append(sFileName).AppendLine()
+30:     Try
+40:         intern_Handle = lhandle
+50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
+60:         DLLGXFileAccess.DllGXFAGetMessageNum(intern_Handle, messageNum)
+70:         For ia = 0 To messageNum - 1
+80:             aActualEvent = New cls_ListEvents
+90:             DLLGXFileAccess.DllGXFAGetMessageInfo(intern_Handle, ia, msgNo, msgSerial, dataIndex, action, msgGroupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, messageUser, message)
+100:            aActualEvent.EventNo = ia
+110:            aActualEvent.lEventScanNo = dataIndex
+120:            aActualEvent.lActDataSerial = msgSerial
+130:            aActualEvent.lEventMessageNo = msgNo + 1
+140:            aActualEvent.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(message, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+150:            aActualEvent.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+160:            aActualEvent.lEventUserInfo = action
+170:            aActualEvent.sEventActDataType = fkt_getsActionType(action)
+180:            ConvertRecorderTimeInSecToDateTime(dataTimeSec.low, dataTimeMsec, dtTime, aActualEvent.sEventDate, aActualEvent.sEventTime, aActualEvent.sEventTimeWithMsec)
+190:            aActualEvent.lTimeInSec = dataTimeSec.low
+200:            aActualEvent.lTimeInMSec = dataTimeMsec
+210:            ConvertRecorderTimeInSecToDateTime(actTimeSec.low, actTimeMsec, dtTime, aActualEvent.sEventActDate, "", aActualEvent.sEventActTime)
+220:            aActualEvent.lEventGroupID = 0
+230:            aActualEvent.sEventGroupName = "ALL"
+240:            retList.Add(aActualEvent)
+            Next
+250:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
+260:
+        Catch ex As Exception
+270:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
+280:        sbLogText.Append(ex.ToString).AppendLine()
+290:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+300:    Return retList
+    End Function
+
 End Module

@@ -11,9 +11,136 @@ Partial Module DLLGXFileAccessFkt
     Private gl_lDayLightSettingFlag As Integer
 
 
+    ''' <summary>
+    ''' Start actions as GX .2 and GXGetInfo decode them; the numbering is the DXADV one (USER 0 to
+    ''' SYSTEM 5), not that of the DLLGXFA_ACTION_* constants.
+    ''' </summary>
+    Friend Enum DxSTARTACTION
+        DXSTARTACTION_USER = 0
+        DXSTARTACTION_KEY = 1
+        DXSTARTACTION_REMOTE = 2
+        DXSTARTACTION_COMMUNICATION = 3
+        DXSTARTACTION_EVENT = 4
+        DXSTARTACTION_SYSTEM = 5
+    End Enum
+
+    ''' <summary>
+    ''' Stop actions: as the start actions, but code 0 is AUTO.
+    ''' </summary>
+    Friend Enum DxSTOPACTION
+        DXSTOPACTION_AUTO = 0
+        DXSTOPACTION_KEY = 1
+        DXSTOPACTION_REMOTE = 2
+        DXSTOPACTION_COMMUNICATION = 3
+        DXSTOPACTION_EVENT = 4
+        DXSTOPACTION_SYSTEM = 5
+    End Enum
+
+    ''' <summary>
+    ''' Resets the numeric module fields of DLLGXFileAccess that the native info calls fill, so a
+    ''' value the next read does not set cannot carry over from the previous file. Text fields and
+    ''' the GUID buffers are not reset.
+    ''' </summary>
     Friend Sub sub_GXClearValues()
-
-
+        DLLGXFileAccess.handle_Renamed = 0
+        DLLGXFileAccess.crcStatus = 0
+        DLLGXFileAccess.gxTimeZone = 0
+        DLLGXFileAccess.scanInterval = 0
+        DLLGXFileAccess.dataNum = 0
+        DLLGXFileAccess.dstFlag = 0
+        DLLGXFileAccess.logDigit = 0
+        DLLGXFileAccess.trigIdx = 0
+        DLLGXFileAccess.trigTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.trigTimeMsec = 0
+        DLLGXFileAccess.fileSerial = 0
+        DLLGXFileAccess.fileType = 0
+        DLLGXFileAccess.timeChangeFlag = 0
+        DLLGXFileAccess.startSerial = New DLLGXFileAccess.GXFAInt64
+        DLLGXFileAccess.startTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.startTimeMsec = 0
+        DLLGXFileAccess.startFactor = 0
+        DLLGXFileAccess.endSerial = New DLLGXFileAccess.GXFAInt64
+        DLLGXFileAccess.endTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.endTimeMsec = 0
+        DLLGXFileAccess.endFactor = 0
+        DLLGXFileAccess.mathNum = 0
+        DLLGXFileAccess.measNum = 0
+        DLLGXFileAccess.commNum = 0
+        DLLGXFileAccess.startAction = 0
+        DLLGXFileAccess.stopAction = 0
+        DLLGXFileAccess.lotNo = 0
+        DLLGXFileAccess.batchUsedFlag = 0
+        DLLGXFileAccess.lotNoDigit = 0
+        DLLGXFileAccess.batchCommentNum = 0
+        DLLGXFileAccess.batchTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.batchTimeMsec = 0
+        DLLGXFileAccess.batchTextNum = 0
+        DLLGXFileAccess.dataIndex = 0
+        DLLGXFileAccess.msgNo = 0
+        DLLGXFileAccess.messageNum = 0
+        DLLGXFileAccess.msgSerial = 0
+        DLLGXFileAccess.action = 0
+        DLLGXFileAccess.sizeH = 0
+        DLLGXFileAccess.format_Renamed = 0
+        DLLGXFileAccess.height_Renamed = 0
+        DLLGXFileAccess.sizeW = 0
+        DLLGXFileAccess.dispRate = 0
+        DLLGXFileAccess.leftDataIdx = New DLLGXFileAccess.GXFAInt64
+        DLLGXFileAccess.rightDataIdx = New DLLGXFileAccess.GXFAInt64
+        DLLGXFileAccess.msgGroupID = New DLLGXFileAccess.GXFAInt64
+        DLLGXFileAccess.actTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.dataTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.actTimeMsec = 0
+        DLLGXFileAccess.dataTimeMsec = 0
+        DLLGXFileAccess.grpNo = 0
+        DLLGXFileAccess.groupNum = 0
+        DLLGXFileAccess.grpValidFlag = 0
+        DLLGXFileAccess.chNumInGrp = 0
+        DLLGXFileAccess.zoneMin = 0
+        DLLGXFileAccess.chIdxInFile = 0
+        DLLGXFileAccess.chShow = 0
+        DLLGXFileAccess.zoneMax = 0
+        DLLGXFileAccess.chMin = 0.0
+        DLLGXFileAccess.chMax = 0.0
+        DLLGXFileAccess.tripShow02 = 0
+        DLLGXFileAccess.tripShow01 = 0
+        DLLGXFileAccess.tripColor01 = 0
+        DLLGXFileAccess.tripColor02 = 0
+        DLLGXFileAccess.tripValue01 = 0.0
+        DLLGXFileAccess.tripValue02 = 0.0
+        DLLGXFileAccess.tripShow04 = 0
+        DLLGXFileAccess.tripShow03 = 0
+        DLLGXFileAccess.tripColor03 = 0
+        DLLGXFileAccess.tripColor04 = 0
+        DLLGXFileAccess.tripValue03 = 0.0
+        DLLGXFileAccess.tripValue04 = 0.0
+        DLLGXFileAccess.yAxisShow = 0
+        DLLGXFileAccess.chColor = 0
+        DLLGXFileAccess.yAxisType = 0
+        DLLGXFileAccess.deciPos = 0
+        DLLGXFileAccess.chType = 0
+        DLLGXFileAccess.dataType = 0
+        DLLGXFileAccess.scaleFmt = 0
+        DLLGXFileAccess.linearMin = 0.0
+        DLLGXFileAccess.linearMax = 0.0
+        DLLGXFileAccess.logMin = 0
+        DLLGXFileAccess.logMax = 0
+        DLLGXFileAccess.num = 0
+        DLLGXFileAccess.realNum = 0
+        DLLGXFileAccess.alarmNum = 0
+        DLLGXFileAccess.imageNum = 0
+        DLLGXFileAccess.level = 0
+        DLLGXFileAccess.alarmChIdx = 0
+        DLLGXFileAccess.alarmSerial = 0
+        DLLGXFileAccess.alarmStatus = 0
+        DLLGXFileAccess.alarmType = 0
+        DLLGXFileAccess.alarmTimeSec = New DLLGXFileAccess.GXFATime64
+        DLLGXFileAccess.alarmTimeMsec = 0
+        DLLGXFileAccess.signSize = 0
+        DLLGXFileAccess.size_Renamed = 0
+        DLLGXFileAccess.Handle = 0
+        DLLGXFileAccess.gxcolor = 0
+        DLLGXFileAccess.name = 0
     End Sub
 
     ''' <summary>
@@ -205,4 +332,476 @@ Partial Module DLLGXFileAccessFkt
         End Try
         Return oReturn
     End Function
+
+    ''' <summary>
+    ''' Fills the file summary of a GX recording, as DXADVGetInfo does for DXADV. With lhandle = 0
+    ''' the file is opened and closed here; any other handle is used and left open. Errors are
+    ''' logged and not rethrown, so outputs set before the failure keep their values.
+    ''' lUserInfo, lChInGrpNum, lBlockNum, lAlarmON and lAlarmLevels have no GX source and are left
+    ''' as passed.
+    ''' </summary>
+    Friend Sub GXGetInfo(ByVal lhandle As Long, _
+                         ByVal sFileName As String, _
+                         ByRef lCRCStatus As Integer, _
+                         ByRef sFileType As String, _
+                         ByRef sDeviceType As String, _
+                         ByRef sSerialNo As String, _
+                         ByRef sFileMessage As String, _
+                         ByRef lMeasChannelCount As Integer, _
+                         ByRef lMathChannelCount As Integer, _
+                         ByRef lExtChannelCount As Integer, _
+                         ByRef lValidDataCount As Integer, _
+                         ByRef sStartTime As String, _
+                         ByRef sEndTime As String, _
+                         ByRef sSampleRate As String, _
+                         ByRef sTimeCorrect As String, _
+                         ByRef sTriggerDateTime As String, _
+                         ByRef sTriggerDate As String, _
+                         ByRef sTriggerTime As String, _
+                         ByRef lTriggerNo As Integer, _
+                         ByRef lUserInfo As Integer, _
+                         ByRef sStartUser As String, _
+                         ByRef sStopUser As String, _
+                         ByRef sStartedBy As String, _
+                         ByRef sStoppedBy As String, _
+                         ByRef sStartingCond As String, _
+                         ByRef sDividingCond As String, _
+                         ByRef lGroupNum As Integer, _
+                         ByRef lChInGrpNum As Integer, _
+                         ByRef sGroupName As String, _
+                         ByRef lAlarmNum As Integer, _
+                         ByRef lEventNum As Integer, _
+                         ByRef lBlockNum As Integer, _
+                         ByRef lAlarmON As Integer, _
+                         ByRef lAlarmLevels As Integer, _
+                         ByRef sStartDate As String, _
+                         ByRef sStartTimeMsec As String, _
+                         Optional ByRef sStartTimeEasy As String = "", _
+                         Optional ByRef sEndTimeEasy As String = "", _
+                         Optional ByRef sEndDate As String = "", _
+                         Optional ByRef sEndTimeMsec As String = "", _
+                         Optional ByRef lStartSerial As Integer = 0, _
+                         Optional ByRef lEndSerial As Integer = 0, _
+                         Optional ByRef lTimeZone As Integer = 0, _
+                         Optional ByRef lLogDigit As Integer = 0, _
+                         Optional ByRef lImageNum As Integer = 0, _
+                         Optional ByRef lDayLightSettingFlag As Integer = 0, _
+                         Optional ByRef lLogNum As Integer = 0, _
+                         Optional ByRef lSignatureNum As Integer = 0, _
+                         Optional ByRef sProcessType As String = "", _
+                         Optional ByRef sCalibrationMode As String = "OFF")
+
+        Dim Helptext As StringBuilder
+        ' Caller's handle, or the handle opened here when lhandle is 0.
+        Dim lHandleLcal As Integer
+        ' One Date serves the start, end and trigger conversions in turn.
+        Dim dtTime As DateTime
+        Dim iGroupIndex As Integer
+        Dim iChanIdx As Integer
+        Dim iProcType As Integer
+        Dim iCalibMode As Integer
+        Dim iCalibPointNum As Integer
+
+10:     Helptext = New StringBuilder
+20:     Helptext.Append("DLLGXFileAccessFkt.GXGetInfo").AppendLine()
+30:     Helptext.Append(sFileName).AppendLine()
+
+40:     Try
+50:         lHandleLcal = lhandle
+60:         If lhandle = 0 Then
+                dy_iErrStatus = DllGXFAOpenFile(sFileName, lHandleLcal)
+            End If
+
+70:         dy_iErrStatus = DllGXFAGetConnectInfo(lHandleLcal, fileSerial, fileType, guid(0), fileguid(0), hardwareID, timeChangeFlag, _
+                                                  startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
+80:         Select Case fileType
+                Case DLLGXFA_FTYPE_Display
+                    sFileType = "Display File"
+90:
+                Case DLLGXFA_FTYPE_Event
+                    sFileType = "Event File"
+100:
+                Case Else
+                    ' An unknown type keeps its code in the text, e.g. "?:7".
+                    sFileType = "?:" & fileType
+110:
+            End Select
+120:        sSerialNo = DllDXFileAccess.fkt_StrFilter(hardwareID, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+130:        sTimeCorrect = CStr(timeChangeFlag)
+140:        lStartSerial = startSerial.low
+150:        lEndSerial = endSerial.low
+
+160:        ConvertRecorderTimeInSecToDateTime(startTimeSec.low, startTimeMsec, dtTime, sStartDate, sStartTimeEasy, "")
+170:        sStartTime = sStartDate & " " & sStartTimeEasy
+180:        sStartTimeMsec = sStartTimeEasy & "." & startTimeMsec.ToString("000")
+190:        ConvertRecorderTimeInSecToDateTime(endTimeSec.low, endTimeMsec, dtTime, sEndDate, sEndTimeEasy, "")
+200:        sEndTime = sEndDate & " " & sEndTimeEasy
+210:        sEndTimeMsec = sEndTimeEasy & "." & endTimeMsec.ToString("000")
+
+220:        Select Case startFactor
+                ' GX start factors with the DXADV wording; any other code reads "UNKNOWN".
+                Case DLLGXFA_SFACTOR_User
+                    sStartingCond = "Manual"
+230:
+                Case DLLGXFA_SFACTOR_Auto
+                    sStartingCond = "Auto"
+240:
+                Case DLLGXFA_SFACTOR_Power
+                    sStartingCond = "Restart after Black Out"
+250:
+                Case DLLGXFA_SFACTOR_Trigger
+                    sStartingCond = "TRIGGER"
+260:
+                Case DLLGXFA_SFACTOR_Running
+                    sStartingCond = "Running"
+270:
+                Case Else
+                    sStartingCond = "UNKNOWN"
+280:
+            End Select
+290:        Select Case endFactor
+                Case DLLGXFA_EFACTOR_User
+                    sDividingCond = "Manual"
+300:
+                Case DLLGXFA_EFACTOR_Auto
+                    sDividingCond = "Auto"
+310:
+                Case DLLGXFA_EFACTOR_Power
+                    sDividingCond = "Black Out"
+320:
+                Case DLLGXFA_EFACTOR_Trigger
+                    sDividingCond = "TRIGGER"
+330:
+                Case DLLGXFA_EFACTOR_Running
+                    sDividingCond = "Running"
+340:
+                Case Else
+                    sDividingCond = "UNKNOWN"
+350:
+            End Select
+
+360:        dy_iErrStatus = DllGXFAGetCommonInfo(lHandleLcal, modeCode, fileHeader, dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, _
+                                                 crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
+370:        sDeviceType = DllDXFileAccess.fkt_StrFilter(modeCode, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+380:        sFileMessage = DllDXFileAccess.fkt_StrFilter(fileHeader, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+390:        lValidDataCount = dataNum
+400:        lCRCStatus = crcStatus
+410:        lTimeZone = gxTimeZone
+420:        lDayLightSettingFlag = dstFlag
+430:        lLogDigit = logDigit
+440:        lTriggerNo = trigIdx
+450:        ConvertRecorderTimeInSecToDateTime(trigTimeSec.low, trigTimeMsec, dtTime, sTriggerDate, sTriggerTime, "")
+460:        sTriggerDateTime = sTriggerDate & " " & sTriggerTime
+            ' The scan interval is in milliseconds and is shown in seconds with three decimals, so
+            ' 500 gives "0.500" (with the culture's decimal separator).
+470:        sSampleRate = (scanInterval / 1000).ToString("0.000")
+
+480:        dy_iErrStatus = DllGXFAGetUserActionInfo(lHandleLcal, startAction, stopAction, startUser, stopUser)
+490:        sStartUser = DllDXFileAccess.fkt_StrFilter(startUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+500:        sStopUser = DllDXFileAccess.fkt_StrFilter(stopUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+510:        Select Case startAction
+                ' The same labels as GXGetBatchInfo; an unlisted code keeps its number.
+                Case DxSTARTACTION.DXSTARTACTION_USER
+                    sStartedBy = "[USER]"
+                Case DxSTARTACTION.DXSTARTACTION_KEY
+                    sStartedBy = "[KEY IN]"
+                Case DxSTARTACTION.DXSTARTACTION_REMOTE
+                    sStartedBy = "[REMOTE]"
+                Case DxSTARTACTION.DXSTARTACTION_COMMUNICATION
+                    sStartedBy = "[COMMUNICATION]"
+                Case DxSTARTACTION.DXSTARTACTION_EVENT
+                    sStartedBy = "[EVENT]"
+                Case DxSTARTACTION.DXSTARTACTION_SYSTEM
+                    sStartedBy = "[SYSTEM IN]"
+                Case Else
+                    sStartedBy = "[UNKNOWN-" & startAction & "]"
+            End Select
+520:        Select Case stopAction
+                Case DxSTOPACTION.DXSTOPACTION_AUTO
+                    sStoppedBy = "[AUTO]"
+                Case DxSTOPACTION.DXSTOPACTION_KEY
+                    sStoppedBy = "[KEY IN]"
+                Case DxSTOPACTION.DXSTOPACTION_REMOTE
+                    sStoppedBy = "[REMOTE]"
+                Case DxSTOPACTION.DXSTOPACTION_COMMUNICATION
+                    sStoppedBy = "[COMMUNICATION]"
+                Case DxSTOPACTION.DXSTOPACTION_EVENT
+                    sStoppedBy = "[EVENT]"
+                Case DxSTOPACTION.DXSTOPACTION_SYSTEM
+                    sStoppedBy = "[SYSTEM IN]"
+                Case Else
+                    sStoppedBy = "[UNKNOWN-" & stopAction & "]"
+            End Select
+
+530:        sGroupName = ""
+540:        dy_iErrStatus = DllGXFAGetGroupNum(lHandleLcal, groupNum)
+550:        lGroupNum = groupNum
+560:        For iGroupIndex = 0 To groupNum - 1
+570:            dy_iErrStatus = DllGXFAGetGroupInfo(lHandleLcal, iGroupIndex, grpValidFlag, grpNo, chNumInGrp, groupName)
+580:            If grpValidFlag <> 0 Then
+                    ' Each valid group adds "name [channel count]" and two spaces.
+590:                sGroupName = sGroupName & DllDXFileAccess.fkt_StrFilter(groupName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True) & " [" & chNumInGrp & "]  "
+                End If
+            Next
+
+600:        dy_iErrStatus = DllGXFAGetChannelNumInfo(lHandleLcal, measNum, mathNum, commNum)
+610:        lMeasChannelCount = measNum
+620:        lMathChannelCount = mathNum
+630:        lExtChannelCount = IIf(commNum >= 0, commNum, 0)
+
+640:        dy_iErrStatus = DllGXFAGetAlarmNum(lHandleLcal, lAlarmNum)
+650:        dy_iErrStatus = DllGXFAGetMessageNum(lHandleLcal, lEventNum)
+660:        dy_iErrStatus = DllGXFAGetImageNum(lHandleLcal, lImageNum)
+670:        dy_iErrStatus = DllGXFAGetLogNum(lHandleLcal, lLogNum)
+680:        dy_iErrStatus = DllGXFAGetSignatureNum(lHandleLcal, lSignatureNum)
+
+690:        dy_iErrStatus = DllGXFAGetProcessType(lHandleLcal, iProcType)
+700:        Select Case iProcType
+                Case DLLGXFA_PROCTYPE_None
+                    sProcessType = "None"
+                Case DLLGXFA_PROCTYPE_Batch
+                    sProcessType = "Batch"
+                Case DLLGXFA_PROCTYPE_Continuous
+                    sProcessType = "Continuous"
+                Case Else
+                    sProcessType = "UNKNOWN"
+            End Select
+
+            ' "ON" as soon as one channel has a calibration mode other than Off.
+710:        sCalibrationMode = "OFF"
+720:        For iChanIdx = 0 To lMeasChannelCount + lMathChannelCount + lExtChannelCount - 1
+730:            dy_iErrStatus = DllGXFAGetChannelCalibInfo(lHandleLcal, iChanIdx, iCalibMode, iCalibPointNum)
+740:            If iCalibMode <> DLLGXFA_CALIBMODE_Off Then
+750:                sCalibrationMode = "ON"
+                End If
+            Next
+
+760:        If lhandle = 0 Then
+                ' Closes only the handle opened above, never one supplied by the caller.
+                DllGXFACloseFile(lHandleLcal)
+            End If
+770:
+        Catch ex As Exception
+780:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
+790:        Helptext.Append(ex.ToString).AppendLine()
+800:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' Reads GXGetInfo with handle 0 and returns a String(n, 1) of label/value rows; the label is
+    ''' the output's name without its type prefix. When a ListBox is given, a "label: value" line
+    ''' is added to it for each row.
+    ''' </summary>
+    Friend Function fkt_ReadGXFileInfo(ByRef sFileName As String, ByRef obj_lstview As ListBox) As Array
+        Dim Helptext As StringBuilder
+        Dim sInfo(,) As String
+        Dim sLabels() As String
+        Dim sValues() As String
+        Dim iRow As Integer
+        Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo As Integer
+        Dim lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels As Integer
+        Dim lStartSerial, lEndSerial, lTimeZone, lLogDigit, lImageNum, lDayLightSettingFlag, lLogNum, lSignatureNum As Integer
+        Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect As String
+        Dim sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy As String
+        Dim sStartingCond, sDividingCond, sGroupName, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy As String
+        Dim sEndDate, sEndTimeMsec, sProcessType, sCalibrationMode As String
+
+10:     Helptext = New StringBuilder
+20:     Helptext.Append("DLLGXFileAccessFkt.fkt_ReadGXFileInfo").AppendLine()
+30:     Helptext.Append(sFileName).AppendLine()
+        ' Created before the Try, so an error still returns an array.
+40:     sInfo = New String(-1, 1) {}
+50:     Try
+60:         sCalibrationMode = "OFF"
+70:         GXGetInfo(0, sFileName, lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, _
+                      lExtChannelCount, lValidDataCount, sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, _
+                      sTriggerTime, lTriggerNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, _
+                      lGroupNum, lChInGrpNum, sGroupName, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels, sStartDate, _
+                      sStartTimeMsec, sStartTimeEasy, sEndTimeEasy, sEndDate, sEndTimeMsec, lStartSerial, lEndSerial, lTimeZone, _
+                      lLogDigit, lImageNum, lDayLightSettingFlag, lLogNum, lSignatureNum, sProcessType, sCalibrationMode)
+80:         sLabels = New String() {"FileType", "DeviceType", "SerialNo", "FileMessage", "CRCStatus", "MeasChannelCount", _
+                                    "MathChannelCount", "ExtChannelCount", "ValidDataCount", "StartTime", "StartTimeMsec", "EndTime", _
+                                    "EndTimeMsec", "SampleRate", "TimeCorrect", "TriggerDateTime", "TriggerNo", "StartUser", "StopUser", _
+                                    "StartedBy", "StoppedBy", "StartingCond", "DividingCond", "GroupNum", "GroupName", "AlarmNum", _
+                                    "EventNum", "StartSerial", "EndSerial", "TimeZone", "LogDigit", "ImageNum", "DayLightSettingFlag", _
+                                    "LogNum", "SignatureNum", "ProcessType", "CalibrationMode"}
+90:         sValues = New String() {sFileType, sDeviceType, sSerialNo, sFileMessage, CStr(lCRCStatus), CStr(lMeasChannelCount), _
+                                    CStr(lMathChannelCount), CStr(lExtChannelCount), CStr(lValidDataCount), sStartTime, sStartTimeMsec, sEndTime, _
+                                    sEndTimeMsec, sSampleRate, sTimeCorrect, sTriggerDateTime, CStr(lTriggerNo), sStartUser, sStopUser, _
+                                    sStartedBy, sStoppedBy, sStartingCond, sDividingCond, CStr(lGroupNum), sGroupName, CStr(lAlarmNum), _
+                                    CStr(lEventNum), CStr(lStartSerial), CStr(lEndSerial), CStr(lTimeZone), CStr(lLogDigit), CStr(lImageNum), _
+                                    CStr(lDayLightSettingFlag), CStr(lLogNum), CStr(lSignatureNum), sProcessType, sCalibrationMode}
+100:        sInfo = New String(sLabels.Length - 1, 1) {}
+110:        For iRow = 0 To sLabels.Length - 1
+120:            sInfo(iRow, 0) = sLabels(iRow)
+130:            sInfo(iRow, 1) = sValues(iRow)
+140:            If Not obj_lstview Is Nothing Then
+150:                obj_lstview.Items.Add(sLabels(iRow) & ": " & sValues(iRow))
+                End If
+            Next
+160:
+        Catch ex As Exception
+170:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
+180:        Helptext.Append(ex.ToString).AppendLine()
+190:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+200:    Return sInfo
+    End Function
+
+    ''' <summary>
+    ''' One row per channel of the file with what GXGetMeasData needs: column 0 the channel index
+    ''' in the file (as in sChIndex), 1 the name, 2 the unit, 3 the decimal places, 4 the data type
+    ''' (1 Bool, 2 Short, 3 Long) and 5 the scale format (0 linear). With lhandle = 0 the file is
+    ''' opened and closed here. After a logged error the rows read so far are returned.
+    ''' </summary>
+    Friend Function GXGetFileElements(ByVal lhandle As Long, ByVal sFileName As String) As Array
+        Dim Helptext As StringBuilder
+        Dim lHandleLcal As Integer
+        Dim sElements(,) As String
+        Dim iChanIdx As Integer
+        Dim iChanCount As Integer
+
+10:     Helptext = New StringBuilder
+20:     Helptext.Append("DLLGXFileAccessFkt.GXGetFileElements").AppendLine()
+30:     Helptext.Append(sFileName).AppendLine()
+40:     sElements = New String(-1, 5) {}
+50:     Try
+60:         lHandleLcal = lhandle
+70:         If lhandle = 0 Then
+                dy_iErrStatus = DllGXFAOpenFile(sFileName, lHandleLcal)
+            End If
+80:         dy_iErrStatus = DllGXFAGetChannelNumInfo(lHandleLcal, measNum, mathNum, commNum)
+90:         iChanCount = measNum + mathNum + IIf(commNum >= 0, commNum, 0)
+100:        sElements = New String(iChanCount - 1, 5) {}
+110:        For iChanIdx = 0 To iChanCount - 1
+120:            dy_iErrStatus = DllGXFAGetChannelInfo(lHandleLcal, iChanIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, _
+                                                      logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
+130:            sElements(iChanIdx, 0) = CStr(iChanIdx)
+140:            sElements(iChanIdx, 1) = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+150:            sElements(iChanIdx, 2) = DllDXFileAccess.fkt_StrFilter(unit, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+160:            sElements(iChanIdx, 3) = CStr(deciPos)
+170:            sElements(iChanIdx, 4) = CStr(dataType)
+180:            sElements(iChanIdx, 5) = CStr(scaleFmt)
+            Next
+190:        If lhandle = 0 Then
+                DllGXFACloseFile(lHandleLcal)
+            End If
+200:
+        Catch ex As Exception
+210:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
+220:        Helptext.Append(ex.ToString).AppendLine()
+230:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+240:    Return sElements
+    End Function
+
+    ''' <summary>
+    ''' Reads the login users of a file into the three arrays, one element per user. The file is
+    ''' opened and closed here. Returns True when every call succeeded; a file that cannot be
+    ''' opened returns False and leaves the arrays as passed.
+    ''' </summary>
+    Friend Function GXGetUserInfo(ByRef sFileName As String, ByRef sUserName() As String, ByRef sUserID() As String, ByRef sUserPW() As String) As Boolean
+        Dim Helptext As StringBuilder
+        Dim lHandleLcal As Integer
+        Dim bReturn As Boolean
+        Dim iUserNum As Integer
+        Dim iUserIdx As Integer
+        Dim iLoginMode, iSigninAuth, iPwdStatus, iAccountSts, iAccountLevel As Integer
+        Dim sName As String = ""
+        Dim sID As String = ""
+        Dim sPW As String = ""
+
+10:     Helptext = New StringBuilder
+20:     Helptext.Append("DLLGXFileAccessFkt.GXGetUserInfo").AppendLine()
+30:     Helptext.Append(sFileName).AppendLine()
+40:     bReturn = False
+50:     Try
+60:         dy_iErrStatus = DllGXFAOpenFile(sFileName, lHandleLcal)
+70:         If dy_iErrStatus = DLLGXFA_ERR_Success Then
+80:             dy_iErrStatus = DllGXFAGetLoginUserNum(lHandleLcal, iUserNum)
+90:             bReturn = (dy_iErrStatus = DLLGXFA_ERR_Success)
+100:            ReDim sUserName(iUserNum - 1)
+110:            ReDim sUserID(iUserNum - 1)
+120:            ReDim sUserPW(iUserNum - 1)
+130:            For iUserIdx = 0 To iUserNum - 1
+                    ' Only the Ex form of the call fits the native entry point; see DllGXFileAccess.
+140:                dy_iErrStatus = DllGXFAGetLoginUserInfoEx(lHandleLcal, iUserIdx, iLoginMode, iSigninAuth, sName, sID, sPW, iPwdStatus, iAccountSts, iAccountLevel)
+150:                bReturn = bReturn And (dy_iErrStatus = DLLGXFA_ERR_Success)
+160:                sUserName(iUserIdx) = DllDXFileAccess.fkt_StrFilter(sName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    ' ID and password are taken as written; the name filter would change them.
+170:                sUserID(iUserIdx) = sID
+180:                sUserPW(iUserIdx) = sPW
+                Next
+190:            DllGXFACloseFile(lHandleLcal)
+            End If
+200:
+        Catch ex As Exception
+210:        bReturn = False
+220:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
+230:        Helptext.Append(ex.ToString).AppendLine()
+240:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        End Try
+250:    Return bReturn
+    End Function
+
+    ''' <summary>
+    ''' The label of a DLLGXFA_CHTYPE_* channel type.
+    ''' </summary>
+    Friend Function fkt_getsChannelType(ByVal iChType As Integer) As String
+        Select Case iChType
+            Case DLLGXFA_CHTYPE_Meas
+                Return "Measurement"
+            Case DLLGXFA_CHTYPE_Math
+                Return "Math"
+            Case DLLGXFA_CHTYPE_Comm
+                Return "Communication"
+            Case Else
+                Return "Unknown"
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The channel number of a filtered channel name, by the rule the GX readers use: "CHA"
+    ''' gives 1000 plus its digits, "CHC" 2000 plus its digits, any other name its digits alone.
+    ''' </summary>
+    Private Function fkt_getlChannelNo(ByVal sChannelName As String) As Integer
+        If sChannelName.StartsWith("CHA") Then
+            Return CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
+        ElseIf sChannelName.StartsWith("CHC") Then
+            Return CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
+        Else
+            Return CInt(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
+        End If
+    End Function
+
+    ''' <summary>
+    ''' The label of a DLLGXFA_ACTION_* user action of a message.
+    ''' </summary>
+    Private Function fkt_getsActionType(ByVal iAction As Integer) As String
+        Select Case iAction
+            Case DLLGXFA_ACTION_Key
+                Return "Key entry"
+            Case DLLGXFA_ACTION_Remote
+                Return "Remote entry"
+            Case DLLGXFA_ACTION_Comm
+                Return "Communication entry"
+            Case DLLGXFA_ACTION_Event
+                Return "Event entry"
+            Case DLLGXFA_ACTION_System
+                Return "System entry"
+            Case DLLGXFA_ACTION_Serial
+                Return "Serial entry"
+            Case DLLGXFA_ACTION_User
+                Return "User entry"
+            Case DLLGXFA_ACTION_External
+                Return "External entry"
+            Case DLLGXFA_ACTION_Web
+                Return "Web entry"
+            Case Else
+                Return "unknown"
+        End Select
+    End Function
+
 End Module

@@ -448,41 +448,41 @@ Module DLLGXFileAccess
 	End Structure
 
 	'ファイルオープン
-	Private Declare Function OpenFile Lib "DllGXFileAccess" Alias "DllGXFAOpenFile" (ByVal path As Integer, ByRef handle As Integer) As Integer
+	Private Declare Function OpenFile Lib "DllGXFileAccess" Alias "DllGXFAOpenFile" (ByVal path As IntPtr, ByRef handle As Integer) As Integer
 
-	Private Declare Function GetCommonInfo Lib "DllGXFileAccess" Alias "DllGXFAGetCommonInfo" (ByVal handle As Integer, ByVal modeCode As Integer, ByVal fileHeader As Integer, ByRef dataNum As Integer, ByRef scanInterval As Integer, ByRef dstFlag As Integer, ByRef gxTimeZone As Integer, ByRef logDigit As Integer, ByRef crcStatus As Integer, ByRef trigIdx As Integer, ByRef trigTimeSec As GXFATime64, ByRef trigTimeMsec As Integer) As Integer
+	Private Declare Function GetCommonInfo Lib "DllGXFileAccess" Alias "DllGXFAGetCommonInfo" (ByVal handle As Integer, ByVal modeCode As IntPtr, ByVal fileHeader As IntPtr, ByRef dataNum As Integer, ByRef scanInterval As Integer, ByRef dstFlag As Integer, ByRef gxTimeZone As Integer, ByRef logDigit As Integer, ByRef crcStatus As Integer, ByRef trigIdx As Integer, ByRef trigTimeSec As GXFATime64, ByRef trigTimeMsec As Integer) As Integer
 
-	Friend Declare Function GetConnectInfo Lib "DllGXFileAccess" Alias "DllGXFAGetConnectInfo" (ByVal handle As Integer, ByRef fileSerial As Integer, ByRef fileType As Integer, ByRef recordGuid As Byte, ByRef fileGuid As Byte, ByVal hardwareID As Integer, ByRef timeChangeFlag As Integer, ByRef startSerial As GXFAInt64, ByRef endSerial As GXFAInt64, ByRef startTimeSec As GXFATime64, ByRef startTimeMsec As Integer, ByRef endTimeSec As GXFATime64, ByRef endTimeMsec As Integer, ByRef startFactor As Integer, ByRef endFactor As Integer) As Integer
+	Friend Declare Function GetConnectInfo Lib "DllGXFileAccess" Alias "DllGXFAGetConnectInfo" (ByVal handle As Integer, ByRef fileSerial As Integer, ByRef fileType As Integer, ByRef recordGuid As Byte, ByRef fileGuid As Byte, ByVal hardwareID As IntPtr, ByRef timeChangeFlag As Integer, ByRef startSerial As GXFAInt64, ByRef endSerial As GXFAInt64, ByRef startTimeSec As GXFATime64, ByRef startTimeMsec As Integer, ByRef endTimeSec As GXFATime64, ByRef endTimeMsec As Integer, ByRef startFactor As Integer, ByRef endFactor As Integer) As Integer
 
-	Private Declare Function GetUserActionInfo Lib "DllGXFileAccess" Alias "DllGXFAGetUserActionInfo" (ByVal handle As Integer, ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As Integer, ByVal stopUser As Integer) As Integer
+	Private Declare Function GetUserActionInfo Lib "DllGXFileAccess" Alias "DllGXFAGetUserActionInfo" (ByVal handle As Integer, ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As IntPtr, ByVal stopUser As IntPtr) As Integer
 
-	Private Declare Function GetBatchInfo Lib "DllGXFileAccess" Alias "DllGXFAGetBatchInfo" (ByVal handle As Integer, ByRef usedFlag As Integer, ByVal batchName As Integer, ByRef lotNo As Integer, ByRef lotNoDigit As Integer) As Integer
+	Private Declare Function GetBatchInfo Lib "DllGXFileAccess" Alias "DllGXFAGetBatchInfo" (ByVal handle As Integer, ByRef usedFlag As Integer, ByVal batchName As IntPtr, ByRef lotNo As Integer, ByRef lotNoDigit As Integer) As Integer
 
-	Private Declare Function GetBatchComment Lib "DllGXFileAccess" Alias "DllGXFAGetBatchComment" (ByVal handle As Integer, ByVal index As Integer, ByRef batchTimeSec As GXFATime64, ByRef batchTimeMsec As Integer, ByVal user As Integer, ByVal comment As Integer) As Integer
+	Private Declare Function GetBatchComment Lib "DllGXFileAccess" Alias "DllGXFAGetBatchComment" (ByVal handle As Integer, ByVal index As Integer, ByRef batchTimeSec As GXFATime64, ByRef batchTimeMsec As Integer, ByVal user As IntPtr, ByVal comment As IntPtr) As Integer
 
-	Private Declare Function GetBatchText Lib "DllGXFileAccess" Alias "DllGXFAGetBatchText" (ByVal handle As Integer, ByVal index As Integer, ByVal title As Integer, ByVal text As Integer) As Integer
+	Private Declare Function GetBatchText Lib "DllGXFileAccess" Alias "DllGXFAGetBatchText" (ByVal handle As Integer, ByVal index As Integer, ByVal title As IntPtr, ByVal text As IntPtr) As Integer
 
-	Private Declare Function GetMessageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetMessageInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As Integer, ByVal text As Integer) As Integer
+	Private Declare Function GetMessageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetMessageInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As IntPtr, ByVal text As IntPtr) As Integer
 
-	Private Declare Function GetGroupInfo Lib "DllGXFileAccess" Alias "DllGXFAGetGroupInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef validFlag As Integer, ByRef no As Integer, ByRef channelNum As Integer, ByVal name As Integer) As Integer
+	Private Declare Function GetGroupInfo Lib "DllGXFileAccess" Alias "DllGXFAGetGroupInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef validFlag As Integer, ByRef no As Integer, ByRef channelNum As Integer, ByVal name As IntPtr) As Integer
 
-	Private Declare Function GetChannelInfo Lib "DllGXFileAccess" Alias "DllGXFAGetChannelInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef chType As Integer, ByRef dataType As Integer, ByRef deciPos As Integer, ByRef scaleFmt As Integer, ByRef linearMin As Double, ByRef linearMax As Double, ByRef logMin As Integer, ByRef logMax As Integer, ByRef gxcolor As Integer, ByVal name As Integer, ByVal tagNo As Integer, ByVal tagComment As Integer, ByVal unit As Integer, ByVal low As Integer, ByVal high As Integer) As Integer
+	Private Declare Function GetChannelInfo Lib "DllGXFileAccess" Alias "DllGXFAGetChannelInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef chType As Integer, ByRef dataType As Integer, ByRef deciPos As Integer, ByRef scaleFmt As Integer, ByRef linearMin As Double, ByRef linearMax As Double, ByRef logMin As Integer, ByRef logMax As Integer, ByRef gxcolor As Integer, ByVal name As IntPtr, ByVal tagNo As IntPtr, ByVal tagComment As IntPtr, ByVal unit As IntPtr, ByVal low As IntPtr, ByVal high As IntPtr) As Integer
 
-	Private Declare Function GetImageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetImageInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef format As Integer, ByRef height As Integer, ByRef dispRate As Integer, ByRef sizeH As Integer, ByRef sizeW As Integer, ByRef leftDataIdx As GXFAInt64, ByRef rightDataIdx As GXFAInt64, ByRef signSize As Integer, ByRef size As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As Integer) As Integer
+	Private Declare Function GetImageInfo Lib "DllGXFileAccess" Alias "DllGXFAGetImageInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef no As Integer, ByRef serial As Integer, ByRef dataIndex As Integer, ByRef action As Integer, ByRef format As Integer, ByRef height As Integer, ByRef dispRate As Integer, ByRef sizeH As Integer, ByRef sizeW As Integer, ByRef leftDataIdx As GXFAInt64, ByRef rightDataIdx As GXFAInt64, ByRef signSize As Integer, ByRef size As Integer, ByRef groupID As GXFAInt64, ByRef actTimeSec As GXFATime64, ByRef actTimeMsec As Integer, ByRef dataTimeSec As GXFATime64, ByRef dataTimeMsec As Integer, ByVal userName As IntPtr) As Integer
 
-	Private Declare Function GetLoginUserInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As Integer, ByRef accountSts As Integer, ByRef accountLevel As Integer) As Integer
+	Private Declare Function GetLoginUserInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer) As Integer
 
 	''' <summary>
 	''' Binds to the same native entry point as GetLoginUserInfo and passes three more arguments
 	''' after accountLevel.
 	''' </summary>
-	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As Integer, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As Integer, ByVal userPW As Integer, ByRef pwdStatus As Integer) As Integer
+	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As IntPtr, ByVal userPW As IntPtr, ByRef pwdStatus As Integer) As Integer
 
-	Private Declare Function GetSignatureInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSignatureInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef signinSts As Integer, ByVal userName As Integer, ByVal comment As Integer, ByRef signinTimeSec As GXFATime64, ByRef signinTimeMsec As Integer) As Integer
+	Private Declare Function GetSignatureInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSignatureInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef signinSts As Integer, ByVal userName As IntPtr, ByVal comment As IntPtr, ByRef signinTimeSec As GXFATime64, ByRef signinTimeMsec As Integer) As Integer
 
-	Private Declare Function GetLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLogInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef logSerial As Integer, ByRef logTimeSec As GXFATime64, ByRef logTimeMsec As Integer, ByRef factor As Integer, ByRef action As Integer, ByVal userName As Integer, ByRef subLogNum As Integer) As Integer
+	Private Declare Function GetLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLogInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef logSerial As Integer, ByRef logTimeSec As GXFATime64, ByRef logTimeMsec As Integer, ByRef factor As Integer, ByRef action As Integer, ByVal userName As IntPtr, ByRef subLogNum As Integer) As Integer
 
-	Private Declare Function GetSubLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSubLogInfo" (ByVal handle As Integer, ByVal index As Integer, ByVal subIndex As Integer, ByVal subDetail As Integer) As Integer
+	Private Declare Function GetSubLogInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSubLogInfo" (ByVal handle As Integer, ByVal index As Integer, ByVal subIndex As Integer, ByVal subDetail As IntPtr) As Integer
 
 	''' <summary>
 	''' handle is passed ByRef, so the library receives the variable's address rather than its
@@ -581,10 +581,9 @@ Module DLLGXFileAccess
 		' path is also kept in dy_Filename, which holds only the path from the most recent open
 		' call.
 		tPath = System.Runtime.InteropServices.Marshal.StringToHGlobalAuto(dy_Filename)
-		' The native declarations take each text pointer as an Integer. CInt on an IntPtr raises
-		' OverflowException when the address does not fit in 32 bits, so these calls depend on a
-		' 32-bit process.
-		ret = OpenFile(CInt(tPath), handle)
+		' The native declarations take each text pointer as an IntPtr, so the whole address reaches
+		' the library in a 32-bit and in a 64-bit process.
+		ret = OpenFile(tPath, handle)
 		' The library's result is returned unchanged and should be compared with the DLLGXFA_ERR_*
 		' constants. The library writes the handle through the ByRef argument.
 		DllGXFAOpenFile = ret
@@ -604,7 +603,7 @@ Module DLLGXFileAccess
 		tFileHeader = AllocTextBuffer(DLLGXFA_CNUM_FileHeader)
 		' The text is read back only after the call, so the strings hold what the library wrote.
 		' They are assigned even when ret is not DLLGXFA_ERR_Success.
-		ret = GetCommonInfo(handle, CInt(tModeCode), CInt(tFileHeader), dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
+		ret = GetCommonInfo(handle, tModeCode, tFileHeader, dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
 		' PtrToStringUni stops at the first zero character, so unused buffer space never reaches
 		' the caller.
 		modeCode = System.Runtime.InteropServices.Marshal.PtrToStringUni(tModeCode)
@@ -626,7 +625,7 @@ Module DLLGXFileAccess
 		' recordGuid and datafileGuid are single Bytes passed ByRef, so the library receives the
 		' address of that one byte. Any GUID it writes lands in the bytes that follow, so the
 		' caller must pass the first element of an array with room for DLLGXFA_MSIZE_GUID bytes.
-		ret = GetConnectInfo(handle, fileSerial, fileType, recordGuid, datafileGuid, CInt(tHardwareID), timeChangeFlag, startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
+		ret = GetConnectInfo(handle, fileSerial, fileType, recordGuid, datafileGuid, tHardwareID, timeChangeFlag, startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
 		hardwareID = System.Runtime.InteropServices.Marshal.PtrToStringUni(tHardwareID)
 		DllGXFAGetConnectInfo = ret
 	End Function
@@ -641,7 +640,7 @@ Module DLLGXFileAccess
 		Dim tStopUser As IntPtr
 		tStartUser = AllocTextBuffer(DLLGXFA_CNUM_UserName)
 		tStopUser = AllocTextBuffer(DLLGXFA_CNUM_UserName)
-		ret = GetUserActionInfo(handle, startAction, stopAction, CInt(tStartUser), CInt(tStopUser))
+		ret = GetUserActionInfo(handle, startAction, stopAction, tStartUser, tStopUser)
 		startUser = System.Runtime.InteropServices.Marshal.PtrToStringUni(tStartUser)
 		stopUser = System.Runtime.InteropServices.Marshal.PtrToStringUni(tStopUser)
 		DllGXFAGetUserActionInfo = ret
@@ -655,7 +654,7 @@ Module DLLGXFileAccess
 		Dim ret As Integer
 		Dim tBatchName As IntPtr
 		tBatchName = AllocTextBuffer(DLLGXFA_CNUM_BatchName)
-		ret = GetBatchInfo(handle, usedFlag, CInt(tBatchName), lotNo, lotNoDigit)
+		ret = GetBatchInfo(handle, usedFlag, tBatchName, lotNo, lotNoDigit)
 		batchName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tBatchName)
 		DllGXFAGetBatchInfo = ret
 	End Function
@@ -670,7 +669,7 @@ Module DLLGXFileAccess
 		tUser = AllocTextBuffer(DLLGXFA_CNUM_UserName)
 		Dim tComment As IntPtr
 		tComment = AllocTextBuffer(DLLGXFA_CNUM_BatchComment)
-		ret = GetBatchComment(handle, index, batchTimeSec, batchTimeMsec, CInt(tUser), CInt(tComment))
+		ret = GetBatchComment(handle, index, batchTimeSec, batchTimeMsec, tUser, tComment)
 		user = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUser)
 		comment = System.Runtime.InteropServices.Marshal.PtrToStringUni(tComment)
 		DllGXFAGetBatchComment = ret
@@ -686,7 +685,7 @@ Module DLLGXFileAccess
 		tTitle = AllocTextBuffer(DLLGXFA_CNUM_BatchTitle)
 		Dim tText As IntPtr
 		tText = AllocTextBuffer(DLLGXFA_CNUM_BatchText)
-		ret = GetBatchText(handle, index, CInt(tTitle), CInt(tText))
+		ret = GetBatchText(handle, index, tTitle, tText)
 		title = System.Runtime.InteropServices.Marshal.PtrToStringUni(tTitle)
 		text = System.Runtime.InteropServices.Marshal.PtrToStringUni(tText)
 		DllGXFAGetBatchText = ret
@@ -702,7 +701,7 @@ Module DLLGXFileAccess
 		tUserName = AllocTextBuffer(DLLGXFA_CNUM_UserName)
 		Dim tText As IntPtr
 		tText = AllocTextBuffer(DLLGXFA_CNUM_Message)
-		ret = GetMessageInfo(handle, index, no, serial, dataIndex, action, groupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, CInt(tUserName), CInt(tText))
+		ret = GetMessageInfo(handle, index, no, serial, dataIndex, action, groupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, tUserName, tText)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserName)
 		text = System.Runtime.InteropServices.Marshal.PtrToStringUni(tText)
 		DllGXFAGetMessageInfo = ret
@@ -717,7 +716,7 @@ Module DLLGXFileAccess
 		Dim tName As IntPtr
 		tName = AllocTextBuffer(DLLGXFA_CNUM_GroupName)
 		Dim ret As Integer
-		ret = GetGroupInfo(handle, index, validFlag, no, channelNum, CInt(tName))
+		ret = GetGroupInfo(handle, index, validFlag, no, channelNum, tName)
 		name = System.Runtime.InteropServices.Marshal.PtrToStringUni(tName)
 		DllGXFAGetGroupInfo = ret
 	End Function
@@ -746,7 +745,7 @@ Module DLLGXFileAccess
 		Dim tHigh As IntPtr
 		tHigh = AllocTextBuffer(DLLGXFA_CNUM_DigitChLabel)
 
-		ret = GetChannelInfo(handle, index, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, gxcolor, CInt(tName), CInt(tTagNo), CInt(tTagComment), CInt(tUnit), CInt(tLow), CInt(tHigh))
+		ret = GetChannelInfo(handle, index, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, gxcolor, tName, tTagNo, tTagComment, tUnit, tLow, tHigh)
 
 		name = System.Runtime.InteropServices.Marshal.PtrToStringUni(tName)
 		tagNo = System.Runtime.InteropServices.Marshal.PtrToStringUni(tTagNo)
@@ -764,7 +763,7 @@ Module DLLGXFileAccess
 		Dim ret As Integer
 		Dim tUser As IntPtr
 		tUser = AllocTextBuffer(DLLGXFA_CNUM_UserName)
-		ret = GetImageInfo(handle, index, no, serial, dataIndex, action, format, height, dispRate, sizeH, sizeW, leftDataIdx, rightDataIdx, signSize, size, groupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, CInt(tUser))
+		ret = GetImageInfo(handle, index, no, serial, dataIndex, action, format, height, dispRate, sizeH, sizeW, leftDataIdx, rightDataIdx, signSize, size, groupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, tUser)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUser)
 		DllGXFAGetImageInfo = ret
 
@@ -778,7 +777,7 @@ Module DLLGXFileAccess
 		Dim ret As Integer
 		Dim tUserName As IntPtr
 		tUserName = AllocTextBuffer(DLLGXFA_CNUM_UserName)
-		ret = GetLoginUserInfo(handle, index, loginMode, signinAuth, CInt(tUserName), accountSts, accountLevel)
+		ret = GetLoginUserInfo(handle, index, loginMode, signinAuth, tUserName, accountSts, accountLevel)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserName)
 		DllGXFAGetLoginUserInfo = ret
 	End Function
@@ -797,7 +796,7 @@ Module DLLGXFileAccess
 		tUserID = AllocTextBuffer(DLLGXFA_CNUM_UserId)
 		Dim tUserPW As IntPtr
 		tUserPW = AllocTextBuffer(DLLGXFA_CNUM_Password)
-		ret = GetLoginUserInfoEx(handle, index, loginMode, signinAuth, CInt(tUserName), accountSts, accountLevel, CInt(tUserID), CInt(tUserPW), pwdStatus)
+		ret = GetLoginUserInfoEx(handle, index, loginMode, signinAuth, tUserName, accountSts, accountLevel, tUserID, tUserPW, pwdStatus)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserName)
 		userID = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserID)
 		userPW = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserPW)
@@ -816,7 +815,7 @@ Module DLLGXFileAccess
 		' signinSts is a Short, while the native call takes an Integer. Visual Basic therefore
 		' passes a temporary Integer and narrows it back after the call. The DLLGXFA_SIGNINSTS_*
 		' values, -1 to 1, fit in a Short.
-		ret = GetSignatureInfo(handle, index, signinSts, CInt(tUserName), CInt(tComment), signinTimeSec, signinTimeMsec)
+		ret = GetSignatureInfo(handle, index, signinSts, tUserName, tComment, signinTimeSec, signinTimeMsec)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserName)
 		comment = System.Runtime.InteropServices.Marshal.PtrToStringUni(tComment)
 		DllGXFAGetSignatureInfo = ret
@@ -829,7 +828,7 @@ Module DLLGXFileAccess
 		Dim ret As Integer
 		Dim tUserName As IntPtr
 		tUserName = AllocTextBuffer(DLLGXFA_CNUM_UserName)
-		ret = GetLogInfo(handle, index, logSerial, logTimeSec, logTimeMsec, factor, action, CInt(tUserName), subLogNum)
+		ret = GetLogInfo(handle, index, logSerial, logTimeSec, logTimeMsec, factor, action, tUserName, subLogNum)
 		userName = System.Runtime.InteropServices.Marshal.PtrToStringUni(tUserName)
 		DllGXFAGetLogInfo = ret
 	End Function
@@ -841,7 +840,7 @@ Module DLLGXFileAccess
 		Dim ret As Integer
 		Dim tSubDetail As IntPtr
 		tSubDetail = AllocTextBuffer(DLLGXFA_CNUM_SubLogDetail)
-		ret = GetSubLogInfo(handle, index, subIndex, CInt(tSubDetail))
+		ret = GetSubLogInfo(handle, index, subIndex, tSubDetail)
 		subDetail = System.Runtime.InteropServices.Marshal.PtrToStringUni(tSubDetail)
 		DllGXFAGetSubLogInfo = ret
 	End Function

@@ -638,7 +638,7 @@ Public Class cls_FileUtilities
         assembly = System.Reflection.Assembly.GetExecutingAssembly()
         ResFileName = assembly.GetName().Name & "." & ResFileName
         Dim mystream As System.IO.Stream = assembly.GetManifestResourceStream(ResFileName)
-        tmpImage = Image.FromStream(mystream)
+        tmpImage = System.Drawing.Image.FromStream(mystream)
         mystream.Close()
         Return tmpImage
 
@@ -775,7 +775,7 @@ Public Class cls_FileUtilities
 
             Try
                 errline = 40
-                Return Image.FromStream(ms)
+                Return System.Drawing.Image.FromStream(ms)
 
             Catch ex As Exception
                 errline = 60
