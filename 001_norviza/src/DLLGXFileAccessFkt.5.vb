@@ -756,6 +756,8 @@ Partial Friend Module DLLGXFileAccessFkt
         Dim aActualAlarm As cls_ListAlarmValues
         Dim intern_Handle As Integer
         Dim ia As Integer
+        ' A local count, so a failed count call gives an empty list and not a stale count.
+        Dim iAlarmNum As Integer = 0
         Dim dtTime As DateTime
 
 10:     sbLogText.Append("DLLGXFileAccessFkt.GXGetAlarmInfoEx").AppendLine()
@@ -763,8 +765,8 @@ Partial Friend Module DLLGXFileAccessFkt
 30:     Try
 40:         intern_Handle = CInt(lhandle)
 50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
-60:         DLLGXFileAccess.DllGXFAGetAlarmNum(intern_Handle, alarmNum)
-70:         For ia = 0 To alarmNum - 1
+60:         DLLGXFileAccess.DllGXFAGetAlarmNum(intern_Handle, iAlarmNum)
+70:         For ia = 0 To iAlarmNum - 1
 80:             aActualAlarm = New cls_ListAlarmValues
 90:             DLLGXFileAccess.DllGXFAGetAlarmInfo(intern_Handle, ia, alarmSerial, alarmChIdx, alarmStatus, level, alarmType, dataIndex, alarmTimeSec, alarmTimeMsec)
 100:            DLLGXFileAccess.DllGXFAGetChannelInfo(intern_Handle, alarmChIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
@@ -853,6 +855,8 @@ Partial Friend Module DLLGXFileAccessFkt
         Dim aActualEvent As cls_ListEvents
         Dim intern_Handle As Integer
         Dim ia As Integer
+        ' A local count, so a failed count call gives an empty list and not a stale count.
+        Dim iMessageNum As Integer = 0
         Dim dtTime As DateTime
 
 10:     sbLogText.Append("DLLGXFileAccessFkt.GXGetEventInfoEx").AppendLine()
@@ -860,8 +864,8 @@ Partial Friend Module DLLGXFileAccessFkt
 30:     Try
 40:         intern_Handle = lhandle
 50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
-60:         DLLGXFileAccess.DllGXFAGetMessageNum(intern_Handle, messageNum)
-70:         For ia = 0 To messageNum - 1
+60:         DLLGXFileAccess.DllGXFAGetMessageNum(intern_Handle, iMessageNum)
+70:         For ia = 0 To iMessageNum - 1
 80:             aActualEvent = New cls_ListEvents
 90:             DLLGXFileAccess.DllGXFAGetMessageInfo(intern_Handle, ia, msgNo, msgSerial, dataIndex, action, msgGroupID, actTimeSec, actTimeMsec, dataTimeSec, dataTimeMsec, messageUser, message)
 100:            aActualEvent.EventNo = ia

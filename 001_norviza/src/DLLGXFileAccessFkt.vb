@@ -534,9 +534,9 @@ Partial Module DLLGXFileAccessFkt
             End Select
 
 530:        sGroupName = ""
-540:        dy_iErrStatus = DllGXFAGetGroupNum(lHandleLcal, groupNum)
-550:        lGroupNum = groupNum
-560:        For iGroupIndex = 0 To groupNum - 1
+            ' Counts go straight into the outputs, so a failed call leaves the caller's values.
+540:        dy_iErrStatus = DllGXFAGetGroupNum(lHandleLcal, lGroupNum)
+560:        For iGroupIndex = 0 To lGroupNum - 1
 570:            dy_iErrStatus = DllGXFAGetGroupInfo(lHandleLcal, iGroupIndex, grpValidFlag, grpNo, chNumInGrp, groupName)
 580:            If grpValidFlag <> 0 Then
                     ' Each valid group adds "name [channel count]" and two spaces.
@@ -544,10 +544,8 @@ Partial Module DLLGXFileAccessFkt
                 End If
             Next
 
-600:        dy_iErrStatus = DllGXFAGetChannelNumInfo(lHandleLcal, measNum, mathNum, commNum)
-610:        lMeasChannelCount = measNum
-620:        lMathChannelCount = mathNum
-630:        lExtChannelCount = IIf(commNum >= 0, commNum, 0)
+600:        dy_iErrStatus = DllGXFAGetChannelNumInfo(lHandleLcal, lMeasChannelCount, lMathChannelCount, lExtChannelCount)
+630:        lExtChannelCount = IIf(lExtChannelCount >= 0, lExtChannelCount, 0)
 
 640:        dy_iErrStatus = DllGXFAGetAlarmNum(lHandleLcal, lAlarmNum)
 650:        dy_iErrStatus = DllGXFAGetMessageNum(lHandleLcal, lEventNum)
@@ -661,6 +659,8 @@ Partial Module DLLGXFileAccessFkt
         Dim lHandleLcal As Integer
         Dim sElements(,) As String
         Dim iChanIdx As Integer
+        ' Local counts, so a failed count call gives no rows and not a stale count.
+        Dim iMeasNum, iMathNum, iCommNum As Integer
         Dim iChanCount As Integer
 
 10:     Helptext = New StringBuilder
@@ -672,8 +672,8 @@ Partial Module DLLGXFileAccessFkt
 70:         If lhandle = 0 Then
                 dy_iErrStatus = DllGXFAOpenFile(sFileName, lHandleLcal)
             End If
-80:         dy_iErrStatus = DllGXFAGetChannelNumInfo(lHandleLcal, measNum, mathNum, commNum)
-90:         iChanCount = measNum + mathNum + IIf(commNum >= 0, commNum, 0)
+80:         dy_iErrStatus = DllGXFAGetChannelNumInfo(lHandleLcal, iMeasNum, iMathNum, iCommNum)
+90:         iChanCount = iMeasNum + iMathNum + IIf(iCommNum >= 0, iCommNum, 0)
 100:        sElements = New String(iChanCount - 1, 5) {}
 110:        For iChanIdx = 0 To iChanCount - 1
 120:            dy_iErrStatus = DllGXFAGetChannelInfo(lHandleLcal, iChanIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, _
