@@ -292,6 +292,7 @@ Partial Module DLLGXFileAccessFkt
         ' Receives any exception from the library calls or from the CShort conversion of the
         ' channel number.
         Dim ex As Exception
+        Dim lCalibMode, lCalibPointNum As Integer
 
 10:     Helptext = New StringBuilder
 20:     Helptext.Append("DLLGXFileAccessFkt.GXGetChDataInfo").AppendLine()
@@ -336,6 +337,9 @@ Partial Module DLLGXFileAccessFkt
 300:        lChannellogMax = logMax
 310:        lChannellinScl = scaleFmt
 320:        lChannelyAxis = scaleFmt
+            ' 1 when the channel has a calibration correction (a mode other than Off).
+325:        dy_iErrStatus = DllGXFAGetChannelCalibInfo(lHandleLcal, chIndex, lCalibMode, lCalibPointNum)
+326:        iCC1Set = IIf(lCalibMode <> DLLGXFA_CALIBMODE_Off, 1, 0)
 330:        If lhandle = 0 Then
                 ' Closes only the handle opened above, never one supplied by the caller.
                 DllGXFACloseFile(lHandleLcal)

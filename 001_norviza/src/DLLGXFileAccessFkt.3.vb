@@ -89,6 +89,8 @@ Partial Module DLLGXFileAccessFkt
                                         DLLGXFileAccess.endTimeMsec, _
                                         DLLGXFileAccess.startFactor, _
                                         DLLGXFileAccess.endFactor)
+            ' Fills the scan interval and data count read below.
+225:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetCommonInfo(iFHandle, DLLGXFileAccess.modeCode, DLLGXFileAccess.fileHeader, DLLGXFileAccess.dataNum, DLLGXFileAccess.scanInterval, DLLGXFileAccess.dstFlag, DLLGXFileAccess.gxTimeZone, DLLGXFileAccess.logDigit, DLLGXFileAccess.crcStatus, DLLGXFileAccess.trigIdx, DLLGXFileAccess.trigTimeSec, DLLGXFileAccess.trigTimeMsec)
 
 230:        Select Case DLLGXFileAccess.fileType
                 ' The file's own type overrides the value passed in. Because the parameter is

@@ -609,7 +609,7 @@ Partial Module DLLGXFileAccessFkt
 
                     ElseIf SaveDeciPos(i) = 2 Then
                         i1 = 2110
-                        bArray3 = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
                         i1 = 2120
                         For j = 0 To tempOfNumElem1 - 1
                             i1 = 2130

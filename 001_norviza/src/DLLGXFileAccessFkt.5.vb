@@ -34,10 +34,10 @@ Partial Friend Module DLLGXFileAccessFkt
 
 90:         k = 0
 100:        i = 0
-110:        While (k < dataNum)
+110:        While (k < alarmNum)
 120:            DLLGXFileAccess.num = 10
                 ' read the last block
-130:            If (dataNum - k < DLLGXFileAccess.num) Then
+130:            If (alarmNum - k < DLLGXFileAccess.num) Then
 140:                DLLGXFileAccess.num = alarmNum - k
 150:
                 End If
@@ -77,7 +77,7 @@ Partial Friend Module DLLGXFileAccessFkt
             ' 1 value per entry for event files, 2 otherwise. In the 2-value case entry j fills
             ' boolData(2j) and boolData(2j+1).
             Dim num As Integer
-            Dim boolBuffer As Boolean()
+            Dim boolBuffer As Integer()
             ' realNum ends as UBound + 1, which is the element count. dataNum 4 on a display file
             ' gives 8. The block readers below return the last index instead.
             Dim l As Long
@@ -273,10 +273,10 @@ Partial Friend Module DLLGXFileAccessFkt
 80:         ReDim statusBuffer(10 * num)
 90:         k = 0
 100:        i = 0
-110:        While (k < dataNum)
+110:        While (k < statusNum)
 120:            DLLGXFileAccess.num = 10
                 ' read the last block
-130:            If (dataNum - k < DLLGXFileAccess.num) Then
+130:            If (statusNum - k < DLLGXFileAccess.num) Then
 140:                DLLGXFileAccess.num = statusNum - k
 150:
                 End If
@@ -549,7 +549,7 @@ Partial Friend Module DLLGXFileAccessFkt
 1620:           oListLog.sLogDate = pReadTime.ToShortDateString
 1630:           oListLog.sLogTime = pReadTime.ToLongTimeString
 1640:           oListLog.sLogTimeWithMsec = pReadTime.ToLongTimeString & "." & logTimeMSec.ToString("000")
-1650:           oListLog.lTimeInSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+1650:           oListLog.lTimeInSec = logTime.low.ToString() & logTimeMSec.ToString("000")
 1660:           oListLog.lTimeInMSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
 
 1670:           lList.Add(oListLog)
@@ -611,15 +611,15 @@ Partial Friend Module DLLGXFileAccessFkt
                 oListSign.SignNo = j + 1
 210:            oListSign.lSignStatus = signStatus
 220:            Select Case signStatus
-                    ' Only -1, 1 and 2 have a text. Any other status, 0 included, reads "unknown",
-                    ' and the raw value stays in lSignStatus.
+                    ' Only the DLLGXFA_SIGNINSTS_* codes -1, 0 and 1 have a text. Any other status reads
+                    ' "unknown", and the raw value stays in lSignStatus.
                     Case -1
                         oListSign.sSignStatus = "Unsigned"
 230:
-                    Case 1
+                    Case DLLGXFA_SIGNINSTS_Pass
                         oListSign.sSignStatus = "Pass"
 240:
-                    Case 2
+                    Case DLLGXFA_SIGNINSTS_Fail
                         oListSign.sSignStatus = "Fail"
 250:
                     Case Else
@@ -633,7 +633,7 @@ Partial Friend Module DLLGXFileAccessFkt
 310:            oListSign.sSignDate = signTime.ToShortDateString
 320:            oListSign.sSignTime = signTime.ToLongTimeString
 330:            oListSign.sSignTimeWithMsec = signTime.ToLongTimeString & "." & logTimeMSec.ToString("000")
-340:            oListSign.lTimeInSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+340:            oListSign.lTimeInSec = logTime.low.ToString() & logTimeMSec.ToString("000")
 350:            oListSign.lTimeInMSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
 
 360:            lList.Add(oListSign)

@@ -601,10 +601,10 @@ Partial Module DLLGXFileAccessFkt
         Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo As Integer
         Dim lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels As Integer
         Dim lStartSerial, lEndSerial, lTimeZone, lLogDigit, lImageNum, lDayLightSettingFlag, lLogNum, lSignatureNum As Integer
-        Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect As String
-        Dim sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy As String
-        Dim sStartingCond, sDividingCond, sGroupName, sStartDate, sStartTimeMsec, sStartTimeEasy, sEndTimeEasy As String
-        Dim sEndDate, sEndTimeMsec, sProcessType, sCalibrationMode As String
+        Dim sFileType As String = "", sDeviceType As String = "", sSerialNo As String = "", sFileMessage As String = "", sStartTime As String = "", sEndTime As String = "", sSampleRate As String = "", sTimeCorrect As String = ""
+        Dim sTriggerDateTime As String = "", sTriggerDate As String = "", sTriggerTime As String = "", sStartUser As String = "", sStopUser As String = "", sStartedBy As String = "", sStoppedBy As String = ""
+        Dim sStartingCond As String = "", sDividingCond As String = "", sGroupName As String = "", sStartDate As String = "", sStartTimeMsec As String = "", sStartTimeEasy As String = "", sEndTimeEasy As String = ""
+        Dim sEndDate As String = "", sEndTimeMsec As String = "", sProcessType As String = "", sCalibrationMode As String = ""
 
 10:     Helptext = New StringBuilder
 20:     Helptext.Append("DLLGXFileAccessFkt.fkt_ReadGXFileInfo").AppendLine()

@@ -500,7 +500,7 @@ Module DLLGXFileAccess
 	''' The library writes from the passed element onward. dataNum is the number of slots the caller
 	''' provides from that element.
 	''' </summary>
-	Friend Declare Function DllGXFAGetBoolData Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginDataIdx As Integer, ByVal dataNum As Integer, ByRef data As Boolean, ByRef realNum As Integer) As Integer
+	Friend Declare Function DllGXFAGetBoolData Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginDataIdx As Integer, ByVal dataNum As Integer, ByRef data As Integer, ByRef realNum As Integer) As Integer
 
 	Friend Declare Function DllGXFAGetShortData Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByVal beginDataIdx As Integer, ByVal dataNum As Integer, ByRef data As Integer, ByRef realNum As Integer) As Integer
 
