@@ -100,10 +100,10 @@ static int values(int h, const char *kind, int ch, int begin, int num, void *out
     CHECK(ch, channels(r));
     per = display(r) ? 2 : 1;
     n = samples(r, kind, ch) - begin;
-    if (begin < 0 || n < 0)
-        n = 0;
     if (n > num)
         n = num;
+    if (begin < 0 || n < 0)
+        n = 0;
     for (i = 0; i < n; i++)
         for (k = 0; k < per; k++) {
             long long v = per == 1 ? rec_item(r, begin + i, "%s.%d", kind, ch)
