@@ -60,7 +60,7 @@ Public Class DL850Tests
 
     <Fact>
     Public Sub MissingFileGivesEmptyArrayAndLogEntry()
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "dl850log" & Guid.NewGuid().ToString("N"))
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "dl850log" & System.Guid.NewGuid().ToString("N"))
         Dim sName As String = clsLog.ApplicationName
         Dim iRate As Integer = clsLog.EventlogRate
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & dir)

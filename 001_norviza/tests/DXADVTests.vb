@@ -18,7 +18,7 @@ Public Class DXADVTests
 
     ''' <summary>A copy of the sample in a fresh temp folder, with extra lines appended.</summary>
     Private Shared Function WithLines(ParamArray lines() As String) As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "dxadv_" & Guid.NewGuid().ToString("N"))
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "dxadv_" & System.Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim f As String = Path.Combine(dir, "rec.txt")
         File.WriteAllText(f, File.ReadAllText(Sample()) & vbLf & String.Join(vbLf, lines) & vbLf)

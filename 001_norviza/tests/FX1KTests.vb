@@ -33,7 +33,7 @@ Public Class FX1KTests
 
     <Fact>
     Public Sub DXADVRecordingAndMissingFileAreNotFX1K()
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "fx1k_dxadv_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "fx1k_dxadv_" & System.Guid.NewGuid.ToString("N") & ".txt")
         File.WriteAllText(sFile, "hardName=DX2040" & vbLf & "fileText=Oven" & vbLf)
         Try
             Dim sDevice As String = ""
@@ -124,7 +124,7 @@ Public Class FX1KTests
 
     <Fact>
     Public Sub EventFileHasOneSeries()
-        Dim sFile As String = Path.Combine(Path.GetTempPath(), "fx1k_event_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), "fx1k_event_" & System.Guid.NewGuid.ToString("N") & ".txt")
         File.WriteAllText(sFile, "hardName=FX1004" & vbLf & "fileType=0x1" & vbLf & "channel.0.name=CH004" & vbLf &
                           "channel.0.decPnt=1" & vbLf & "data.time=1714982400,1714982401" & vbLf & "data.0.min=12,34" & vbLf &
                           "data.0.max=99,99" & vbLf)

@@ -4,7 +4,7 @@ Imports norviza.cls_Extenders
 
 Public Class FileUtilitiesTests
     Private ReadOnly fu As New cls_FileUtilities
-    Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "fu" & Guid.NewGuid.ToString("N"))).FullName
+    Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "fu" & System.Guid.NewGuid.ToString("N"))).FullName
 
     Private Function InDir(ByVal name As String) As String
         Return Path.Combine(dir, name)

@@ -148,7 +148,7 @@ Public Class MXTests
 
     <Fact>
     Public Sub MissingFile()
-        Dim missing As String = Path.Combine(Path.GetTempPath(), "mx_missing_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim missing As String = Path.Combine(Path.GetTempPath(), "mx_missing_" & System.Guid.NewGuid.ToString("N") & ".txt")
         Dim h As Integer = 5
         Assert.Equal(7, DllMXOpenReadFile(missing, h))
         Assert.Equal(0, h)
