@@ -49,109 +49,53 @@ Module DllDXFileAccess
 
     Friend Declare Function DllDXopenReadFile Lib "DllDXFileAccess" (ByVal Filename As String, ByRef Handle As Integer) As Integer
     Friend Declare Sub DllDXcloseReadFile Lib "DllDXFileAccess" (ByRef Handle As Integer)
-    Private Declare Function DllDXGetCnctInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                     ByVal serialNo As String, _
-                                                                     ByRef startTime As Integer, _
-                                                                     ByRef startmsec As Integer, _
-                                                                     ByRef endTime As Integer, _
-                                                                     ByRef endmsec As Integer, _
-                                                                     ByRef fileType As Integer, _
-                                                                     ByRef timeChangeCnt As Integer, _
-                                                                     ByRef startFactor As Integer, _
-                                                                     ByRef endFactor As Integer) As Integer
-    Private Declare Function DllDXGetCommonInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByVal hardName As String, _
-                                                                       ByVal fileText As String, _
-                                                                       ByRef crcStatus As Integer) As Integer
-    Private Declare Function DllDXGetSampleDataInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                           ByRef trigIdx As Integer, _
-                                                                           ByRef trigTime As Integer, _
-                                                                           ByRef trig_msec As Integer, _
-                                                                           ByRef interval As Integer, _
-                                                                           ByRef dataNum As Integer, _
-                                                                           ByRef channelNum As Integer, _
-                                                                           ByRef alarmEventNum As Integer, _
-                                                                           ByRef alarmLevelNum As Integer) As Integer
-    Private Declare Function DllDXGetChannelNumInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                           ByRef totalNum As Integer, _
-                                                                           ByRef measChNum As Integer, _
-                                                                           ByRef mathChNum As Integer, _
-                                                                           ByRef extChNum As Integer) As Integer
-    Private Declare Function DllDXGetChannelInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                        ByVal chIdx As Integer, _
-                                                                        ByRef chType As Integer, _
-                                                                        ByVal name As String, _
-                                                                        ByVal tag As String, _
-                                                                        ByVal unit As String, _
-                                                                        ByRef decPnt As Integer, _
-                                                                        ByRef min As Double, _
-                                                                        ByRef max As Double, _
-                                                                        ByRef color As Integer, _
-                                                                        ByRef yAxis As Integer, _
-                                                                        ByRef linScl As Integer, _
-                                                                        ByRef logMin As Integer, _
-                                                                        ByRef logMax As Integer) As Integer
-    Private Declare Function DllDXGetShortData Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                      ByVal chIdx As Integer, _
-                                                                      ByVal readDataIdx As Integer, _
-                                                                      ByVal minmax As Integer, _
-                                                                      ByVal dataNum As Integer, _
-                                                                      ByRef data As Short, _
-                                                                      ByRef firstDataTime As Integer, _
-                                                                      ByRef firstDatamsec As Integer) As Integer
-    Private Declare Function DllDXGetGroupNumInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                         ByRef groupNum As Integer, _
-                                                                         ByRef chNumPerGroup As Integer) As Integer
-    Private Declare Function DllDXGetGroupInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                      ByVal Index As Integer, _
-                                                                      ByVal name As String, _
-                                                                      ByRef channelNum As Integer, _
-                                                                      ByRef groupNo As Integer, _
-                                                                      ByRef groupValidFlag As Integer) As Integer
-    Private Declare Function DllDXGetGroupChInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                        ByVal groupIdx As Integer, _
-                                                                        ByVal chIdxInGr As Integer, _
-                                                                        ByRef chIdx As Integer) As Integer
-    Private Declare Function DllDXGetBatchInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                      ByRef startAction As Integer, _
-                                                                      ByRef stopAction As Integer, _
-                                                                      ByVal startUser As String, _
-                                                                      ByVal stopUser As String, _
-                                                                      ByRef batchValidFlag As Integer) As Integer
-    Private Declare Function DllDXGetBatchNames Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByVal batchName As String, _
-                                                                       ByRef lotNo As Integer, _
-                                                                       ByVal application As String, _
-                                                                       ByVal supervisor As String, _
-                                                                       ByVal manager As String) As Integer
-    Private Declare Function DllDXGetBatchComment Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                         ByVal Index As Integer, _
-                                                                         ByRef CmtTime As Integer, _
-                                                                         ByRef Cmtmsec As Integer, _
-                                                                         ByVal userName As String, _
-                                                                         ByVal comment As String) As Integer
-    Private Declare Function DllDXGetMessageNum Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                       ByRef messageNum As Integer) As Integer
-    Private Declare Function DllDXGetMessage Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                    ByVal Index As Integer, _
-                                                                    ByRef dataIdx As Integer, _
-                                                                    ByVal userName As String, _
-                                                                    ByRef msgNo As Integer, _
-                                                                    ByVal msgStr As String, _
-                                                                    ByRef action As Integer, _
-                                                                    ByRef msgTime As Integer, _
-                                                                    ByRef msgmsec As Integer) As Integer
-    Private Declare Function DllDXGetAlarmEventData Lib "DllDXFileAccess" (ByVal Handle As Integer, _
-                                                                           ByVal Index As Integer, _
-                                                                           ByRef chIdx As Integer, _
-                                                                           ByRef level As Integer, _
-                                                                           ByRef alarmType As Integer, _
-                                                                           ByRef startDataNo As Integer, _
-                                                                           ByRef startTime As Integer, _
-                                                                           ByRef startmsec As Integer, _
-                                                                           ByRef endDataNo As Integer, _
-                                                                           ByRef endTime As Integer, _
-                                                                           ByRef endmsec As Integer) As Integer
+    Friend Declare Function DllDXGetCnctInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal serialNo As String, ByRef startTime As Integer, ByRef startmsec As Integer, _
+        ByRef endTime As Integer, ByRef endmsec As Integer, ByRef fileType As Integer, _
+        ByRef timeChangeCnt As Integer, ByRef startFactor As Integer, ByRef endFactor As Integer) As Integer
+    Friend Declare Function DllDXGetCommonInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal hardName As String, ByVal fileText As String, ByRef crcStatus As Integer) As Integer
+    Friend Declare Function DllDXGetSampleDataInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByRef trigIdx As Integer, ByRef trigTime As Integer, ByRef trig_msec As Integer, _
+        ByRef interval As Integer, ByRef dataNum As Integer, ByRef channelNum As Integer, _
+        ByRef alarmEventNum As Integer, ByRef alarmLevelNum As Integer) As Integer
+    Friend Declare Function DllDXGetChannelNumInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByRef totalNum As Integer, ByRef measChNum As Integer, ByRef mathChNum As Integer, _
+        ByRef extChNum As Integer) As Integer
+    Friend Declare Function DllDXGetChannelInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal chIdx As Integer, ByRef chType As Integer, ByVal name As String, ByVal tag As String, _
+        ByVal unit As String, ByRef decPnt As Integer, ByRef min As Double, ByRef max As Double, _
+        ByRef color As Integer, ByRef yAxis As Integer, ByRef linScl As Integer, ByRef logMin As Integer, _
+        ByRef logMax As Integer) As Integer
+    Friend Declare Function DllDXGetShortData Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal chIdx As Integer, ByVal readDataIdx As Integer, ByVal minmax As Integer, ByVal dataNum As Integer, _
+        ByRef data As Short, ByRef firstDataTime As Integer, ByRef firstDatamsec As Integer) As Integer
+    Friend Declare Function DllDXGetGroupNumInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByRef groupNum As Integer, ByRef chNumPerGroup As Integer) As Integer
+    Friend Declare Function DllDXGetGroupInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal Index As Integer, ByVal name As String, ByRef channelNum As Integer, ByRef groupNo As Integer, _
+        ByRef groupValidFlag As Integer) As Integer
+    Friend Declare Function DllDXGetGroupChInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal groupIdx As Integer, ByVal chIdxInGr As Integer, ByRef chIdx As Integer) As Integer
+    Friend Declare Function DllDXGetBatchInfo Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByRef startAction As Integer, ByRef stopAction As Integer, ByVal startUser As String, _
+        ByVal stopUser As String, ByRef batchValidFlag As Integer) As Integer
+    Friend Declare Function DllDXGetBatchNames Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal batchName As String, ByRef lotNo As Integer, ByVal application As String, _
+        ByVal supervisor As String, ByVal manager As String) As Integer
+    Friend Declare Function DllDXGetBatchComment Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal Index As Integer, ByRef CmtTime As Integer, ByRef Cmtmsec As Integer, ByVal userName As String, _
+        ByVal comment As String) As Integer
+    Friend Declare Function DllDXGetMessageNum Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByRef messageNum As Integer) As Integer
+    Friend Declare Function DllDXGetMessage Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal Index As Integer, ByRef dataIdx As Integer, ByVal userName As String, ByRef msgNo As Integer, _
+        ByVal msgStr As String, ByRef action As Integer, ByRef msgTime As Integer, _
+        ByRef msgmsec As Integer) As Integer
+    Friend Declare Function DllDXGetAlarmEventData Lib "DllDXFileAccess" (ByVal Handle As Integer, _
+        ByVal Index As Integer, ByRef chIdx As Integer, ByRef level As Integer, ByRef alarmType As Integer, _
+        ByRef startDataNo As Integer, ByRef startTime As Integer, ByRef startmsec As Integer, _
+        ByRef endDataNo As Integer, ByRef endTime As Integer, ByRef endmsec As Integer) As Integer
 
     ' Work fields the native calls fill; the text buffers are emptied before each call.
     Private serialNo As New VB6.FixedLengthString(16)
@@ -216,7 +160,7 @@ Module DllDXFileAccess
     Private messageNum As Integer
     Private dataIdx As Integer
     Private msgNo As Integer
-    Private action As Integer
+    Private msgAction As Integer
     Private msgTime As Integer
     Private msgmsec As Integer
     Private alarmLevel As Integer
@@ -243,7 +187,7 @@ Module DllDXFileAccess
         groupNum = 0 : chNumPerGroup = 0 : channelNumInGroup = 0 : groupNo = 0 : groupValidFlag = 0
         chIdx = 0 : startAction = 0 : stopAction = 0 : batchValidFlag = 0 : lotNo = 0
         CmtTime = 0 : Cmtmsec = 0 : messageNum = 0
-        dataIdx = 0 : msgNo = 0 : action = 0 : msgTime = 0 : msgmsec = 0
+        dataIdx = 0 : msgNo = 0 : msgAction = 0 : msgTime = 0 : msgmsec = 0
         alarmLevel = 0 : alarmType = 0 : alarmStartNo = 0 : alarmStartTime = 0 : alarmStartmsec = 0
         alarmEndNo = 0 : alarmEndTime = 0 : alarmEndmsec = 0
     End Sub
@@ -580,9 +524,9 @@ Module DllDXFileAccess
     ''' <summary>
     ''' Reads iValidNum samples of the channels in columns 1 to UBound(sChIndex) - 1 (column z is
     ''' channel index z - 1) into rows 1 to iValidNum of dDatamin and, unless bEventFile, dDatamax,
-    ''' scaled by iDecPoint(z); row 0 gets the channel number Val(sChIndex(z)). The sample times
-    ''' come from the first column's channel, into index 0 to iValidNum - 1 of the time arrays. The
-    ''' caller sizes all arrays. The file is opened by name and closed again.
+    ''' scaled by iDecPoint(z); row 0 of both gets the channel number Val(sChIndex(z)). The sample
+    ''' times come from the first column's channel, into index 0 to iValidNum - 1 of the time arrays.
+    ''' The caller sizes all arrays. The file is opened by name and closed again.
     ''' </summary>
     Friend Sub DXGetMeasData(ByVal sFileName As String, _
                              ByRef sChIndex() As String, ByRef iValidNum As Integer, ByRef iDecPoint() As Integer, _
@@ -609,13 +553,13 @@ Module DllDXFileAccess
 100:                dDatamin(w + 1, z) = AddDecimal(data(w), iDecPoint(z))
 110:            Next w
 120:            dDatamin(0, z) = Val(sChIndex(z))
-130:            ' Event files hold no max series.
+130:            dDatamax(0, z) = Val(sChIndex(z))
+140:            ' Event files hold no max series.
                 If Not bEventFile Then
-140:                DllDXGetShortData(lhandle, z - 1, 0, 1, iValidNum, data(0), firstDataTime, firstDatamsec)
-150:                For w = 0 To iValidNum - 1
-160:                    dDatamax(w + 1, z) = AddDecimal(data(w), iDecPoint(z))
-170:                Next w
-180:                dDatamax(0, z) = Val(sChIndex(z))
+150:                DllDXGetShortData(lhandle, z - 1, 0, 1, iValidNum, data(0), firstDataTime, firstDatamsec)
+160:                For w = 0 To iValidNum - 1
+170:                    dDatamax(w + 1, z) = AddDecimal(data(w), iDecPoint(z))
+180:                Next w
 190:            End If
 200:        Next z
 
@@ -689,7 +633,7 @@ Module DllDXFileAccess
 50:         msgStr.Value = ""
 60:         userName.Value = ""
 70:         DllDXopenReadFile(sFileName, lhandle)
-80:         DllDXGetMessage(lhandle, EventNo, dataIdx, userName.Value, msgNo, msgStr.Value, action, msgTime, msgmsec)
+80:         DllDXGetMessage(lhandle, EventNo, dataIdx, userName.Value, msgNo, msgStr.Value, msgAction, msgTime, msgmsec)
 90:         DllDXcloseReadFile(lhandle)
 
 100:        lEventScanNo = dataIdx
@@ -697,8 +641,8 @@ Module DllDXFileAccess
             lEventMessageNo = msgNo + 1
 120:        sEventStr = Trim(fkt_StrFilter(msgStr.Value, DX_TextChars, True))
 130:        sEventUser = Trim(fkt_StrFilter(userName.Value, DX_TextChars, True))
-140:        lEventUserInfo = action
-150:        sEventDataType = fkt_DXEventType(action)
+140:        lEventUserInfo = msgAction
+150:        sEventDataType = fkt_DXEventType(msgAction)
 160:        DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, sEventDate, sEventTime, sTimeMsec)
 170:        sEventTime = sEventDate & " " & sEventTime
 180:
@@ -734,14 +678,14 @@ Module DllDXFileAccess
 100:            aEvent = New cls_ListEvents
 110:            msgStr.Value = ""
 120:            userName.Value = ""
-130:            DllDXGetMessage(intern_Handle, ia, dataIdx, userName.Value, msgNo, msgStr.Value, action, msgTime, msgmsec)
+130:            DllDXGetMessage(intern_Handle, ia, dataIdx, userName.Value, msgNo, msgStr.Value, msgAction, msgTime, msgmsec)
 140:            aEvent.EventNo = ia
 150:            aEvent.lEventScanNo = dataIdx
 160:            aEvent.lEventMessageNo = msgNo + 1
 170:            aEvent.sEventStr = Trim(fkt_StrFilter(msgStr.Value, DX_TextChars, True))
 180:            aEvent.sEventUser = Trim(fkt_StrFilter(userName.Value, DX_TextChars, True))
-190:            aEvent.lEventUserInfo = action
-200:            aEvent.sEventActDataType = fkt_DXEventType(action)
+190:            aEvent.lEventUserInfo = msgAction
+200:            aEvent.sEventActDataType = fkt_DXEventType(msgAction)
 210:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, aEvent.sEventDate, aEvent.sEventTime, aEvent.sEventTimeWithMsec)
 220:            aEvent.lTimeInSec = msgTime
 230:            aEvent.lTimeInMSec = msgmsec

@@ -176,7 +176,7 @@ Public Class DXTests
             Dim dMin(4, 2), dMax(4, 2) As Double
             DX.DXGetMeasData(f, {"", "3", ""}, 3, {0, 1, 0}, sDate, sTime, sEasy, sMsec, dMin, dMax, True)
             Assert.Equal({3.0, 1.0, 3.0}, {dMin(0, 1), dMin(1, 1), dMin(3, 1)})
-            Assert.Equal({0.0, 0.0}, {dMax(0, 1), dMax(1, 1)})
+            Assert.Equal({3.0, 0.0}, {dMax(0, 1), dMax(1, 1)})
             Assert.Equal(T(0) & ".050", sMsec(1))
 
             Dim lst = DX.DXGetMeasDataEx(0, f, sDate, sTime, sEasy, sMsec, Nothing, Nothing, False)
