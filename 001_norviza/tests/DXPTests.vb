@@ -223,7 +223,7 @@ Public Class DXPTests
 
     <Fact>
     Public Sub EventFileHasNoMaxSeriesAndBatchFlagOffReadsNoComments()
-        Dim f As String = Path.Combine(Path.GetTempPath(), "dxp_event_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim f As String = Path.Combine(Path.GetTempPath(), "dxp_event_" & System.Guid.NewGuid.ToString("N") & ".txt")
         File.WriteAllLines(f, {"fileType=1", "interval=1000", "channel.0.name=CH003", "channel.0.decPnt=1", "data.0.min=10,20",
                                "batchName=B1", "comment.0.comment=not read"})
         Try
@@ -251,7 +251,7 @@ Public Class DXPTests
 
     <Fact>
     Public Sub MissingFileGivesEmptyResults()
-        Dim f As String = Path.Combine(Path.GetTempPath(), "dxp_missing_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim f As String = Path.Combine(Path.GetTempPath(), "dxp_missing_" & System.Guid.NewGuid.ToString("N") & ".txt")
         Dim fileType, handle As Integer
         Assert.Equal(7, DllDXPopenReadFile(f, fileType, handle))
         Assert.Equal(0, handle)

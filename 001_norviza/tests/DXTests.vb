@@ -26,7 +26,7 @@ Public Class DXTests
     End Function
 
     Private Shared Function WriteRecording(ByVal text As String) As String
-        Dim f As String = Path.Combine(Path.GetTempPath, "dx_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim f As String = Path.Combine(Path.GetTempPath, "dx_" & System.Guid.NewGuid.ToString("N") & ".txt")
         File.WriteAllText(f, text)
         Return f
     End Function
