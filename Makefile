@@ -9,6 +9,7 @@ test: build
 	xvfb-run -a dotnet test 002_galrania/tests
 
 build:
+	dotnet build 001_norviza/example
 	dotnet build 002_galrania/example
 
 .PHONY: test build

@@ -21,7 +21,7 @@ Public Class cls_data
     ''' <summary>
     ''' Field initialiser: every cls_data instance creates its own frm_waiting when constructed,
     ''' before sub_init runs, even if the wait dialog is never shown. The same form is passed to
-    ''' every PleaseWait that cPleaseWait creates.
+    ''' every PleaseWait that cPleaseWait creates until it is closed.
     ''' </summary>
     Dim frmWait As New frm_waiting
     ''' <summary>
@@ -316,11 +316,12 @@ Public Class cls_data
 #Region "Einstellung Statusmeldungen"
 
     ''' <summary>
-    ''' Builds a new PleaseWait over frmWait at position 0, 0. A second call replaces plsWait,
-    ''' so cPleaseWaitStatus and cPleaseWaitClose only reach the latest one. Pair each call with
-    ''' cPleaseWaitClose.
+    ''' Builds a new PleaseWait over frmWait at position 0, 0, with a new frm_waiting once the last
+    ''' one was closed. A second call replaces plsWait, so cPleaseWaitStatus and cPleaseWaitClose
+    ''' only reach the latest one. Pair each call with cPleaseWaitClose.
     ''' </summary>
     Public Sub cPleaseWait()
+        If frmWait.IsDisposed Then frmWait = New frm_waiting
         plsWait = New PleaseWait(frmWait, 0, 0)
     End Sub
 
