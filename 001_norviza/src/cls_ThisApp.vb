@@ -156,19 +156,18 @@ Public Class PleaseWait
     ' Keep a reference to a location where the splash should be shown.
     Private waitLocation As Point
 
-    ' Shows the splash on a background STA thread and returns once its handle exists, so that
-    ' WriteStatus and Dispose can reach it.
+    ' Shows the splash on a background STA thread and returns once it is shown, all its controls
+    ' created on that thread, so that WriteStatus and Dispose can reach it.
     Public Sub New(ByVal splash As Form, ByVal x As Integer, ByVal y As Integer)
+        Dim shown As New Threading.ManualResetEvent(False)
         waitSplash = splash
         waitLocation = New Point(x, y)
+        AddHandler waitSplash.Shown, Sub() shown.Set()
         Dim t As New Threading.Thread(AddressOf workerThread)
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.IsBackground = True
         t.Start()
-        Dim watch As Stopwatch = Stopwatch.StartNew
-        While Not waitSplash.IsHandleCreated And watch.ElapsedMilliseconds < 10000
-            Threading.Thread.Sleep(10)
-        End While
+        shown.WaitOne(10000)
     End Sub
 
     ' The Dispose() method calls stopThread using Invoke(), which closes the splash after execution has returned to the main thread.

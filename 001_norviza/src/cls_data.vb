@@ -426,8 +426,8 @@ Public Class cls_data
         ByRef lAlarmLevels As Integer, _
         ByRef sStartDate As String, _
         ByRef sStartTimeMsec As String, _
-        Optional ByVal sStartTimeEasy As String = "", _
-        Optional ByVal sEndTimeEasy As String = "", _
+        Optional ByRef sStartTimeEasy As String = "", _
+        Optional ByRef sEndTimeEasy As String = "", _
         Optional ByRef lLogNum As Integer = 0, _
         Optional ByRef lSignatureNum As Integer = 0)
 
