@@ -1,12 +1,12 @@
 Imports System.IO
-Imports norviza
 
 ''' <summary>
-''' The DXADV readers on the stand-in library, reading stubs/samples/dxadv.txt or small variants of
-''' it written to a temp folder (a later key overrides an earlier one).
+''' The DXADV readers through cls_data's cDXADV* members on the stand-in library, reading
+''' stubs/samples/dxadv.txt or variants of it in a temp folder (a later key overrides an earlier one).
 ''' </summary>
 Public Class DXADVTests
     Private Shared ReadOnly T0 As New DateTime(2024, 3, 1, 10, 0, 0)
+    Private ReadOnly cd As New cls_data
 
     Private Shared Function Sample() As String
         Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
@@ -29,9 +29,9 @@ Public Class DXADVTests
     Public Sub HeaderInfo()
         Dim crc, meas, math, ext, valid, trigNo, userInfo, grpNum, chInGrp, alarms, events, blocks, alarmOn, levels, logs, signs As Integer
         Dim fType, dev, serial, msg, tStart, tEnd, rate, corr, trigDT, trigD, trigT, sUser, eUser, sBy, eBy, sCond, eCond, grpName, sDate, sMsec As String
-        DllDXADVFileAccess.DXADVGetInfo(0, WithLines("interval=50"), crc, fType, dev, serial, msg, meas, math, ext, valid, tStart, tEnd, rate, corr,
-                                        trigDT, trigD, trigT, trigNo, userInfo, sUser, eUser, sBy, eBy, sCond, eCond, grpNum, chInGrp,
-                                        grpName, alarms, events, blocks, alarmOn, levels, sDate, sMsec, "", "", logs, signs)
+        cd.cDXADVGetInfo(0, WithLines("interval=50"), crc, fType, dev, serial, msg, meas, math, ext, valid, tStart, tEnd, rate, corr,
+                        trigDT, trigD, trigT, trigNo, userInfo, sUser, eUser, sBy, eBy, sCond, eCond, grpNum, chInGrp,
+                        grpName, alarms, events, blocks, alarmOn, levels, sDate, sMsec, "", "", logs, signs)
         Assert.Equal("Display File", fType)
         Assert.Equal("DX2040", dev.Trim())
         Assert.Equal("S5A812345", serial.Trim())
@@ -51,7 +51,7 @@ Public Class DXADVTests
         Dim f As String = WithLines("channel.0.name=CH005")
         Dim no As Short, name, tag, unit As String, chTyp, dec, col, yAx, lin, lMin, lMax, dType As Integer, dMin, dMax As Double
         For c As Integer = 0 To 2
-            DllDXADVFileAccess.DXADVGetChDataInfo(0, f, c, no, name, tag, unit, chTyp, dec, col, dMin, dMax, yAx, lin, lMin, lMax, dType)
+            cd.cDXADVGetChDataInfo(0, f, c, no, name, tag, unit, chTyp, dec, col, dMin, dMax, yAx, lin, lMin, lMax, dType)
             If c = 1 Then Assert.Equal({2, 4, -2, 3}, {CInt(no), lin, lMin, lMax})
         Next
         Assert.Equal({"CH101", "SUM", "kWh"}, {name, tag, unit})
@@ -68,9 +68,9 @@ Public Class DXADVTests
         Dim vMin(n, 3), vMax(n, 3) As Double
         Dim sAlarm(n, 3) As String
         Dim h1, h2, h As Integer
-        DllDXADVFileAccess.DllDXADVOpenReadFile(f, h) : h1 = h : DllDXADVFileAccess.DllDXADVCloseFile(h)
-        DllDXADVFileAccess.DXADVGetMeasData(0, f, sCh, n, decs, sDate, sTime, sEasy, sMsec, vMin, vMax, types, sAlarm, lins)
-        DllDXADVFileAccess.DllDXADVOpenReadFile(f, h) : h2 = h : DllDXADVFileAccess.DllDXADVCloseFile(h)
+        cd.cDllDXADVOpenReadFile(f, h) : h1 = h : cd.cDllDXADVCloseFile(h)
+        cd.cDXADVGetMeasData(0, f, sCh, n, decs, sDate, sTime, sEasy, sMsec, vMin, vMax, types, sAlarm, lins)
+        cd.cDllDXADVOpenReadFile(f, h) : h2 = h : cd.cDllDXADVCloseFile(h)
         Assert.Equal(h1, h2)   ' the reader closed the file it opened
 
         Assert.Equal({5.0, 20.1, 25.1, 21.2}, {vMin(0, 1), vMin(1, 1), vMax(1, 1), vMin(12, 1)})
@@ -85,11 +85,11 @@ Public Class DXADVTests
     Public Sub MeasDataListWithIncludeMaskedAndReal()
         Dim f As String = Sample()
         Dim sDate(), sTime(), sEasy(), sMsec() As String
-        Dim masked = DllDXADVFileAccess.DXADVGetMeasDataEx(0, f, sDate, sTime, sEasy, sMsec, {"1", "101"})
+        Dim masked = cd.cDXADVGetMeasDataEx(0, f, sDate, sTime, sEasy, sMsec, {"1", "101"})
         Assert.Equal(24, masked.Count)
         Assert.Equal(0.0, masked(5).ValueMin)
         Assert.Equal("DEMO", masked(5).sDate)
-        Dim real = DllDXADVFileAccess.DXADVGetMeasDataEx(0, f, sDate, sTime, sEasy, sMsec, {"1", "101"}, Nothing, False)
+        Dim real = cd.cDXADVGetMeasDataEx(0, f, sDate, sTime, sEasy, sMsec, {"1", "101"}, Nothing, False)
         Assert.Equal({1, 101}, {real(0).Channel, real(12).Channel})
         Assert.Equal({20.1, 25.1, 1000.0, 1000.5}, {real(0).ValueMin, real(0).ValueMax, real(12).ValueMin, real(12).ValueMax})
         Assert.Equal(T0.AddSeconds(5).ToLongTimeString & ".000", real(5).sTime)
@@ -100,21 +100,21 @@ Public Class DXADVTests
     Public Sub AlarmsAndEvents()
         Dim f As String = Sample()
         Dim chNo, startNo, level As Integer, aDate, aTime, aType, aShort, aAct As String
-        DllDXADVFileAccess.DXADVGetAlarmInfo(0, f, 1, chNo, startNo, aDate, aTime, aType, aShort, level, aAct)
+        cd.cDXADVGetAlarmInfo(0, f, 1, chNo, startNo, aDate, aTime, aType, aShort, level, aAct)
         Assert.Equal({3, 9, 2}, {chNo, startNo, level})
         Assert.Equal({"Absolute value Low", "L", "OFF", T0.AddSeconds(9).ToLongTimeString & ".500"}, {aType, aShort, aAct, aTime})
 
-        Dim alarms = DllDXADVFileAccess.DXADVGetAlarmInfoEx(0, f)
+        Dim alarms = cd.cDXADVGetAlarmInfoEx(0, f)
         Assert.Equal(2, alarms.Count)
         Assert.Equal({"DEMO", "Absolute value Low"}, {alarms(0).sAlarmType, alarms(1).sAlarmType})
         Assert.Equal(101, alarms(1).lAlarmChannelNo)
 
         Dim scan, msgNo, uInfo As Integer, eDate, eTime, eType, eStr, eUser, actDate, actTime, actType As String
-        DllDXADVFileAccess.DXADVGetEventInfo(0, f, 1, scan, eDate, eTime, eType, msgNo, uInfo, eStr, eUser, actDate, actTime, actType)
+        cd.cDXADVGetEventInfo(0, f, 1, scan, eDate, eTime, eType, msgNo, uInfo, eStr, eUser, actDate, actTime, actType)
         Assert.Equal({8, 5, 2}, {scan, msgNo, uInfo})
         Assert.Equal({"Door open", "Operator", "Remote entry"}, {eStr, eUser, eType})
 
-        Dim events = DllDXADVFileAccess.DXADVGetEventInfoEx(0, f)
+        Dim events = cd.cDXADVGetEventInfoEx(0, f)
         Assert.Equal(2, events.Count)
         Assert.Equal({CLng(1709287202), 0L}, {events(0).lTimeInSec, events(0).lTimeInMSec})
         Assert.Equal(T0.AddSeconds(2).ToLongTimeString & ".045", events(0).sEventActTime)
@@ -125,8 +125,8 @@ Public Class DXADVTests
     Public Sub BatchInfoAndGroups()
         Dim flag, lot As Integer
         Dim bName, app, c1, c2, c3, sAct, sUser, eAct, eUser, t1, t2, t3, t4, t5, t6, t7, t8, u1, tm1, u2, tm2, u3, tm3 As String
-        Dim rows = DllDXADVFileAccess.DXADVGetBatchInfo(0, Sample(), flag, bName, lot, app, c1, c2, c3, sAct, sUser, eAct, eUser,
-                                                        t1, t2, t3, t4, t5, t6, t7, t8, u1, tm1, u2, tm2, u3, tm3)
+        Dim rows = cd.cDXADVGetBatchInfo(0, Sample(), flag, bName, lot, app, c1, c2, c3, sAct, sUser, eAct, eUser,
+                                         t1, t2, t3, t4, t5, t6, t7, t8, u1, tm1, u2, tm2, u3, tm3)
         Assert.Equal({1, 42}, {flag, lot})
         Assert.Equal({"BATCH-0815", "Start ok", "Check done", "Operator", "Widget A", "Early", "[AUTO]"}, {bName, c1, c2, u2, t1, t2, eAct})
         Assert.Equal(T0.AddSeconds(1).ToString, tm1)
@@ -135,7 +135,7 @@ Public Class DXADVTests
         Assert.Equal("Admin", rows(0).sbatchCoomentUser)
 
         Dim gNames(), gChannels() As String, gCounts() As Integer
-        DllDXADVFileAccess.DXADVGetGroupInfo(0, Sample(), gNames, gCounts, gChannels)
+        cd.cDXADVGetGroupInfo(0, Sample(), gNames, gCounts, gChannels)
         Assert.Equal({"Oven", "Energy"}, {gNames(0).Trim(), gNames(1).Trim()})
         Assert.Equal({2, 1}, gCounts)
         Assert.Equal({"1,2,", "101,"}, gChannels)
@@ -144,21 +144,21 @@ Public Class DXADVTests
     <Fact>
     Public Sub LoginUsers()
         Dim names(), ids(), pws() As String
-        Assert.True(DllDXADVFileAccess.DXAdvGetUserInfo(Sample(), names, ids, pws))
+        Assert.True(cd.cDXADVGetUserInfo(Sample(), names, ids, pws))
         Assert.Equal({"Admin", "ID01", "secret"}, {names(0), ids(0), pws(0)})
         Assert.Single(names)
     End Sub
 
     <Fact>
     Public Sub LogAndSignatures()
-        Dim logs = DllDXADVFileAccess.DXADVGetLogInfoEx(0, Sample())
+        Dim logs = cd.cDXADVGetLogInfoEx(0, Sample())
         Assert.Single(logs)
         Assert.Equal({"Login", "Key entry", "Key login", "Terminal 1", "Admin"},
                      {logs(0).sLogAction, logs(0).sLogFactor, logs(0).sLogStr, logs(0).sLogSubStr, logs(0).sLogUser})
         Assert.Equal({17L, 1709287200L, 250L}, {CLng(logs(0).logSerial), logs(0).lTimeInSec, logs(0).lTimeInMSec})
         Assert.Equal(T0.ToLongTimeString & ".250", logs(0).sLogTimeWithMsec)
 
-        Dim signs = DllDXADVFileAccess.DXADVGetSignEx(0, Sample())
+        Dim signs = cd.cDXADVFAGetSignEx(0, Sample())
         Assert.Single(signs)
         Assert.Equal({"Pass", "Admin", "Approved"}, {signs(0).sSignStatus, signs(0).sSignUser, signs(0).sSignComment})
         Assert.Equal(T0.AddSeconds(100).ToShortDateString, signs(0).sSignDate)
@@ -166,31 +166,31 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub CC1Data()
-        Dim points = DllDXADVFileAccess.DXADVGetCC1Data(0, Sample())
+        Dim points = cd.cDXADVGetCC1Data(0, Sample())
         Assert.Equal(3, points.Count)
         Assert.Equal({1, 1}, {points(1).ChannelNo, points(1).SETCount})
         Assert.Equal({100.0, 100.3}, {points(1).TrueValue, points(1).MeasuredValue})
-        Assert.Empty(DllDXADVFileAccess.DXADVGetCC1Data(0, Sample(), Nothing, {"1"}))
+        Assert.Empty(cd.cDXADVGetCC1Data(0, Sample(), Nothing, {"1"}))
     End Sub
 
     <Fact>
     Public Sub SettingCommandExport()
         Dim f As String = WithLines()
         Dim target As String = ""
-        Dim text As String = DllDXADVFileAccess.DXADVExportSettingCommand(0, f, target)
+        Dim text As String = cd.cDXADVExportSettingCommand(0, f, target)
         Assert.Equal(Path.Combine(Path.GetDirectoryName(f), "rec_setting.txt"), target)
         Assert.Equal("SR001,VOLT,20V" & vbCrLf & "SA001,1,H,1500" & vbCrLf, text)
     End Sub
 
     <Fact>
     Public Sub FileElementsAndFileInfo()
-        Dim el As String(,) = DllDXADVFileAccess.DXADVGetFileElements(0, Sample())
+        Dim el As String(,) = cd.cDXADVGetFileElements(0, Sample())
         Assert.Equal(3, el.GetLength(0))
         Assert.Equal({"2", "CH002", "Pa", "0", "0", "4"}, {el(1, 0), el(1, 1), el(1, 2), el(1, 3), el(1, 4), el(1, 5)})
         Assert.Equal({"101", "2", "1"}, {el(2, 0), el(2, 3), el(2, 4)})
 
         Dim lb As New ListBox
-        Dim info As String(,) = DllDXADVFileAccess.fkt_ReadDXADVFileInfo(Sample(), lb)
+        Dim info As String(,) = cd.cfkt_ReadDXADVFileInfo(Sample(), lb)
         Assert.Equal(info.GetLength(0), lb.Items.Count)
         Assert.Contains("SerialNo: S5A812345", lb.Items.Cast(Of String)())
         Assert.Contains("SampleRate: 1" & gl_sDecSeparator & "000", lb.Items.Cast(Of String)())
@@ -201,18 +201,18 @@ Public Class DXADVTests
         Dim f As String = Path.Combine(Path.GetTempPath(), "no_such_dxadv_file.txt")
         Dim crc, meas, math, ext, valid, trigNo, userInfo, grpNum, chInGrp, alarms, events, blocks, alarmOn, levels As Integer
         Dim fType, dev, serial, msg, tStart, tEnd, rate, corr, trigDT, trigD, trigT, sUser, eUser, sBy, eBy, sCond, eCond, grpName, sDate, sMsec As String
-        DllDXADVFileAccess.DXADVGetInfo(0, f, crc, fType, dev, serial, msg, meas, math, ext, valid, tStart, tEnd, rate, corr,
-                                        trigDT, trigD, trigT, trigNo, userInfo, sUser, eUser, sBy, eBy, sCond, eCond, grpNum, chInGrp,
-                                        grpName, alarms, events, blocks, alarmOn, levels, sDate, sMsec)
+        cd.cDXADVGetInfo(0, f, crc, fType, dev, serial, msg, meas, math, ext, valid, tStart, tEnd, rate, corr,
+                        trigDT, trigD, trigT, trigNo, userInfo, sUser, eUser, sBy, eBy, sCond, eCond, grpNum, chInGrp,
+                        grpName, alarms, events, blocks, alarmOn, levels, sDate, sMsec)
         Assert.Equal({"", "", ""}, {serial.Trim(), dev.Trim(), grpName})
         Assert.Equal({0, 0}, {valid, meas})
         Dim a(), b(), c(), d() As String
-        Assert.Empty(DllDXADVFileAccess.DXADVGetMeasDataEx(0, f, a, b, c, d))
-        Assert.Empty(DllDXADVFileAccess.DXADVGetAlarmInfoEx(0, f))
-        Assert.Empty(DllDXADVFileAccess.DXADVGetEventInfoEx(0, f))
-        Assert.Empty(DllDXADVFileAccess.DXADVGetLogInfoEx(0, f))
-        Assert.False(DllDXADVFileAccess.DXAdvGetUserInfo(f, a, b, c))
-        Assert.Equal("", DllDXADVFileAccess.DXADVExportSettingCommand(0, f, ""))
-        Assert.Equal(0, DllDXADVFileAccess.DXADVGetFileElements(0, f).Length)
+        Assert.Empty(cd.cDXADVGetMeasDataEx(0, f, a, b, c, d))
+        Assert.Empty(cd.cDXADVGetAlarmInfoEx(0, f))
+        Assert.Empty(cd.cDXADVGetEventInfoEx(0, f))
+        Assert.Empty(cd.cDXADVGetLogInfoEx(0, f))
+        Assert.False(cd.cDXADVGetUserInfo(f, a, b, c))
+        Assert.Equal("", cd.cDXADVExportSettingCommand(0, f, ""))
+        Assert.Equal(0, cd.cDXADVGetFileElements(0, f).Length)
     End Sub
 End Class

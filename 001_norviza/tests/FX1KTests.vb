@@ -1,12 +1,12 @@
 Imports System.IO
-Imports norviza.DllFX1KFileAccess
 
 ''' <summary>
-''' The FX1K readers as cls_data calls them, on stubs/samples/fx1k.txt (an FX1000 display file:
-''' CH001, CH002, CH003 long, six samples at 500 ms from 2024-05-06 08:00:00 UTC, one alarm, one
-''' message) through the DllFX1KFileAccess stand-in.
+''' The FX1K readers through cls_data's cDXADV* members handed an FX1000 recording, and its cFX1K*
+''' members, on stubs/samples/fx1k.txt (FX1012 display file: CH001, CH002, CH003 long, six samples at
+''' 500 ms from 2024-05-06 08:00:00 UTC, one alarm, one message) via the DllFX1KFileAccess stand-in.
 ''' </summary>
 Public Class FX1KTests
+    Private ReadOnly cd As New cls_data
 
     Private Shared ReadOnly Property Sample As String
         Get
@@ -25,7 +25,7 @@ Public Class FX1KTests
     <Fact>
     Public Sub DetectsFX1000Recording()
         Dim sDevice As String = "", sMessage As String = "", lCRC As Integer = -1
-        Assert.True(FX1KDeviceTypIfFX1k(0, Sample, sDevice, sMessage, lCRC))
+        Assert.True(cd.cFX1KDeviceTypIfFX1k(0, Sample, sDevice, sMessage, lCRC))
         Assert.Equal("FX1012", sDevice)
         Assert.Equal("Boiler house", sMessage)
         Assert.Equal(0, lCRC)
@@ -37,13 +37,13 @@ Public Class FX1KTests
         File.WriteAllText(sFile, "hardName=DX2040" & vbLf & "fileText=Oven" & vbLf)
         Try
             Dim sDevice As String = ""
-            Assert.False(FX1KDeviceTypIfFX1k(0, sFile, sDevice))
+            Assert.False(cd.cFX1KDeviceTypIfFX1k(0, sFile, sDevice))
             Assert.Equal("DX2040", sDevice)
         Finally
             File.Delete(sFile)
         End Try
         Dim sUntouched As String = "x"
-        Assert.False(FX1KDeviceTypIfFX1k(0, sFile & ".missing", sUntouched))
+        Assert.False(cd.cFX1KDeviceTypIfFX1k(0, sFile & ".missing", sUntouched))
         Assert.Equal("x", sUntouched)
     End Sub
 
@@ -53,10 +53,10 @@ Public Class FX1KTests
         Dim sFileType, sDevice, sSerial, sMessage, sStart, sEnd, sRate, sCorrect, sTrigDT, sTrigDate, sTrigTime As String
         Dim sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartCond, sDivCond, sGroupName, sStartDate, sStartMsec As String
         Dim sStartEasy As String = "", sEndEasy As String = ""
-        FX1KGetInfo(0, Sample, lCRC, sFileType, sDevice, sSerial, sMessage, lMeas, lMath, lExt, lValid, sStart, sEnd, sRate,
-                    sCorrect, sTrigDT, sTrigDate, sTrigTime, lTrigNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy,
-                    sStartCond, sDivCond, lGroups, lChInGrp, sGroupName, lAlarms, lEvents, lBlocks, lAlarmOn, lLevels,
-                    sStartDate, sStartMsec, sStartEasy, sEndEasy)
+        cd.cDXADVGetInfo(0, Sample, lCRC, sFileType, sDevice, sSerial, sMessage, lMeas, lMath, lExt, lValid, sStart, sEnd, sRate,
+                         sCorrect, sTrigDT, sTrigDate, sTrigTime, lTrigNo, lUserInfo, sStartUser, sStopUser, sStartedBy, sStoppedBy,
+                         sStartCond, sDivCond, lGroups, lChInGrp, sGroupName, lAlarms, lEvents, lBlocks, lAlarmOn, lLevels,
+                         sStartDate, sStartMsec, sStartEasy, sEndEasy)
         Assert.Equal("Display File", sFileType)
         Assert.Equal("FX1012", sDevice)
         Assert.Equal("S5F100042", sSerial)
@@ -86,7 +86,7 @@ Public Class FX1KTests
         Dim sDate(n), sTime(n), sEasy(n), sMsec(n) As String
         Dim dMin(n, 3), dMax(n, 3) As Double
         Dim sAlarm(n, 3) As String
-        FX1KGetMeasData(0, Sample, sChIndex, n, iDec, sDate, sTime, sEasy, sMsec, dMin, dMax, lType, sAlarm, lLin)
+        cd.cDXADVGetMeasData(0, Sample, sChIndex, n, iDec, sDate, sTime, sEasy, sMsec, dMin, dMax, lType, sAlarm, lLin)
         Assert.Equal(2.0, dMin(0, 2))
         Assert.Equal(80.1, dMin(1, 1), 6)
         Assert.Equal(81.6, dMax(6, 1), 6)
@@ -100,7 +100,7 @@ Public Class FX1KTests
     <Fact>
     Public Sub MeasuredDataAsList()
         Dim sDate(), sTime(), sEasy(), sMsec() As String
-        Dim lst = FX1KGetMeasDataEx(0, Sample, sDate, sTime, sEasy, sMsec, New String() {"2"}, Nothing, False)
+        Dim lst = cd.cDXADVGetMeasDataEx(0, Sample, sDate, sTime, sEasy, sMsec, New String() {"2"}, Nothing, False)
         Assert.Equal(6, lst.Count)
         Assert.All(lst, Sub(v) Assert.Equal(2, v.Channel))
         Assert.Equal(2.5, lst(0).ValueMin, 6)
@@ -114,7 +114,7 @@ Public Class FX1KTests
     <Fact>
     Public Sub MeasuredDataListIsMaskedByDefault()
         Dim sDate(), sTime(), sEasy(), sMsec() As String
-        Dim lst = FX1KGetMeasDataEx(0, Sample, sDate, sTime, sEasy, sMsec)
+        Dim lst = cd.cDXADVGetMeasDataEx(0, Sample, sDate, sTime, sEasy, sMsec)
         Assert.Equal(18, lst.Count)
         Assert.Equal("DEMO", lst(0).sDate)
         Assert.Equal(0.0, lst(0).ValueMin)
@@ -130,7 +130,7 @@ Public Class FX1KTests
                           "data.0.max=99,99" & vbLf)
         Try
             Dim sDate(), sTime(), sEasy(), sMsec() As String
-            Dim lst = FX1KGetMeasDataEx(0, sFile, sDate, sTime, sEasy, sMsec, Nothing, Nothing, False)
+            Dim lst = cd.cDXADVGetMeasDataEx(0, sFile, sDate, sTime, sEasy, sMsec, Nothing, Nothing, False)
             Assert.Equal(2, lst.Count)
             Assert.Equal(3.4, lst(1).ValueMin, 6)
             Assert.Equal(3.4, lst(1).ValueMax, 6)
@@ -143,7 +143,7 @@ Public Class FX1KTests
     Public Sub AlarmOfTheRecording()
         Dim lCh, lStart, lLevel As Integer
         Dim sDate As String = "", sTime As String = "", sType As String = "", sShort As String = "", sAction As String = ""
-        FX1KGetAlarmInfo(0, Sample, 0, lCh, lStart, sDate, sTime, sType, sShort, lLevel, sAction)
+        cd.cDXADVGetAlarmInfo(0, Sample, 0, lCh, lStart, sDate, sTime, sType, sShort, lLevel, sAction)
         Assert.Equal(2, lCh)
         Assert.Equal(3, lStart)
         Assert.Equal(At(1).ToShortDateString, sDate)
@@ -153,13 +153,13 @@ Public Class FX1KTests
         Assert.Equal(1, lLevel)
         Assert.Equal("ON", sAction)
 
-        Dim lst = FX1KGetAlarmInfoEx(0, Sample, False)
+        Dim lst = cd.cDXADVGetAlarmInfoEx(0, Sample, False)
         Assert.Equal(1, lst.Count)
         Assert.Equal("CH002", lst(0).sAlarmChannelName)
         Assert.Equal(2, lst(0).lAlarmChannelNo)
         Assert.Equal(1714982401L, lst(0).lAlarmStartTimeInSec)
         Assert.Equal(At(1).ToLongTimeString & ".500", lst(0).sAlarmStartTimeWithMsec)
-        Assert.Equal("DEMO", FX1KGetAlarmInfoEx(0, Sample)(0).sAlarmType)
+        Assert.Equal("DEMO", cd.cDXADVGetAlarmInfoEx(0, Sample)(0).sAlarmType)
     End Sub
 
     <Fact>
@@ -167,7 +167,7 @@ Public Class FX1KTests
         Dim lScan, lMsgNo, lUser As Integer
         Dim sDate As String = "", sTime As String = "", sType As String = "", sStr As String = "", sUser As String = ""
         Dim sActDate As String = "", sActTime As String = "", sActType As String = ""
-        FX1KGetEventInfo(0, Sample, 0, lScan, sDate, sTime, sType, lMsgNo, lUser, sStr, sUser, sActDate, sActTime, sActType)
+        cd.cDXADVGetEventInfo(0, Sample, 0, lScan, sDate, sTime, sType, lMsgNo, lUser, sStr, sUser, sActDate, sActTime, sActType)
         Assert.Equal(2, lScan)
         Assert.Equal(2, lMsgNo)
         Assert.Equal("Burner on", sStr)
@@ -175,7 +175,7 @@ Public Class FX1KTests
         Assert.Equal("Key entry", sActType)
         Assert.Equal(At(1).ToShortDateString & " " & At(1).ToLongTimeString, sTime)
 
-        Dim lst = FX1KGetEventInfoEx(0, Sample)
+        Dim lst = cd.cDXADVGetEventInfoEx(0, Sample)
         Assert.Equal(1, lst.Count)
         Assert.Equal("Burner on", lst(0).sEventStr)
         Assert.Equal(1714982401L, lst(0).lTimeInSec)
@@ -186,10 +186,10 @@ Public Class FX1KTests
     Public Sub MissingFileGivesEmptyResults()
         Dim sFile As String = Sample & ".missing"
         Dim sDate(), sTime(), sEasy(), sMsec() As String
-        Assert.Empty(FX1KGetMeasDataEx(0, sFile, sDate, sTime, sEasy, sMsec))
-        Assert.Empty(FX1KGetAlarmInfoEx(0, sFile))
-        Assert.Empty(FX1KGetEventInfoEx(0, sFile))
-        Assert.Equal(0, FX1KGetFileElements(0, sFile).Length)
+        Assert.Empty(cd.cFX1KGetMeasDataEx(0, sFile, sDate, sTime, sEasy, sMsec))
+        Assert.Empty(cd.cFX1KGetAlarmInfoEx(0, sFile))
+        Assert.Empty(cd.cFX1KGetEventInfoEx(0, sFile))
+        Assert.Equal(0, cd.cFX1KGetFileElements(0, sFile).Length)
     End Sub
 
 End Class
