@@ -2,11 +2,11 @@ Imports System.IO
 Imports norviza
 
 ''' <summary>
-''' DL850GetFileElements and fkt_ReadDL850FileInfo over the libDL850 stand-in and
+''' cls_data's cDL850GetFileElements and cfkt_ReadDL850FileInfo over the libDL850 stand-in and
 ''' stubs/samples/dl850.txt (trace CH1 in two blocks, logic trace LOGIC1 in one).
 ''' </summary>
 Public Class DL850Tests
-
+    Private ReadOnly Reader As New cls_data
     Private Shared Function Sample() As String
         Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
         Do Until Directory.Exists(Path.Combine(d.FullName, "stubs"))
@@ -17,12 +17,12 @@ Public Class DL850Tests
 
     <Fact>
     Public Sub FileElementsOfTheSample()
-        Dim a As DL850Channel() = DL850FileAccess.DL850GetFileElements(0, Sample())
+        Dim a As Array = Reader.cDL850GetFileElements(0, Sample())
 
         Assert.Equal(3, a.Length)
-        Assert.Equal({"CH1", "CH1", "LOGIC1"}, a.Select(Function(c) c.sTraceName))
-        Assert.Equal({0US, 1US, 0US}, a.Select(Function(c) c.iBlockNo))
-        Assert.Equal({10000L, 5000L, 10000L}, a.Select(Function(c) c.lBlockSize))
+        Assert.Equal({"CH1", "CH1", "LOGIC1"}, From c In a Select CStr(c.sTraceName))
+        Assert.Equal({0US, 1US, 0US}, From c In a Select CUShort(c.iBlockNo))
+        Assert.Equal({10000L, 5000L, 10000L}, From c In a Select CLng(c.lBlockSize))
         Assert.Equal("wdfDataTypeSINT16", a(0).sTraceBlockDataType)
         Assert.Equal("wdfDataTypeLOGIC16", a(2).sTraceBlockDataType)
         Assert.Equal(0.000625, a(1).dTraceVResolution)
@@ -44,7 +44,7 @@ Public Class DL850Tests
     <Fact>
     Public Sub FileInfoAddsOneLinePerElement()
         Dim lst As New ListBox
-        Dim a As Array = DL850FileAccess.fkt_ReadDL850FileInfo(Sample(), lst)
+        Dim a As Array = Reader.cfkt_ReadDL850FileInfo(Sample(), lst)
 
         Assert.Equal(3, a.Length)
         Assert.Equal(3, lst.Items.Count)
@@ -55,25 +55,25 @@ Public Class DL850Tests
 
     <Fact>
     Public Sub FileInfoWithoutListBox()
-        Assert.Equal(3, DL850FileAccess.fkt_ReadDL850FileInfo(Sample(), Nothing).Length)
+        Assert.Equal(3, Reader.cfkt_ReadDL850FileInfo(Sample(), Nothing).Length)
     End Sub
 
     <Fact>
     Public Sub MissingFileGivesEmptyArrayAndLogEntry()
         Dim dir As String = Path.Combine(Path.GetTempPath(), "dl850log" & System.Guid.NewGuid().ToString("N"))
-        Dim sName As String = clsLog.ApplicationName
+        Dim sName As String = Reader.ApplicationName
         Dim iRate As Integer = clsLog.EventlogRate
         Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", "local:" & dir)
-        clsLog.ApplicationName = "norvizaDL850Tests"
-        clsLog.EventlogRate = 0
+        Reader.ApplicationName = "norvizaDL850Tests"
+        clsLog.EventlogRate = 0 ' cls_data has no EventlogRate, and New cls_data leaves it at -1 under Mono
         Try
-            Dim a As Array = DL850FileAccess.DL850GetFileElements(0, Path.Combine(dir, "missing.wdf"))
+            Dim a As Array = Reader.cDL850GetFileElements(0, Path.Combine(dir, "missing.wdf"))
             Assert.Equal(0, a.Length)
             Dim sLog As String = String.Concat(Directory.GetFiles(dir, "*", SearchOption.AllDirectories).Select(Function(f) File.ReadAllText(f)))
             Assert.Contains("DL850FileAccess.DL850GetFileElements", sLog)
             Assert.Contains("WdfOpenFileEx returned 100", sLog)
         Finally
-            clsLog.ApplicationName = sName
+            Reader.ApplicationName = sName
             clsLog.EventlogRate = iRate
             Environment.SetEnvironmentVariable("MONO_EVENTLOG_TYPE", Nothing)
             If Directory.Exists(dir) Then Directory.Delete(dir, True)
