@@ -4,16 +4,9 @@ Imports System.IO
 ''' CX readers, through cls_data, over the stand-in libDllCXFileAccess and stubs/samples/cx.txt.
 ''' </summary>
 Public Class CXTests
-    Private Shared ReadOnly Sample As String = FindSample()
+    Private Shared ReadOnly Sample As String = SamplePath("cx.txt")
     Private ReadOnly C As New cls_data
 
-    Private Shared Function FindSample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        End While
-        Return Path.Combine(d.FullName, "stubs", "samples", "cx.txt")
-    End Function
 
     ' Local date and time texts of a recorder time, as the readers format them.
     Private Shared Function T(ByVal sec As Integer) As Date

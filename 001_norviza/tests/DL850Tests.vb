@@ -7,17 +7,11 @@ Imports norviza
 ''' </summary>
 Public Class DL850Tests
     Private ReadOnly Reader As New cls_data
-    Private Shared Function Sample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        Loop
-        Return Path.Combine(d.FullName, "stubs", "samples", "dl850.txt")
-    End Function
+    Private Shared ReadOnly Sample As String = SamplePath("dl850.txt")
 
     <Fact>
     Public Sub FileElementsOfTheSample()
-        Dim a As Array = Reader.cDL850GetFileElements(0, Sample())
+        Dim a As Array = Reader.cDL850GetFileElements(0, Sample)
 
         Assert.Equal(3, a.Length)
         Assert.Equal({"CH1", "CH1", "LOGIC1"}, From c In a Select CStr(c.sTraceName))
@@ -44,7 +38,7 @@ Public Class DL850Tests
     <Fact>
     Public Sub FileInfoAddsOneLinePerElement()
         Dim lst As New ListBox
-        Dim a As Array = Reader.cfkt_ReadDL850FileInfo(Sample(), lst)
+        Dim a As Array = Reader.cfkt_ReadDL850FileInfo(Sample, lst)
 
         Assert.Equal(3, a.Length)
         Assert.Equal(3, lst.Items.Count)
@@ -55,7 +49,7 @@ Public Class DL850Tests
 
     <Fact>
     Public Sub FileInfoWithoutListBox()
-        Assert.Equal(3, Reader.cfkt_ReadDL850FileInfo(Sample(), Nothing).Length)
+        Assert.Equal(3, Reader.cfkt_ReadDL850FileInfo(Sample, Nothing).Length)
     End Sub
 
     <Fact>

@@ -8,20 +8,14 @@ Public Class DXADVTests
     Private Shared ReadOnly T0 As New DateTime(2024, 3, 1, 10, 0, 0)
     Private ReadOnly cd As New cls_data
 
-    Private Shared Function Sample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        End While
-        Return Path.Combine(d.FullName, "stubs", "samples", "dxadv.txt")
-    End Function
+    Private Shared ReadOnly Sample As String = SamplePath("dxadv.txt")
 
     ''' <summary>A copy of the sample in a fresh temp folder, with extra lines appended.</summary>
     Private Shared Function WithLines(ParamArray lines() As String) As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "dxadv_" & System.Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim f As String = Path.Combine(dir, "rec.txt")
-        File.WriteAllText(f, File.ReadAllText(Sample()) & vbLf & String.Join(vbLf, lines) & vbLf)
+        File.WriteAllText(f, File.ReadAllText(Sample) & vbLf & String.Join(vbLf, lines) & vbLf)
         Return f
     End Function
 
@@ -83,7 +77,7 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub MeasDataListWithIncludeMaskedAndReal()
-        Dim f As String = Sample()
+        Dim f As String = Sample
         Dim sDate(), sTime(), sEasy(), sMsec() As String
         Dim masked = cd.cDXADVGetMeasDataEx(0, f, sDate, sTime, sEasy, sMsec, {"1", "101"})
         Assert.Equal(24, masked.Count)
@@ -98,7 +92,7 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub AlarmsAndEvents()
-        Dim f As String = Sample()
+        Dim f As String = Sample
         Dim chNo, startNo, level As Integer, aDate, aTime, aType, aShort, aAct As String
         cd.cDXADVGetAlarmInfo(0, f, 1, chNo, startNo, aDate, aTime, aType, aShort, level, aAct)
         Assert.Equal({3, 9, 2}, {chNo, startNo, level})
@@ -125,7 +119,7 @@ Public Class DXADVTests
     Public Sub BatchInfoAndGroups()
         Dim flag, lot As Integer
         Dim bName, app, c1, c2, c3, sAct, sUser, eAct, eUser, t1, t2, t3, t4, t5, t6, t7, t8, u1, tm1, u2, tm2, u3, tm3 As String
-        Dim rows = cd.cDXADVGetBatchInfo(0, Sample(), flag, bName, lot, app, c1, c2, c3, sAct, sUser, eAct, eUser,
+        Dim rows = cd.cDXADVGetBatchInfo(0, Sample, flag, bName, lot, app, c1, c2, c3, sAct, sUser, eAct, eUser,
                                          t1, t2, t3, t4, t5, t6, t7, t8, u1, tm1, u2, tm2, u3, tm3)
         Assert.Equal({1, 42}, {flag, lot})
         Assert.Equal({"BATCH-0815", "Start ok", "Check done", "Operator", "Widget A", "Early", "[AUTO]"}, {bName, c1, c2, u2, t1, t2, eAct})
@@ -135,7 +129,7 @@ Public Class DXADVTests
         Assert.Equal("Admin", rows(0).sbatchCoomentUser)
 
         Dim gNames(), gChannels() As String, gCounts() As Integer
-        cd.cDXADVGetGroupInfo(0, Sample(), gNames, gCounts, gChannels)
+        cd.cDXADVGetGroupInfo(0, Sample, gNames, gCounts, gChannels)
         Assert.Equal({"Oven", "Energy"}, {gNames(0).Trim(), gNames(1).Trim()})
         Assert.Equal({2, 1}, gCounts)
         Assert.Equal({"1,2,", "101,"}, gChannels)
@@ -144,21 +138,21 @@ Public Class DXADVTests
     <Fact>
     Public Sub LoginUsers()
         Dim names(), ids(), pws() As String
-        Assert.True(cd.cDXADVGetUserInfo(Sample(), names, ids, pws))
+        Assert.True(cd.cDXADVGetUserInfo(Sample, names, ids, pws))
         Assert.Equal({"Admin", "ID01", "secret"}, {names(0), ids(0), pws(0)})
         Assert.Single(names)
     End Sub
 
     <Fact>
     Public Sub LogAndSignatures()
-        Dim logs = cd.cDXADVGetLogInfoEx(0, Sample())
+        Dim logs = cd.cDXADVGetLogInfoEx(0, Sample)
         Assert.Single(logs)
         Assert.Equal({"Login", "Key entry", "Key login", "Terminal 1", "Admin"},
                      {logs(0).sLogAction, logs(0).sLogFactor, logs(0).sLogStr, logs(0).sLogSubStr, logs(0).sLogUser})
         Assert.Equal({17L, 1709287200L, 250L}, {CLng(logs(0).logSerial), logs(0).lTimeInSec, logs(0).lTimeInMSec})
         Assert.Equal(T0.ToLongTimeString & ".250", logs(0).sLogTimeWithMsec)
 
-        Dim signs = cd.cDXADVFAGetSignEx(0, Sample())
+        Dim signs = cd.cDXADVFAGetSignEx(0, Sample)
         Assert.Single(signs)
         Assert.Equal({"Pass", "Admin", "Approved"}, {signs(0).sSignStatus, signs(0).sSignUser, signs(0).sSignComment})
         Assert.Equal(T0.AddSeconds(100).ToShortDateString, signs(0).sSignDate)
@@ -166,11 +160,11 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub CC1Data()
-        Dim points = cd.cDXADVGetCC1Data(0, Sample())
+        Dim points = cd.cDXADVGetCC1Data(0, Sample)
         Assert.Equal(3, points.Count)
         Assert.Equal({1, 1}, {points(1).ChannelNo, points(1).SETCount})
         Assert.Equal({100.0, 100.3}, {points(1).TrueValue, points(1).MeasuredValue})
-        Assert.Empty(cd.cDXADVGetCC1Data(0, Sample(), Nothing, {"1"}))
+        Assert.Empty(cd.cDXADVGetCC1Data(0, Sample, Nothing, {"1"}))
     End Sub
 
     <Fact>
@@ -184,13 +178,13 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub FileElementsAndFileInfo()
-        Dim el As String(,) = cd.cDXADVGetFileElements(0, Sample())
+        Dim el As String(,) = cd.cDXADVGetFileElements(0, Sample)
         Assert.Equal(3, el.GetLength(0))
         Assert.Equal({"2", "CH002", "Pa", "0", "0", "4"}, {el(1, 0), el(1, 1), el(1, 2), el(1, 3), el(1, 4), el(1, 5)})
         Assert.Equal({"101", "2", "1"}, {el(2, 0), el(2, 3), el(2, 4)})
 
         Dim lb As New ListBox
-        Dim info As String(,) = cd.cfkt_ReadDXADVFileInfo(Sample(), lb)
+        Dim info As String(,) = cd.cfkt_ReadDXADVFileInfo(Sample, lb)
         Assert.Equal(info.GetLength(0), lb.Items.Count)
         Assert.Contains("SerialNo: S5A812345", lb.Items.Cast(Of String)())
         Assert.Contains("SampleRate: 1" & gl_sDecSeparator & "000", lb.Items.Cast(Of String)())

@@ -6,15 +6,8 @@ Imports System.IO
 Public Class DXPTests
     Private ReadOnly Api As New cls_data
 
-    Private Shared ReadOnly Sample As String = FindSample()
+    Private Shared ReadOnly Sample As String = SamplePath("dxp.txt")
 
-    Private Shared Function FindSample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        End While
-        Return Path.Combine(d.FullName, "stubs", "samples", "dxp.txt")
-    End Function
 
     ' Local date and time text of 2024-03-05 08:mm:ss, as the readers show it under TZ=UTC.
     Private Shared Function D() As String

@@ -5,17 +5,10 @@ Imports System.IO
 ''' 1 s from 2023-05-10 08:00:00 UTC; channels CH01, CH02, CH101).
 ''' </summary>
 Public Class DXTests
-    Private Shared ReadOnly Sample As String = FindSample()
+    Private Shared ReadOnly Sample As String = SamplePath("dx.txt")
     Private Const T0 As Integer = 1683705600
     Private ReadOnly C As New cls_data
 
-    Private Shared Function FindSample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        Do Until Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        Loop
-        Return Path.Combine(d.FullName, "stubs", "samples", "dx.txt")
-    End Function
 
     ' Date and time texts of sample second s, as the readers format them.
     Private Shared Function D(ByVal s As Integer) As String

@@ -8,15 +8,7 @@ Imports System.IO
 Public Class FX1KTests
     Private ReadOnly cd As New cls_data
 
-    Private Shared ReadOnly Property Sample As String
-        Get
-            Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-            While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
-                d = d.Parent
-            End While
-            Return Path.Combine(d.FullName, "stubs", "samples", "fx1k.txt")
-        End Get
-    End Property
+    Private Shared ReadOnly Sample As String = SamplePath("fx1k.txt")
 
     Private Shared Function At(ByVal sec As Integer) As DateTime
         Return New DateTime(2024, 5, 6, 8, 0, sec, DateTimeKind.Utc).ToLocalTime

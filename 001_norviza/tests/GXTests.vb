@@ -8,15 +8,8 @@ Imports norviza
 ''' </summary>
 Public Class GXTests
     Private ReadOnly Reader As New cls_data
-    Private Shared ReadOnly Sample As String = FindSample()
+    Private Shared ReadOnly Sample As String = SamplePath("gx.txt")
 
-    Private Shared Function FindSample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        End While
-        Return Path.Combine(d.FullName, "stubs", "samples", "gx.txt")
-    End Function
 
     ''' <summary>Local time of a recorder time, as the readers show it.</summary>
     Private Shared Function T(ByVal sec As Integer) As DateTime

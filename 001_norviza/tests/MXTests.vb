@@ -5,15 +5,8 @@ Imports System.IO
 ''' </summary>
 Public Class MXTests
     Private ReadOnly Api As New cls_data
-    Private Shared ReadOnly Sample As String = FindSample()
+    Private Shared ReadOnly Sample As String = SamplePath("mx.txt")
 
-    Private Shared Function FindSample() As String
-        Dim d As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(d.FullName, "stubs"))
-            d = d.Parent
-        End While
-        Return Path.Combine(d.FullName, "stubs", "samples", "mx.txt")
-    End Function
 
     ''' <summary>Local time of a recorder time, as the readers show it.</summary>
     Private Shared Function Local(ByVal sec As Integer, ByVal ms As Integer) As Date
