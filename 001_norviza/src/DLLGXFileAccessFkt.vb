@@ -597,7 +597,6 @@ Partial Module DLLGXFileAccessFkt
         Dim sInfo(,) As String
         Dim sLabels() As String
         Dim sValues() As String
-        Dim iRow As Integer
         Dim lCRCStatus, lMeasChannelCount, lMathChannelCount, lExtChannelCount, lValidDataCount, lTriggerNo, lUserInfo As Integer
         Dim lGroupNum, lChInGrpNum, lAlarmNum, lEventNum, lBlockNum, lAlarmON, lAlarmLevels As Integer
         Dim lStartSerial, lEndSerial, lTimeZone, lLogDigit, lImageNum, lDayLightSettingFlag, lLogNum, lSignatureNum As Integer
@@ -631,15 +630,7 @@ Partial Module DLLGXFileAccessFkt
                                     sStartedBy, sStoppedBy, sStartingCond, sDividingCond, CStr(lGroupNum), sGroupName, CStr(lAlarmNum), _
                                     CStr(lEventNum), CStr(lStartSerial), CStr(lEndSerial), CStr(lTimeZone), CStr(lLogDigit), CStr(lImageNum), _
                                     CStr(lDayLightSettingFlag), CStr(lLogNum), CStr(lSignatureNum), sProcessType, sCalibrationMode}
-100:        sInfo = New String(sLabels.Length - 1, 1) {}
-110:        For iRow = 0 To sLabels.Length - 1
-120:            sInfo(iRow, 0) = sLabels(iRow)
-130:            sInfo(iRow, 1) = sValues(iRow)
-140:            If Not obj_lstview Is Nothing Then
-150:                obj_lstview.Items.Add(sLabels(iRow) & ": " & sValues(iRow))
-                End If
-            Next
-160:
+100:        sInfo = fkt_FileInfoPairs(sLabels, sValues, obj_lstview)
         Catch ex As Exception
 170:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
 180:        Helptext.Append(ex.ToString).AppendLine()

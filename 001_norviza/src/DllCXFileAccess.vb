@@ -838,7 +838,6 @@ Module DllCXFileAccess
                                    "TriggerNo", "UserInfo", "StartUser", "StopUser", "StartedBy", "StoppedBy", "GroupNum", _
                                    "ChInGrpNum", "GroupName", "AlarmNum", "EventNum", "BlockNum", "AlarmON", "AlarmLevels", _
                                    "CtrlEventNum", "PVEventNum"}
-        Dim i As Integer
 
 20:     sbError.Append("DllCXFileAccess.fkt_ReadCXFileInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
@@ -847,12 +846,7 @@ Module DllCXFileAccess
 50:         CXGetInfo(0, sFileName, v(0), v(1), v(2), v(3), v(4), v(5), v(6), v(7), v(8), v(9), v(10), v(11), v(12), v(13), _
                       v(14), v(15), v(16), v(17), v(18), v(19), v(20), v(21), v(22), v(23), v(24), v(25), v(26), v(27), _
                       v(28), v(29), v(30), v(31), v(32))
-60:         ReDim sInfo(sLabels.Length - 1, 1)
-70:         For i = 0 To sLabels.Length - 1
-80:             sInfo(i, 0) = sLabels(i)
-90:             sInfo(i, 1) = CStr(v(i))
-100:            If obj_lstview IsNot Nothing Then obj_lstview.Items.Add(sLabels(i) & ": " & sInfo(i, 1))
-            Next i
+60:         sInfo = fkt_FileInfoPairs(sLabels, v, obj_lstview)
         Catch ex As Exception
 110:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 120:        sbError.Append(ex.ToString()).AppendLine()

@@ -592,7 +592,6 @@ Module DllDXFileAccess
                                    "BatchCommentUser", "BatchCommentTime", "BatchComment1", "BatchComment2", "BatchComment3"}
         Dim v(42) As Object
         Dim arInfo(42, 1) As String
-        Dim i As Integer
 
 20:     sbError.Append("DllDXFileAccess.fkt_ReadDXFileInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
@@ -600,12 +599,7 @@ Module DllDXFileAccess
 50:         DXGetInfo(sFileName, v(0), v(1), v(2), v(3), v(4), v(5), v(6), v(7), v(8), v(9), v(10), v(11), v(12), v(13), _
                       v(14), v(15), v(16), v(17), v(18), v(19), v(20), v(21), v(22), v(23), v(24), v(25), v(26), v(27), v(28), _
                       v(29), v(30), v(31), v(32), v(33), v(34), v(35), v(36), v(37), v(38), v(39), v(40), v(41), v(42))
-60:         For i = 0 To 42
-70:             arInfo(i, 0) = arLabel(i)
-80:             arInfo(i, 1) = CStr(v(i))
-90:             If obj_lstview IsNot Nothing Then obj_lstview.Items.Add(arLabel(i) & ": " & arInfo(i, 1))
-100:        Next i
-110:
+60:         arInfo = fkt_FileInfoPairs(arLabel, v, obj_lstview)
         Catch ex As Exception
 120:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 130:        sbError.Append(ex.ToString()).AppendLine()

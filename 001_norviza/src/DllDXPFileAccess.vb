@@ -427,7 +427,6 @@ Module DllDXPFileAccess
         Dim sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName As String
         Dim sLabels() As String
         Dim sValues() As Object
-        Dim i As Integer
 
 10:     sbError.Append("DllDXPFileAccess.fkt_ReadDXPFileInfo").AppendLine()
 20:     sbError.Append(sFileName).AppendLine()
@@ -444,12 +443,7 @@ Module DllDXPFileAccess
                        sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo,
                        sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, lGroupNum, lChInGrpNum, sGroupName,
                        lAlarmNum, lEventNum, lUserFlag, lAlarmON, lAlarmLevels, lOperatinLogNum}
-70:         ReDim sInfo(UBound(sLabels), 1)
-80:         For i = 0 To UBound(sLabels)
-90:             sInfo(i, 0) = sLabels(i)
-100:            sInfo(i, 1) = CStr(sValues(i))
-110:            If obj_lstview IsNot Nothing Then obj_lstview.Items.Add(sInfo(i, 0) & ": " & sInfo(i, 1))
-            Next i
+70:         sInfo = fkt_FileInfoPairs(sLabels, sValues, obj_lstview)
         Catch ex As Exception
             sub_DXPLogError(sbError, ex, Err.Erl)
         End Try

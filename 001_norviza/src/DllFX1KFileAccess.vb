@@ -667,7 +667,6 @@ Module DllFX1KFileAccess
         Dim sInfo(sLabels.Length - 1, 1) As String
         ' Each output lands in the element of its position; the ByRef conversions copy it back.
         Dim v(sLabels.Length - 1) As Object
-        Dim i As Integer
 
 10:     sbError.Append("DllFX1KFileAccess.fkt_ReadFX1KFileInfo").AppendLine()
 20:     sbError.Append(sFileName).AppendLine()
@@ -675,11 +674,7 @@ Module DllFX1KFileAccess
 40:         FX1KGetInfo(0, sFileName, v(0), v(1), v(2), v(3), v(4), v(5), v(6), v(7), v(8), v(9), v(10), v(11), v(12),
                 v(13), v(14), v(15), v(16), v(17), v(18), v(19), v(20), v(21), v(22), v(23), v(24), v(25), v(26),
                 v(27), v(28), v(29), v(30), v(31), v(32), v(33), v(34), v(35))
-50:         For i = 0 To sLabels.Length - 1
-60:             sInfo(i, 0) = sLabels(i)
-70:             sInfo(i, 1) = v(i) & ""
-80:             If obj_lstview IsNot Nothing Then obj_lstview.Items.Add(sLabels(i) & ": " & sInfo(i, 1))
-            Next i
+50:         sInfo = fkt_FileInfoPairs(sLabels, v, obj_lstview)
         Catch ex As Exception
 100:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 110:        sbError.Append(ex.ToString()).AppendLine()

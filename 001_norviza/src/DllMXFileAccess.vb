@@ -383,7 +383,6 @@ Module DllMXFileAccess
         Dim sStartReason, sStopReason, sCreator, sGroupName, sStartTimeMsec, sEndTimeMsec, sStartTimeEasy, sEndTimeEasy, sStartTimeInSec, sStartTimeInMSec As String
         Dim sLabels() As String
         Dim sValues() As String
-        Dim i As Integer
 
 20:     sbError.Append("DllMXFileAccess.fkt_ReadMXFileInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
@@ -400,14 +399,7 @@ Module DllMXFileAccess
                        sStartDate, sEndDate, sSampleRate, sStartReason, sStopReason, sCreator, CStr(lGroupNum), CStr(lChInGrpNum), sGroupName,
                        CStr(lAlarmNum), CStr(lEventNum), CStr(lUserFlag), CStr(lUnitNum), sStartTimeMsec, sEndTimeMsec, CStr(lRefFileNum), sStartTimeEasy, sEndTimeEasy,
                        sStartTimeInSec, sStartTimeInMSec}
-80:         ReDim sInfo(sLabels.Length - 1, 1)
-90:         For i = 0 To sLabels.Length - 1
-100:            sInfo(i, 0) = sLabels(i)
-110:            sInfo(i, 1) = sValues(i)
-120:            If obj_lstview IsNot Nothing Then
-                    obj_lstview.Items.Add(sLabels(i) & ": " & sValues(i))
-                End If
-            Next i
+80:         sInfo = fkt_FileInfoPairs(sLabels, sValues, obj_lstview)
         Catch ex As Exception
 130:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 140:        sbError.Append(ex.ToString()).AppendLine()

@@ -125,6 +125,22 @@ Module mod_function
     End Function
 #End Region
 
+#Region "File info"
+    ''' <summary>
+    ''' Label/value pairs as a String(n, 1), each value as trimmed text; with a ListBox each pair is
+    ''' also added as a line "label: value". The fkt_Read...FileInfo readers of the families share it.
+    ''' </summary>
+    Friend Function fkt_FileInfoPairs(ByVal sLabels() As String, ByVal oValues() As Object, ByVal obj_lstview As ListBox) As String(,)
+        Dim sInfo(sLabels.Length - 1, 1) As String
+        For i As Integer = 0 To sLabels.Length - 1
+            sInfo(i, 0) = sLabels(i)
+            sInfo(i, 1) = Trim(oValues(i) & "")
+            If obj_lstview IsNot Nothing Then obj_lstview.Items.Add(sInfo(i, 0) & ": " & sInfo(i, 1))
+        Next
+        Return sInfo
+    End Function
+#End Region
+
 #Region "String-Function"
     '30.08.05
     '4.18.00
