@@ -89,9 +89,6 @@ Module DllCXFileAccess
         ByRef level As Integer, ByRef loopNo As Integer, ByRef kind As Integer) As Integer
 #End Region
 
-    ' Allowed characters of texts from the file.
-    Private Const sTextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
-
     ' Work fields named after the native outputs.
     Private startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, crcStatus, trigIdx As Integer
     Private trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum As Integer
@@ -151,12 +148,7 @@ Module DllCXFileAccess
         chUnit.Value = ""
         DllCXGetChannelInfo(lHandleLocal, chIndex, chType, dataType, chname.Value, chTag.Value, chUnit.Value, _
                             decPnt, chMin, chMax, chColor, yAxis, linScl, logMin, logMax)
-        Return fkt_CXText(chname.Value)
-    End Function
-
-    ' A text from the file: the allowed characters, without the buffer's padding.
-    Private Function fkt_CXText(ByVal sText As String) As String
-        Return Trim(DllDXFileAccess.fkt_StrFilter(sText, sTextChars, True))
+        Return fkt_RecorderText(chname.Value)
     End Function
 
     ' Level bits 1, 2, 4, 8 are levels 1 to 4; 16 is the marker 1234 (as in the GX readers).
@@ -250,7 +242,7 @@ Module DllCXFileAccess
 
 70:         serialNo.Value = ""
 80:         DllCXGetCnctInfo(lHandleLocal, serialNo.Value, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt)
-90:         sSerialNo = fkt_CXText(serialNo.Value)
+90:         sSerialNo = fkt_RecorderText(serialNo.Value)
 100:        sTimeCorrect = CStr(timeChangeCnt)
             ' The last hex digit of the file type is the file kind.
 110:        Select Case Right(Hex(fileType), 1)
@@ -270,8 +262,8 @@ Module DllCXFileAccess
 160:        hardName.Value = ""
 170:        fileText.Value = ""
 180:        DllCXGetCommonInfo(lHandleLocal, hardName.Value, fileText.Value, crcStatus)
-190:        sDeviceType = fkt_CXText(hardName.Value)
-200:        sFileMessage = fkt_CXText(fileText.Value)
+190:        sDeviceType = fkt_RecorderText(hardName.Value)
+200:        sFileMessage = fkt_RecorderText(fileText.Value)
 210:        lCRCStatus = crcStatus
 
 220:        DllCXGetSampleDataInfo(lHandleLocal, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
@@ -289,8 +281,8 @@ Module DllCXFileAccess
 320:        startUser.Value = ""
 330:        stopUser.Value = ""
 340:        DllCXGetBatchInfo(lHandleLocal, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
-350:        sStartUser = fkt_CXText(startUser.Value)
-360:        sStopUser = fkt_CXText(stopUser.Value)
+350:        sStartUser = fkt_RecorderText(startUser.Value)
+360:        sStopUser = fkt_RecorderText(stopUser.Value)
 370:        sStartedBy = fkt_CXStartStop(startAction, False)
 380:        sStoppedBy = fkt_CXStartStop(stopAction, True)
 
@@ -302,7 +294,7 @@ Module DllCXFileAccess
 440:            groupName.Value = ""
 450:            DllCXGetGroupInfo(lHandleLocal, i, groupName.Value, channelNumInGroup, groupNo, groupValidFlag)
 460:            If groupValidFlag <> 0 Then
-470:                sGroupName = sGroupName & fkt_CXText(groupName.Value) & " [" & CStr(channelNumInGroup) & "]  "
+470:                sGroupName = sGroupName & fkt_RecorderText(groupName.Value) & " [" & CStr(channelNumInGroup) & "]  "
                 End If
             Next i
 
@@ -358,8 +350,8 @@ Module DllCXFileAccess
 70:         startUser.Value = ""
 80:         stopUser.Value = ""
 90:         DllCXGetBatchInfo(lHandleLocal, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
-100:        sBatchStartUser = fkt_CXText(startUser.Value)
-110:        sBatchStopUser = fkt_CXText(stopUser.Value)
+100:        sBatchStartUser = fkt_RecorderText(startUser.Value)
+110:        sBatchStopUser = fkt_RecorderText(stopUser.Value)
 120:        sBatchstartAction = fkt_CXStartStop(startAction, False)
 130:        sBatchstopAction = fkt_CXStartStop(stopAction, True)
 140:        lBatchFlag = batchValidFlag
@@ -367,17 +359,17 @@ Module DllCXFileAccess
 150:        batchName.Value = ""
 160:        batchApplication.Value = ""
 170:        DllCXGetBatchNames(lHandleLocal, batchName.Value, lotNo, batchApplication.Value)
-180:        sBatchName = fkt_CXText(batchName.Value)
+180:        sBatchName = fkt_RecorderText(batchName.Value)
 190:        lBatchNo = lotNo
-200:        sBatchApplication = fkt_CXText(batchApplication.Value)
+200:        sBatchApplication = fkt_RecorderText(batchApplication.Value)
 
 210:        For i = 0 To 2
 220:            batchLevel.Value = ""
 230:            DllCXGetBatchLevel(lHandleLocal, i, batchLevel.Value)
 240:            Select Case i
-                    Case 0 : sBatchLevel1 = fkt_CXText(batchLevel.Value)
-                    Case 1 : sBatchLevel2 = fkt_CXText(batchLevel.Value)
-                    Case 2 : sBatchLevel3 = fkt_CXText(batchLevel.Value)
+                    Case 0 : sBatchLevel1 = fkt_RecorderText(batchLevel.Value)
+                    Case 1 : sBatchLevel2 = fkt_RecorderText(batchLevel.Value)
+                    Case 2 : sBatchLevel3 = fkt_RecorderText(batchLevel.Value)
                 End Select
             Next i
 
@@ -391,8 +383,8 @@ Module DllCXFileAccess
 320:                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtTime, "", "", "")
 330:                oRow = New cls_ListBatchData
 340:                oRow.lBatchCommentNo = i + 1
-350:                oRow.sBatchComment = fkt_CXText(comment.Value)
-360:                oRow.sbatchCoomentUser = fkt_CXText(userName.Value)
+350:                oRow.sBatchComment = fkt_RecorderText(comment.Value)
+360:                oRow.sbatchCoomentUser = fkt_RecorderText(userName.Value)
 370:                oRow.sBatchCommentDate = dtTime.ToShortDateString
 380:                oRow.sBatchCommentTime = dtTime.ToLongTimeString
 390:                oRow.lBatchCommentTimeInSec = CmtTime
@@ -436,8 +428,8 @@ Module DllCXFileAccess
             End If
 70:         sChannelName = fkt_CXReadChannel(lHandleLocal, chIndex)
 80:         iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
-90:         sChannelTag = fkt_CXText(chTag.Value)
-100:        sChannelUnit = fkt_CXText(chUnit.Value)
+90:         sChannelTag = fkt_RecorderText(chTag.Value)
+100:        sChannelUnit = fkt_RecorderText(chUnit.Value)
 110:        lChannelType = chType
 120:        lChannelDataType = dataType
 130:        lChannelDecPoint = decPnt
@@ -482,7 +474,7 @@ Module DllCXFileAccess
 100:            sName = fkt_CXReadChannel(lHandleLocal, x)
 110:            sElements(x, 0) = CStr(Val(DllDXFileAccess.fkt_StrFilter(sName, "0123456789", True)))
 120:            sElements(x, 1) = sName
-130:            sElements(x, 2) = fkt_CXText(chUnit.Value)
+130:            sElements(x, 2) = fkt_RecorderText(chUnit.Value)
 140:            sElements(x, 3) = CStr(decPnt)
 150:            sElements(x, 4) = CStr(dataType)
 160:            sElements(x, 5) = CStr(linScl)
@@ -632,8 +624,8 @@ Module DllCXFileAccess
 90:         DllCXGetMessage(lHandleLocal, EventNo, dataIdx, userName.Value, msgNo, msgStr.Value, action, groupNo, msgTime, msgmsec)
 100:        lEventScanNo = dataIdx
 110:        lEventMessageNo = msgNo + 1
-120:        sEventStr = fkt_CXText(msgStr.Value)
-130:        sEventUser = fkt_CXText(userName.Value)
+120:        sEventStr = fkt_RecorderText(msgStr.Value)
+130:        sEventUser = fkt_RecorderText(userName.Value)
 140:        sEventDataType = fkt_CXUserAction(action)
 150:        lEventGroupNo = groupNo
 160:        DisplayTimeCX(msgTime, msgmsec, "", sEventDate, sEventTime)
@@ -676,8 +668,8 @@ Module DllCXFileAccess
 130:            oEvent.EventNo = ia
 140:            oEvent.lEventScanNo = dataIdx
 150:            oEvent.lEventMessageNo = msgNo + 1
-160:            oEvent.sEventStr = fkt_CXText(msgStr.Value)
-170:            oEvent.sEventUser = fkt_CXText(userName.Value)
+160:            oEvent.sEventStr = fkt_RecorderText(msgStr.Value)
+170:            oEvent.sEventUser = fkt_RecorderText(userName.Value)
 180:            oEvent.lEventUserInfo = action
 190:            oEvent.sEventActDataType = fkt_CXUserAction(action)
 200:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, "", "", "")
@@ -892,10 +884,10 @@ Module DllCXFileAccess
 170:        sCtrlModeProgExsit = IIf(iFlags(6) <> 0, "ON", "OFF")
 180:        sCtrlModeRun = IIf(iFlags(7) <> 0, "RUN", "STOP")
 190:        sCtrlModeRemote = IIf(iFlags(8) <> 0, "REMOTE", "LOCAL")
-200:        sCtrlModeChangeMode = fkt_CXText(modeText.Value)
-210:        sCtrlModeStatus = fkt_CXText(statusText.Value)
-220:        sCtrlModeTag = fkt_CXText(chTag.Value)
-230:        sCtrModeComment = fkt_CXText(comment.Value)
+200:        sCtrlModeChangeMode = fkt_RecorderText(modeText.Value)
+210:        sCtrlModeStatus = fkt_RecorderText(statusText.Value)
+220:        sCtrlModeTag = fkt_RecorderText(chTag.Value)
+230:        sCtrModeComment = fkt_RecorderText(comment.Value)
 240:        If lhandle = 0 Then
                 DllCXcloseReadFile(lHandleLocal)
             End If
@@ -970,7 +962,7 @@ Module DllCXFileAccess
 120:                ReDim Preserve arGroupName(i)
 130:                ReDim Preserve arGroupChannelCount(i)
 140:                ReDim Preserve arGroupChannel(i)
-150:                arGroupName(i) = fkt_CXText(groupName.Value)
+150:                arGroupName(i) = fkt_RecorderText(groupName.Value)
 160:                arGroupChannelCount(i) = channelNumInGroup
 170:                arGroupChannel(i) = ""
 180:                For j = 0 To channelNumInGroup - 1

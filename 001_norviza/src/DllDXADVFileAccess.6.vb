@@ -36,8 +36,6 @@ Partial Module DllDXADVFileAccess
     Private lotNo As Integer
     Private lotNoDigit As Integer
 
-    Private Const sAllowedChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
-
     ''' <summary>
     ''' Reads the settings of channel chIndex (0-based). With lhandle 0 the file is opened and closed
     ''' here. Errors are logged and not rethrown.
@@ -63,10 +61,10 @@ Partial Module DllDXADVFileAccess
 90:         Unit.Value = ""
 100:        DllDXADVGetChannelInfo(lhandleShort, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value,
                                    decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
-110:        sChannelName = Trim(DllDXFileAccess.fkt_StrFilter(chname.Value, sAllowedChars, True))
+110:        sChannelName = fkt_RecorderText(chname.Value)
 120:        iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
-130:        sChannelTag = Trim(DllDXFileAccess.fkt_StrFilter(tag.Value, sAllowedChars, True))
-140:        sChannelUnit = Trim(DllDXFileAccess.fkt_StrFilter(Unit.Value, sAllowedChars, True))
+130:        sChannelTag = fkt_RecorderText(tag.Value)
+140:        sChannelUnit = fkt_RecorderText(Unit.Value)
 150:        lChannelType = chType
 160:        lChannelDataType = dataType
 170:        lChannelDecPoint = decPnt
@@ -124,8 +122,8 @@ Partial Module DllDXADVFileAccess
 70:         startUser.Value = ""
 80:         stopUser.Value = ""
 90:         DllDXADVGetBatchInfo(lhandleShort, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
-100:        sBatchStartUser = Trim(DllDXFileAccess.fkt_StrFilter(startUser.Value, sAllowedChars, True))
-110:        sBatchStopUser = Trim(DllDXFileAccess.fkt_StrFilter(stopUser.Value, sAllowedChars, True))
+100:        sBatchStartUser = fkt_RecorderText(startUser.Value)
+110:        sBatchStopUser = fkt_RecorderText(stopUser.Value)
             ' The same code tables as DXADVGetInfo: code 0 is "[USER]" at the start, "[AUTO]" at the stop.
 120:        Select Case startAction
                 Case 0 : sBatchstartAction = "[USER]"
@@ -148,7 +146,7 @@ Partial Module DllDXADVFileAccess
 140:        lBatchFlag = batchValidFlag
 150:        batchName.Value = ""
 160:        DllDXADVGetBatchNames(lhandleShort, batchName.Value, lotNo, lotNoDigit)
-170:        sBatchName = Trim(DllDXFileAccess.fkt_StrFilter(batchName.Value, sAllowedChars, True))
+170:        sBatchName = fkt_RecorderText(batchName.Value)
 180:        lBatchNo = lotNo
 
 190:        If batchValidFlag <> 0 Then
@@ -157,8 +155,8 @@ Partial Module DllDXADVFileAccess
 220:                comment.Value = ""
 230:                DllDXADVGetBatchComment(lhandleShort, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
 240:                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtComment, "", "", "")
-250:                sComment = Trim(DllDXFileAccess.fkt_StrFilter(comment.Value, sAllowedChars, True))
-260:                sBatchCMMTusername = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, sAllowedChars, True))
+250:                sComment = fkt_RecorderText(comment.Value)
+260:                sBatchCMMTusername = fkt_RecorderText(userName.Value)
 270:                LLstLotData = New cls_ListBatchData
 280:                LLstLotData.lBatchLotNo = lotNo
 290:                LLstLotData.lBatchLotNoDigit = lotNoDigit
@@ -193,14 +191,14 @@ Partial Module DllDXADVFileAccess
 430:                title.Value = ""
 440:                text.Value = ""
 450:                DllDXADVGetBatchDescription(lhandleShort, i, title.Value, text.Value)
-460:                sText = Trim(DllDXFileAccess.fkt_StrFilter(text.Value, sAllowedChars, True))
+460:                sText = fkt_RecorderText(text.Value)
 470:                LLstLotData = New cls_ListBatchData
 480:                LLstLotData.lBatchLotNo = lotNo
 490:                LLstLotData.lBatchLotNoDigit = lotNoDigit
 500:                LLstLotData.sBatchName = sBatchName
 510:                LLstLotData.lBatchTextNo = i + 1
 520:                LLstLotData.sbatchText = sText
-530:                LLstLotData.sBatchTextTitel = Trim(DllDXFileAccess.fkt_StrFilter(title.Value, sAllowedChars, True))
+530:                LLstLotData.sBatchTextTitel = fkt_RecorderText(title.Value)
 540:                LLstLot.Add(LLstLotData)
 550:                Select Case i
                         Case 0 : sBatchText1 = sText
@@ -250,10 +248,10 @@ Partial Module DllDXADVFileAccess
 90:         For i = 0 To totalNum - 1
 100:            DllDXADVGetChannelInfo(lhandleShort, i, chType, dataType, chname.Value, tag.Value, Unit.Value,
                                        decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
-110:            sChannelName = Trim(DllDXFileAccess.fkt_StrFilter(chname.Value, sAllowedChars, True))
+110:            sChannelName = fkt_RecorderText(chname.Value)
 120:            sElements(i, 0) = CStr(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 130:            sElements(i, 1) = sChannelName
-140:            sElements(i, 2) = Trim(DllDXFileAccess.fkt_StrFilter(Unit.Value, sAllowedChars, True))
+140:            sElements(i, 2) = fkt_RecorderText(Unit.Value)
 150:            sElements(i, 3) = CStr(decPnt)
 160:            sElements(i, 4) = CStr(dataType)
 170:            sElements(i, 5) = CStr(linScl)
@@ -365,9 +363,9 @@ Partial Module DllDXADVFileAccess
 130:                loginPassword.Value = ""
 140:                DllDXADVGetLoginUserInfo(lhandleShort, i, loginMode, signinAuth, loginUserName.Value, loginUserID.Value,
                                              loginPassword.Value, pwdStatus, accountStatus, accountLevel)
-150:                sUserName(i) = Trim(DllDXFileAccess.fkt_StrFilter(loginUserName.Value, sAllowedChars, True))
-160:                sUserID(i) = Trim(DllDXFileAccess.fkt_StrFilter(loginUserID.Value, sAllowedChars, True))
-170:                sUserPW(i) = Trim(DllDXFileAccess.fkt_StrFilter(loginPassword.Value, sAllowedChars, True))
+150:                sUserName(i) = fkt_RecorderText(loginUserName.Value)
+160:                sUserID(i) = fkt_RecorderText(loginUserID.Value)
+170:                sUserPW(i) = fkt_RecorderText(loginPassword.Value)
 180:            Next i
 190:            DllDXADVCloseFile(lhandleShort)
 200:            bRead = True
@@ -429,7 +427,7 @@ Partial Module DllDXADVFileAccess
                     ' A local serial: this call writes its serial ByRef as well.
 150:                DllDXADVGetSubLogInfo(intern_Handle, ia, ja, subSerial, subLogString.Value)
 160:                oListLog.sLogSubStr = oListLog.sLogSubStr & IIf(ja = 0, "", " | ") &
-                                          Trim(DllDXFileAccess.fkt_StrFilter(subLogString.Value, sAllowedChars, True))
+                                          fkt_RecorderText(subLogString.Value)
 170:            Next ja
 180:            oListLog.LogNo = ia
 190:            oListLog.logSerial = logSerial
@@ -446,8 +444,8 @@ Partial Module DllDXADVFileAccess
                 End Select
 220:            oListLog.lLogAction = action
 230:            oListLog.sLogAction = fkt_LogExecText(action)
-240:            oListLog.sLogStr = Trim(DllDXFileAccess.fkt_StrFilter(actionInfoString.Value, sAllowedChars, True))
-250:            oListLog.sLogUser = Trim(DllDXFileAccess.fkt_StrFilter(logUserName.Value, sAllowedChars, True))
+240:            oListLog.sLogStr = fkt_RecorderText(actionInfoString.Value)
+250:            oListLog.sLogUser = fkt_RecorderText(logUserName.Value)
 260:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(logTime, logmsec, dtLog, "", "", "")
 270:            oListLog.sLogDate = dtLog.ToShortDateString
 280:            oListLog.sLogTime = dtLog.ToLongTimeString
@@ -501,8 +499,8 @@ Partial Module DllDXADVFileAccess
                     Case DLLDXADV_SignStatus_Fail : oListSign.sSignStatus = "Fail"
                     Case Else : oListSign.sSignStatus = "unknown"
                 End Select
-160:            oListSign.sSignComment = Trim(DllDXFileAccess.fkt_StrFilter(signComment.Value, sAllowedChars, True))
-170:            oListSign.sSignUser = Trim(DllDXFileAccess.fkt_StrFilter(signUserName.Value, sAllowedChars, True))
+160:            oListSign.sSignComment = fkt_RecorderText(signComment.Value)
+170:            oListSign.sSignUser = fkt_RecorderText(signUserName.Value)
 180:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(signTime, signmsec, dtSign, "", "", "")
 190:            oListSign.sSignDate = dtSign.ToShortDateString
 200:            oListSign.sSignTime = dtSign.ToLongTimeString
@@ -556,7 +554,7 @@ Partial Module DllDXADVFileAccess
 100:        For ia = 0 To totalNum - 1
 110:            DllDXADVGetChannelInfo(intern_Handle, ia, chType, dataType, chname.Value, tag.Value, Unit.Value,
                                        decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
-120:            sChannelNo = CStr(Val(DllDXFileAccess.fkt_StrFilter(DllDXFileAccess.fkt_StrFilter(chname.Value, sAllowedChars, True), "0123456789", True)))
+120:            sChannelNo = CStr(Val(DllDXFileAccess.fkt_StrFilter(DllDXFileAccess.fkt_StrFilter(chname.Value, sRecorderTextChars, True), "0123456789", True)))
 130:            If lInclude Is Nothing And lExclude Is Nothing Then
                     bTake = (chType = DLLDXADV_FData_measCh)
                 Else

@@ -16,6 +16,19 @@ Module DllDXFileAccess
     End Function
 
     ''' <summary>
+    ''' The characters the readers keep of a text from a recorder's library.
+    ''' </summary>
+    Friend Const sRecorderTextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
+
+    ''' <summary>
+    ''' A text from a recorder's library as the readers hand it out: only sRecorderTextChars,
+    ''' without the padding.
+    ''' </summary>
+    Friend Function fkt_RecorderText(ByVal sText As String) As String
+        Return Trim(fkt_StrFilter(sText, sRecorderTextChars, True))
+    End Function
+
+    ''' <summary>
     ''' The text up to its first NUL character.
     ''' </summary>
     Friend Function fkt_TrimNull(ByRef sValue As String) As String
@@ -45,7 +58,6 @@ Module DllDXFileAccess
     ' DXGetMeasDataEx take a handle: 0 opens the file by name and closes it again, any other handle
     ' is used and left open. Errors are logged, never rethrown.
 
-    Private Const DX_TextChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
 
     Friend Declare Function DllDXopenReadFile Lib "DllDXFileAccess" (ByVal Filename As String, ByRef Handle As Integer) As Integer
     Friend Declare Sub DllDXcloseReadFile Lib "DllDXFileAccess" (ByRef Handle As Integer)
@@ -333,7 +345,7 @@ Module DllDXFileAccess
 
 60:         serialNo.Value = ""
 70:         DllDXGetCnctInfo(lhandle, serialNo.Value, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor)
-80:         sSerialNo = Trim(fkt_StrFilter(serialNo.Value, DX_TextChars, True))
+80:         sSerialNo = fkt_RecorderText(serialNo.Value)
 90:         ' The last hex digit of the file type tells an event file (1) from a display file (2).
             Select Case Right(Hex(fileType), 1)
                 Case "1"
@@ -355,8 +367,8 @@ Module DllDXFileAccess
 170:        hardName.Value = ""
 180:        fileText.Value = ""
 190:        DllDXGetCommonInfo(lhandle, hardName.Value, fileText.Value, crcStatus)
-200:        sDeviceType = Trim(fkt_StrFilter(hardName.Value, DX_TextChars, True))
-210:        sFileMessage = Trim(fkt_StrFilter(fileText.Value, DX_TextChars, True))
+200:        sDeviceType = fkt_RecorderText(hardName.Value)
+210:        sFileMessage = fkt_RecorderText(fileText.Value)
 220:        lCRCStatus = crcStatus
 
 230:        DllDXGetSampleDataInfo(lhandle, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
@@ -382,7 +394,7 @@ Module DllDXFileAccess
 400:            groupName.Value = ""
 410:            DllDXGetGroupInfo(lhandle, i, groupName.Value, channelNumInGroup, groupNo, groupValidFlag)
 420:            If groupValidFlag <> 0 Then
-                    sGroupName = sGroupName & Trim(fkt_StrFilter(groupName.Value, DX_TextChars, True)) & " [" & CStr(channelNumInGroup) & "]  "
+                    sGroupName = sGroupName & fkt_RecorderText(groupName.Value) & " [" & CStr(channelNumInGroup) & "]  "
                 End If
 430:        Next i
 
@@ -392,8 +404,8 @@ Module DllDXFileAccess
 460:        startUser.Value = ""
 470:        stopUser.Value = ""
 480:        DllDXGetBatchInfo(lhandle, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
-490:        sStartUser = Trim(fkt_StrFilter(startUser.Value, DX_TextChars, True))
-500:        sStopUser = Trim(fkt_StrFilter(stopUser.Value, DX_TextChars, True))
+490:        sStartUser = fkt_RecorderText(startUser.Value)
+500:        sStopUser = fkt_RecorderText(stopUser.Value)
 510:        sStartedBy = fkt_DXAction(startAction, True)
 520:        sStoppedBy = fkt_DXAction(stopAction, False)
 530:        lBatchFlag = batchValidFlag
@@ -403,11 +415,11 @@ Module DllDXFileAccess
 560:        batchSupervisor.Value = ""
 570:        batchManager.Value = ""
 580:        DllDXGetBatchNames(lhandle, batchName.Value, lotNo, batchApplication.Value, batchSupervisor.Value, batchManager.Value)
-590:        sBatchName = Trim(fkt_StrFilter(batchName.Value, DX_TextChars, True))
+590:        sBatchName = fkt_RecorderText(batchName.Value)
 600:        lBatchNo = lotNo
-610:        sBatchApplication = Trim(fkt_StrFilter(batchApplication.Value, DX_TextChars, True))
-620:        sBatchSupervisor = Trim(fkt_StrFilter(batchSupervisor.Value, DX_TextChars, True))
-630:        sBatchManager = Trim(fkt_StrFilter(batchManager.Value, DX_TextChars, True))
+610:        sBatchApplication = fkt_RecorderText(batchApplication.Value)
+620:        sBatchSupervisor = fkt_RecorderText(batchSupervisor.Value)
+630:        sBatchManager = fkt_RecorderText(batchManager.Value)
 
 640:        ' Three comment lines; the user and time of the first stand for the header.
             For i = 0 To 2
@@ -418,14 +430,14 @@ Module DllDXFileAccess
 690:            DllDXGetBatchComment(lhandle, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
 700:            Select Case i
                     Case 0
-                        sBatchComment1 = Trim(fkt_StrFilter(comment.Value, DX_TextChars, True))
-                        sBatchCommentUser = Trim(fkt_StrFilter(userName.Value, DX_TextChars, True))
+                        sBatchComment1 = fkt_RecorderText(comment.Value)
+                        sBatchCommentUser = fkt_RecorderText(userName.Value)
                         DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtTime, sDate, sBatchCommentTime, sTimeMsec)
                         sBatchCommentTime = sDate & " " & sBatchCommentTime
                     Case 1
-                        sBatchComment2 = Trim(fkt_StrFilter(comment.Value, DX_TextChars, True))
+                        sBatchComment2 = fkt_RecorderText(comment.Value)
                     Case 2
-                        sBatchComment3 = Trim(fkt_StrFilter(comment.Value, DX_TextChars, True))
+                        sBatchComment3 = fkt_RecorderText(comment.Value)
                 End Select
 710:        Next i
 
@@ -461,10 +473,10 @@ Module DllDXFileAccess
 90:         DllDXGetChannelInfo(lhandle, chIndex, chType, chName.Value, chTag.Value, chUnit.Value, decPnt, chMin, chMax, chColor, yAxis, linScl, logMin, logMax)
 100:        DllDXcloseReadFile(lhandle)
 
-110:        sChannelName = Trim(fkt_StrFilter(chName.Value, DX_TextChars, True))
+110:        sChannelName = fkt_RecorderText(chName.Value)
 120:        iChannelNo = CShort(Val(fkt_StrFilter(sChannelName, "0123456789", True)))
-130:        sChannelTag = Trim(fkt_StrFilter(chTag.Value, DX_TextChars, True))
-140:        sChannelUnit = Trim(fkt_StrFilter(chUnit.Value, DX_TextChars, True))
+130:        sChannelTag = fkt_RecorderText(chTag.Value)
+140:        sChannelUnit = fkt_RecorderText(chUnit.Value)
 150:        lChannelType = chType
 160:        lChannelDecPoint = decPnt
 170:        lChannelColor = chColor
@@ -504,10 +516,10 @@ Module DllDXFileAccess
 100:            chName.Value = ""
 110:            chUnit.Value = ""
 120:            DllDXGetChannelInfo(lhandle, i, chType, chName.Value, chTag.Value, chUnit.Value, decPnt, chMin, chMax, chColor, yAxis, linScl, logMin, logMax)
-130:            sName = Trim(fkt_StrFilter(chName.Value, DX_TextChars, True))
+130:            sName = fkt_RecorderText(chName.Value)
 140:            arElements(i, 0) = CStr(Val(fkt_StrFilter(sName, "0123456789", True)))
 150:            arElements(i, 1) = sName
-160:            arElements(i, 2) = Trim(fkt_StrFilter(chUnit.Value, DX_TextChars, True))
+160:            arElements(i, 2) = fkt_RecorderText(chUnit.Value)
 170:            arElements(i, 3) = CStr(decPnt)
 180:            arElements(i, 4) = CStr(linScl)
 190:        Next i
@@ -633,8 +645,8 @@ Module DllDXFileAccess
 100:        lEventScanNo = dataIdx
 110:        ' msgNo is zero-based in the file, the number shown one-based.
             lEventMessageNo = msgNo + 1
-120:        sEventStr = Trim(fkt_StrFilter(msgStr.Value, DX_TextChars, True))
-130:        sEventUser = Trim(fkt_StrFilter(userName.Value, DX_TextChars, True))
+120:        sEventStr = fkt_RecorderText(msgStr.Value)
+130:        sEventUser = fkt_RecorderText(userName.Value)
 140:        lEventUserInfo = msgAction
 150:        sEventDataType = fkt_DXEventType(msgAction)
 160:        DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, sEventDate, sEventTime, sTimeMsec)
@@ -676,8 +688,8 @@ Module DllDXFileAccess
 140:            aEvent.EventNo = ia
 150:            aEvent.lEventScanNo = dataIdx
 160:            aEvent.lEventMessageNo = msgNo + 1
-170:            aEvent.sEventStr = Trim(fkt_StrFilter(msgStr.Value, DX_TextChars, True))
-180:            aEvent.sEventUser = Trim(fkt_StrFilter(userName.Value, DX_TextChars, True))
+170:            aEvent.sEventStr = fkt_RecorderText(msgStr.Value)
+180:            aEvent.sEventUser = fkt_RecorderText(userName.Value)
 190:            aEvent.lEventUserInfo = msgAction
 200:            aEvent.sEventActDataType = fkt_DXEventType(msgAction)
 210:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, aEvent.sEventDate, aEvent.sEventTime, aEvent.sEventTimeWithMsec)
@@ -769,7 +781,7 @@ Module DllDXFileAccess
 110:            DllDXGetAlarmEventData(intern_Handle, ia, chIdx, alarmLevel, alarmType, alarmStartNo, alarmStartTime, alarmStartmsec, alarmEndNo, alarmEndTime, alarmEndmsec)
 120:            chName.Value = ""
 130:            DllDXGetChannelInfo(intern_Handle, chIdx, chType, chName.Value, chTag.Value, chUnit.Value, decPnt, chMin, chMax, chColor, yAxis, linScl, logMin, logMax)
-140:            aAlarm.sAlarmChannelName = Trim(fkt_StrFilter(chName.Value, DX_TextChars, True))
+140:            aAlarm.sAlarmChannelName = fkt_RecorderText(chName.Value)
 150:            aAlarm.lAlarmChannelNo = CInt(Val(fkt_StrFilter(aAlarm.sAlarmChannelName, "0123456789", True)))
 160:            aAlarm.lAlarmLevel = fkt_DXAlarmLevel(alarmLevel)
 170:            aAlarm.lAlarmStartNo = alarmStartNo
@@ -828,7 +840,7 @@ Module DllDXFileAccess
 140:                ReDim Preserve arGroupName(k)
 150:                ReDim Preserve arGroupChannelCount(k)
 160:                ReDim Preserve arGroupChannel(k)
-170:                arGroupName(k) = Trim(fkt_StrFilter(groupName.Value, DX_TextChars, True))
+170:                arGroupName(k) = fkt_RecorderText(groupName.Value)
 180:                arGroupChannelCount(k) = channelNumInGroup
 190:                arGroupChannel(k) = ""
 200:                For j = 0 To channelNumInGroup - 1

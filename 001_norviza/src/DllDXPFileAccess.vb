@@ -23,11 +23,6 @@ Module DllDXPFileAccess
     Private Const DllDXP_SignStatus_Fail As Integer = 1
 
     ''' <summary>
-    ''' The characters the texts from the library keep.
-    ''' </summary>
-    Private Const DllDXP_Chars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
-
-    ''' <summary>
     ''' Unlike DXADV, the file type comes back before the handle.
     ''' </summary>
     Friend Declare Function DllDXPopenReadFile Lib "DllDXPFileAccess" (ByVal Filename As String, ByRef fileType As Integer, ByRef Handle As Integer) As Integer
@@ -155,13 +150,6 @@ Module DllDXPFileAccess
     End Function
 
     ''' <summary>
-    ''' A text from the library: the allowed characters, without the buffer's padding.
-    ''' </summary>
-    Private Function fkt_DXPText(ByVal sValue As String) As String
-        Return Trim(DllDXFileAccess.fkt_StrFilter(sValue, DllDXP_Chars, True))
-    End Function
-
-    ''' <summary>
     ''' Logs an error of a reader with the last numeric label passed.
     ''' </summary>
     Private Sub sub_DXPLogError(ByVal sb As StringBuilder, ByVal ex As Exception, ByVal lErl As Integer)
@@ -275,7 +263,7 @@ Module DllDXPFileAccess
             Else
                 sFileType = "?:" & fileType
             End If
-90:         sSerialNo = fkt_DXPText(dxpSerialNo.Value)
+90:         sSerialNo = fkt_RecorderText(dxpSerialNo.Value)
 100:        sTimeCorrect = CStr(timeChangeCnt)
 110:        sStartingCond = fkt_DXPFactorText(startFactor, "Restart after Black Out")
 120:        sDividingCond = fkt_DXPFactorText(endFactor, "Black Out")
@@ -285,8 +273,8 @@ Module DllDXPFileAccess
 150:        dxpHardName.Value = ""
 160:        dxpFileText.Value = ""
 170:        DllDXPGetCommonInfo(lhandleInt, dxpHardName.Value, dxpFileText.Value, crcStatus, userFlag)
-180:        sDeviceType = fkt_DXPText(dxpHardName.Value)
-190:        sFileMessage = fkt_DXPText(dxpFileText.Value)
+180:        sDeviceType = fkt_RecorderText(dxpHardName.Value)
+190:        sFileMessage = fkt_RecorderText(dxpFileText.Value)
 200:        lCRCStatus = crcStatus
 210:        lUserFlag = userFlag
 
@@ -307,8 +295,8 @@ Module DllDXPFileAccess
 330:        lUserInfo = startAction
 340:        sStartedBy = fkt_DXPActionText(startAction, "[USER]")
 350:        sStoppedBy = fkt_DXPActionText(stopAction, "[AUTO]")
-360:        sStartUser = fkt_DXPText(dxpStartUser.Value)
-370:        sStopUser = fkt_DXPText(dxpStopUser.Value)
+360:        sStartUser = fkt_RecorderText(dxpStartUser.Value)
+370:        sStopUser = fkt_RecorderText(dxpStopUser.Value)
 
 380:        DllDXPGetChannelNumInfo(lhandleInt, totalNum, measChNum, mathChNum)
 390:        lMeasChannelCount = measChNum
@@ -322,7 +310,7 @@ Module DllDXPFileAccess
 460:            dxpName.Value = ""
 470:            DllDXPGetGroupInfo(lhandleInt, i, dxpName.Value, channelNum, groupValidFlag)
 480:            If groupValidFlag <> 0 Then
-                    sGroupName = sGroupName & fkt_DXPText(dxpName.Value) & " [" & CStr(channelNum) & "]  "
+                    sGroupName = sGroupName & fkt_RecorderText(dxpName.Value) & " [" & CStr(channelNum) & "]  "
                 End If
             Next i
 
@@ -358,10 +346,10 @@ Module DllDXPFileAccess
 70:         dxpTag.Value = ""
 80:         dxpUnit.Value = ""
 90:         DllDXPGetChannelInfo(lhandleInt, chIndex, chType, dxpName.Value, dxpTag.Value, dxpUnit.Value, decPnt, min, max, color, yAxis, linScl, logMin, logMax)
-100:        sChannelName = fkt_DXPText(dxpName.Value)
+100:        sChannelName = fkt_RecorderText(dxpName.Value)
 110:        iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
-120:        sChannelTag = fkt_DXPText(dxpTag.Value)
-130:        sChannelUnit = fkt_DXPText(dxpUnit.Value)
+120:        sChannelTag = fkt_RecorderText(dxpTag.Value)
+130:        sChannelUnit = fkt_RecorderText(dxpUnit.Value)
 140:        lChannelType = chType
 150:        lChannelDecPoint = decPnt
 160:        lChannelColor = color
@@ -402,8 +390,8 @@ Module DllDXPFileAccess
 110:            dxpUnit.Value = ""
 120:            DllDXPGetChannelInfo(lhandleInt, i, chType, dxpName.Value, dxpTag.Value, dxpUnit.Value, decPnt, min, max, color, yAxis, linScl, logMin, logMax)
 130:            sElements(i, 0) = CStr(i)
-140:            sElements(i, 1) = fkt_DXPText(dxpName.Value)
-150:            sElements(i, 2) = fkt_DXPText(dxpUnit.Value)
+140:            sElements(i, 1) = fkt_RecorderText(dxpName.Value)
+150:            sElements(i, 2) = fkt_RecorderText(dxpUnit.Value)
 160:            sElements(i, 3) = CStr(decPnt)
 170:            sElements(i, 4) = CStr(linScl)
             Next i
@@ -480,11 +468,11 @@ Module DllDXPFileAccess
 90:         dxpManager.Value = ""
 100:        DllDXPGetBatchInfo(lhandleInt, batchFlag, dxpBatchName.Value, lotNo, dxpApplication.Value, dxpSupervisor.Value, dxpManager.Value, commentNum)
 110:        lBatchFlag = batchFlag
-120:        sBatchName = fkt_DXPText(dxpBatchName.Value)
+120:        sBatchName = fkt_RecorderText(dxpBatchName.Value)
 130:        lBatchNo = lotNo
-140:        sBatchApplication = fkt_DXPText(dxpApplication.Value)
-150:        sBatchSupervisor = fkt_DXPText(dxpSupervisor.Value)
-160:        sBatchManager = fkt_DXPText(dxpManager.Value)
+140:        sBatchApplication = fkt_RecorderText(dxpApplication.Value)
+150:        sBatchSupervisor = fkt_RecorderText(dxpSupervisor.Value)
+160:        sBatchManager = fkt_RecorderText(dxpManager.Value)
 170:        If batchFlag <> 0 Then
 180:            lCommentNumbers = commentNum
 190:            For i = 0 To commentNum - 1
@@ -492,8 +480,8 @@ Module DllDXPFileAccess
 210:                dxpComment.Value = ""
 220:                DllDXPGetBatchComment(lhandleInt, i, CmtTime, Cmtmsec, dxpUserName.Value, dxpComment.Value)
 230:                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtComment, "", "", "")
-240:                sUser = fkt_DXPText(dxpUserName.Value)
-250:                sComment = fkt_DXPText(dxpComment.Value)
+240:                sUser = fkt_RecorderText(dxpUserName.Value)
+250:                sComment = fkt_RecorderText(dxpComment.Value)
 260:                LLstLotData = New cls_ListBatchData
 270:                LLstLotData.lBatchLotNo = lotNo
 280:                LLstLotData.sBatchName = sBatchName
@@ -588,7 +576,7 @@ Module DllDXPFileAccess
 230:        sAlarmAckTime = ""
 240:        If ackDataNo >= 0 Then DisplayTimeDXP(ackTime, ackmsec, "", sAlarmAckDate, sAlarmAckTime, "", "")
 250:        lAlarmAckUserFlag = ackUserFlag
-260:        sAlarmAckUser = fkt_DXPText(dxpUserName.Value)
+260:        sAlarmAckUser = fkt_RecorderText(dxpUserName.Value)
 270:        If lhandle = 0 Then DllDXPcloseReadFile(lhandleInt)
         Catch ex As Exception
             sub_DXPLogError(sbError, ex, Err.Erl)
@@ -617,8 +605,8 @@ Module DllDXPFileAccess
 100:        lEventMessageNo = msgNo + 1
 110:        lEventUserInfo = action
 120:        sEventDataType = fkt_DXPEntryText(action)
-130:        sEventStr = fkt_DXPText(dxpMsgStr.Value)
-140:        sEventUser = fkt_DXPText(dxpUserName.Value)
+130:        sEventStr = fkt_RecorderText(dxpMsgStr.Value)
+140:        sEventUser = fkt_RecorderText(dxpUserName.Value)
 150:        DisplayTimeDXP(msgTime, msgmsec, sEventTime, sEventDate, "", "", "")
 160:        If lhandle = 0 Then DllDXPcloseReadFile(lhandleInt)
         Catch ex As Exception
@@ -655,8 +643,8 @@ Module DllDXPFileAccess
 140:            aActualEvent.lEventMessageNo = msgNo + 1
 150:            aActualEvent.lEventUserInfo = action
 160:            aActualEvent.sEventActDataType = fkt_DXPEntryText(action)
-170:            aActualEvent.sEventStr = fkt_DXPText(dxpMsgStr.Value)
-180:            aActualEvent.sEventUser = fkt_DXPText(dxpUserName.Value)
+170:            aActualEvent.sEventStr = fkt_RecorderText(dxpMsgStr.Value)
+180:            aActualEvent.sEventUser = fkt_RecorderText(dxpUserName.Value)
 190:            DisplayTimeDXP(msgTime, msgmsec, "", aActualEvent.sEventDate, aActualEvent.sEventTimeWithMsec, aActualEvent.sEventTime, "")
 200:            aActualEvent.sEventActDate = aActualEvent.sEventDate
 210:            aActualEvent.sEventActTime = aActualEvent.sEventTimeWithMsec
@@ -897,7 +885,7 @@ Module DllDXPFileAccess
 160:            lDataNo(i) = dataNo
 170:            sInputType(i) = IIf(inputType = 0, "None", fkt_DXPEntryText(inputType))
 180:            sOpeActionShort(i) = fkt_DXPOpeActionText(action, sOpeAction(i))
-190:            sUserName(i) = fkt_DXPText(dxpLogUserName.Value)
+190:            sUserName(i) = fkt_RecorderText(dxpLogUserName.Value)
             Next i
 200:        If lhandle = 0 Then DllDXPcloseReadFile(lhandleInt)
         Catch ex As Exception
@@ -929,8 +917,8 @@ Module DllDXPFileAccess
                 Case DllDXP_SignStatus_Fail : sSignSts = "Fail"
                 Case Else : sSignSts = "unknown"
             End Select
-100:        sSignUserName = fkt_DXPText(dxpLogUserName.Value)
-110:        sSignComment = fkt_DXPText(dxpSignComment.Value)
+100:        sSignUserName = fkt_RecorderText(dxpLogUserName.Value)
+110:        sSignComment = fkt_RecorderText(dxpSignComment.Value)
 120:        sSignHard = IIf(hardFlag <> 0, "Recorder", "PC Software")
 130:        sDate = ""
 140:        sTime = ""
@@ -967,7 +955,7 @@ Module DllDXPFileAccess
 120:                ReDim Preserve arGroupName(k)
                     ReDim Preserve arGroupChannelCount(k)
                     ReDim Preserve arGroupChannel(k)
-130:                arGroupName(k) = fkt_DXPText(dxpName.Value)
+130:                arGroupName(k) = fkt_RecorderText(dxpName.Value)
 140:                arGroupChannelCount(k) = channelNum
 150:                arGroupChannel(k) = ""
 160:                For j = 0 To channelNum - 1
@@ -1009,9 +997,9 @@ Module DllDXPFileAccess
 100:            dxpUserID.Value = ""
 110:            dxpPassword.Value = ""
 120:            DllDXPGetLoginUserInfo(lhandleInt, i, dxpLogUserName.Value, dxpUserID.Value, dxpPassword.Value)
-130:            sUserName(i) = fkt_DXPText(dxpLogUserName.Value)
-140:            sUserID(i) = fkt_DXPText(dxpUserID.Value)
-150:            sUserPW(i) = fkt_DXPText(dxpPassword.Value)
+130:            sUserName(i) = fkt_RecorderText(dxpLogUserName.Value)
+140:            sUserID(i) = fkt_RecorderText(dxpUserID.Value)
+150:            sUserPW(i) = fkt_RecorderText(dxpPassword.Value)
 160:            bRead = True
             Next i
 170:        DllDXPcloseReadFile(lhandleInt)

@@ -98,18 +98,6 @@ Module DllFX1KFileAccess
             ByRef alarmtype As Integer, ByRef action As Integer) As Integer
 #End Region
 
-    ''' <summary>
-    ''' The characters the readers keep of a text from the library.
-    ''' </summary>
-    Private Const sFX1KChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
-
-    ''' <summary>
-    ''' A text from the library without its padding and without characters outside sFX1KChars.
-    ''' </summary>
-    Private Function fkt_FX1KText(ByVal sText As String) As String
-        Return Trim(DllDXFileAccess.fkt_StrFilter(sText, sFX1KChars, True))
-    End Function
-
     ' Work fields named like the outputs of the native calls they are passed to.
     Private startDataNo As FX1KInt64
     Private endDataNo As FX1KInt64
@@ -254,8 +242,8 @@ Module DllFX1KFileAccess
 100:        If lhandle = 0 Then
                 DllFX1KCloseFile(lhandleShort)
             End If
-110:        sDeviceType = fkt_FX1KText(hardName.Value)
-120:        sFileMessage = fkt_FX1KText(fileText.Value)
+110:        sDeviceType = fkt_RecorderText(hardName.Value)
+120:        sFileMessage = fkt_RecorderText(fileText.Value)
 130:        lCRCStatus = crcStatus
 140:        bFX1K = sDeviceType.StartsWith("FX1", StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
@@ -318,8 +306,8 @@ Module DllFX1KFileAccess
 120:        startUser.Value = ""
 130:        stopUser.Value = ""
 140:        DllFX1KGetBatchInfo(lhandleShort, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
-150:        sStartUser = fkt_FX1KText(startUser.Value)
-160:        sStopUser = fkt_FX1KText(stopUser.Value)
+150:        sStartUser = fkt_RecorderText(startUser.Value)
+160:        sStopUser = fkt_RecorderText(stopUser.Value)
 170:        sStartedBy = fkt_FX1KActionText(startAction, "[USER]")
 180:        sStoppedBy = fkt_FX1KActionText(stopAction, "[AUTO]")
 
@@ -333,14 +321,14 @@ Module DllFX1KFileAccess
 250:        sEndTimeEasy = dtTime.ToLongTimeString
 260:        sEndTime = dtTime.ToShortDateString & " " & sEndTimeEasy
 
-270:        sSerialNo = fkt_FX1KText(serialNo.Value)
+270:        sSerialNo = fkt_RecorderText(serialNo.Value)
 280:        sTimeCorrect = CStr(timeChangeCnt)
 
 290:        hardName.Value = ""
 300:        fileText.Value = ""
 310:        DllFX1KGetCommonInfo(lhandleShort, hardName.Value, dstFlag, timeZone, tagChannel, logDigit, fileText.Value, langCode, crcStatus)
-320:        sDeviceType = fkt_FX1KText(hardName.Value)
-330:        sFileMessage = fkt_FX1KText(fileText.Value)
+320:        sDeviceType = fkt_RecorderText(hardName.Value)
+330:        sFileMessage = fkt_RecorderText(fileText.Value)
 340:        lCRCStatus = crcStatus
 
 350:        DllFX1KGetSampleDataInfo(lhandleShort, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
@@ -365,7 +353,7 @@ Module DllFX1KFileAccess
 500:            grpName.Value = ""
 510:            DllFX1KGetGroupInfo(lhandleShort, i, grpName.Value, channelNumInGroup, groupNo, groupValidFlag)
 520:            If groupValidFlag <> 0 Then
-                    sGroupName = sGroupName & fkt_FX1KText(grpName.Value) & " [" & CStr(channelNumInGroup) & "]  "
+                    sGroupName = sGroupName & fkt_RecorderText(grpName.Value) & " [" & CStr(channelNumInGroup) & "]  "
                 End If
             Next i
 
@@ -467,15 +455,15 @@ Module DllFX1KFileAccess
 70:         startUser.Value = ""
 80:         stopUser.Value = ""
 90:         DllFX1KGetBatchInfo(lhandleShort, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
-100:        sBatchStartUser = fkt_FX1KText(startUser.Value)
-110:        sBatchStopUser = fkt_FX1KText(stopUser.Value)
+100:        sBatchStartUser = fkt_RecorderText(startUser.Value)
+110:        sBatchStopUser = fkt_RecorderText(stopUser.Value)
 120:        sBatchstartAction = fkt_FX1KActionText(startAction, "[USER]")
 130:        sBatchstopAction = fkt_FX1KActionText(stopAction, "[AUTO]")
 
 140:        batchName.Value = ""
 150:        DllFX1KGetBatchNames(lhandleShort, batchName.Value, lotNo, lotNoDigit)
 160:        lBatchFlag = batchValidFlag
-170:        sBatchName = fkt_FX1KText(batchName.Value)
+170:        sBatchName = fkt_RecorderText(batchName.Value)
 180:        lBatchNo = lotNo
 
 190:        If batchValidFlag <> 0 Then
@@ -484,8 +472,8 @@ Module DllFX1KFileAccess
 220:                comment.Value = ""
 230:                DllFX1KGetBatchComment(lhandleShort, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
 240:                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtTime, sTimeDate, sTimeTime, "")
-250:                sUser = fkt_FX1KText(userName.Value)
-260:                sText = fkt_FX1KText(comment.Value)
+250:                sUser = fkt_RecorderText(userName.Value)
+260:                sText = fkt_RecorderText(comment.Value)
 270:                LLstLotData = New cls_ListBatchData
 280:                LLstLotData.sBatchCommentDate = dtTime.ToShortDateString
 290:                LLstLotData.sBatchCommentTime = dtTime.ToLongTimeString
@@ -518,14 +506,14 @@ Module DllFX1KFileAccess
 410:                title.Value = ""
 420:                batchText.Value = ""
 430:                DllFX1KGetBatchDescription(lhandleShort, i, title.Value, batchText.Value)
-440:                sText = fkt_FX1KText(batchText.Value)
+440:                sText = fkt_RecorderText(batchText.Value)
 450:                LLstLotData = New cls_ListBatchData
 460:                LLstLotData.lBatchLotNo = lotNo
 470:                LLstLotData.lBatchLotNoDigit = lotNoDigit
 480:                LLstLotData.sBatchName = sBatchName
 490:                LLstLotData.lBatchTextNo = i + 1
 500:                LLstLotData.sbatchText = sText
-510:                LLstLotData.sBatchTextTitel = fkt_FX1KText(title.Value)
+510:                LLstLotData.sBatchTextTitel = fkt_RecorderText(title.Value)
 520:                LLstLot.Add(LLstLotData)
 530:                Select Case i
                         Case 0
@@ -586,10 +574,10 @@ Module DllFX1KFileAccess
 90:         chUnit.Value = ""
 100:        DllFX1KGetChannelInfo(lhandleShort, chIndex, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
-110:        sChannelName = fkt_FX1KText(chname.Value)
+110:        sChannelName = fkt_RecorderText(chname.Value)
 120:        iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
-130:        sChannelTag = fkt_FX1KText(tag.Value)
-140:        sChannelUnit = fkt_FX1KText(chUnit.Value)
+130:        sChannelTag = fkt_RecorderText(tag.Value)
+140:        sChannelUnit = fkt_RecorderText(chUnit.Value)
 150:        lChannelType = chType
 160:        lChannelDataType = dataType
 170:        lChannelDecPoint = decPnt
@@ -634,9 +622,9 @@ Module DllFX1KFileAccess
 110:            chUnit.Value = ""
 120:            DllFX1KGetChannelInfo(lhandleShort, i, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
-130:            sElements(i, 1) = fkt_FX1KText(chname.Value)
+130:            sElements(i, 1) = fkt_RecorderText(chname.Value)
 140:            sElements(i, 0) = CStr(Val(DllDXFileAccess.fkt_StrFilter(sElements(i, 1), "0123456789", True)))
-150:            sElements(i, 2) = fkt_FX1KText(chUnit.Value)
+150:            sElements(i, 2) = fkt_RecorderText(chUnit.Value)
 160:            sElements(i, 3) = CStr(decPnt)
 170:            sElements(i, 4) = CStr(dataType)
 180:            sElements(i, 5) = CStr(linScl)
@@ -710,7 +698,7 @@ Module DllFX1KFileAccess
 120:                ReDim Preserve arGroupName(i)
 130:                ReDim Preserve arGroupChannelCount(i)
 140:                ReDim Preserve arGroupChannel(i)
-150:                arGroupName(i) = fkt_FX1KText(grpName.Value)
+150:                arGroupName(i) = fkt_RecorderText(grpName.Value)
 160:                arGroupChannelCount(i) = channelNumInGroup
 170:                For j = 0 To channelNumInGroup - 1
 180:                    DllFX1KGetGroupChInfo(lhandleShort, i, j, chIdx, show, min, max, minPos, maxPos,
@@ -885,7 +873,7 @@ Module DllFX1KFileAccess
 110:            chname.Value = ""
 120:            DllFX1KGetChannelInfo(lhandleShort, chIdx, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
-130:            aActualAlarm.sAlarmChannelName = fkt_FX1KText(chname.Value)
+130:            aActualAlarm.sAlarmChannelName = fkt_RecorderText(chname.Value)
 140:            aActualAlarm.lAlarmChannelNo = CInt(Val(DllDXFileAccess.fkt_StrFilter(aActualAlarm.sAlarmChannelName, "0123456789", True)))
 150:            aActualAlarm.lAlarmLevel = fkt_FX1KAlarmLevel(Level)
 160:            aActualAlarm.lAlarmStartNo = scanDataNo
@@ -945,8 +933,8 @@ Module DllFX1KFileAccess
 90:         DllFX1KGetMessage(lhandleShort, EventNo, dataIdx, userName.Value, msgNo, msgStr.Value, action, writeGroup, msgTime, msgmsec, actTime, actmsec)
 100:        lEventScanNo = dataIdx
 110:        lEventMessageNo = msgNo + 1
-120:        sEventStr = fkt_FX1KText(msgStr.Value)
-130:        sEventUser = fkt_FX1KText(userName.Value)
+120:        sEventStr = fkt_RecorderText(msgStr.Value)
+130:        sEventUser = fkt_RecorderText(userName.Value)
 140:        lEventUserInfo = action
 150:        sEventDataType = fkt_FX1KEntryText(action)
 160:        sEventActDataType = sEventDataType
@@ -994,8 +982,8 @@ Module DllFX1KFileAccess
 130:            aActualEvent.EventNo = ia
 140:            aActualEvent.lEventScanNo = dataIdx
 150:            aActualEvent.lEventMessageNo = msgNo + 1
-160:            aActualEvent.sEventStr = fkt_FX1KText(msgStr.Value)
-170:            aActualEvent.sEventUser = fkt_FX1KText(userName.Value)
+160:            aActualEvent.sEventStr = fkt_RecorderText(msgStr.Value)
+170:            aActualEvent.sEventUser = fkt_RecorderText(userName.Value)
 180:            aActualEvent.lEventUserInfo = action
 190:            aActualEvent.sEventActDataType = fkt_FX1KEntryText(action)
 200:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, dtTime, aActualEvent.sEventDate,

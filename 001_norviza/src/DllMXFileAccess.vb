@@ -130,15 +130,6 @@ Module DllMXFileAccess
     Private mxGroupName As New VB6.FixedLengthString(16)
     Private mxMessage As New VB6.FixedLengthString(32)
 
-    Private Const sMXChars As String = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ "
-
-    ''' <summary>
-    ''' A native text without the characters outside sMXChars and without the padding.
-    ''' </summary>
-    Private Function fkt_MXText(ByVal sValue As String) As String
-        Return Trim(DllDXFileAccess.fkt_StrFilter(sValue, sMXChars, True))
-    End Function
-
     ''' <summary>
     ''' The channel number the library gives channel chIdx; its comment, tag and unit stay in the
     ''' buffers, data type and decimal places come back through the optional arguments.
@@ -238,12 +229,12 @@ Module DllMXFileAccess
                 Case Else
                     sFileType = "?:" & fileType
             End Select
-100:        sDeviceType = fkt_MXText(mxHardName.Value)
-110:        sSerialNo = fkt_MXText(mxSerialNo.Value)
-120:        sFileMessage = fkt_MXText(mxFileText.Value)
-130:        sFileStatus = fkt_MXText(mxFileStatus.Value)
-140:        sPost = fkt_MXText(mxPost.Value)
-150:        sCreator = fkt_MXText(mxCreator.Value)
+100:        sDeviceType = fkt_RecorderText(mxHardName.Value)
+110:        sSerialNo = fkt_RecorderText(mxSerialNo.Value)
+120:        sFileMessage = fkt_RecorderText(mxFileText.Value)
+130:        sFileStatus = fkt_RecorderText(mxFileStatus.Value)
+140:        sPost = fkt_RecorderText(mxPost.Value)
+150:        sCreator = fkt_RecorderText(mxCreator.Value)
 160:        lCRCStatus = crcStatus
 170:        lUserFlag = userFlag
 180:        lUnitNum = unitNum
@@ -272,7 +263,7 @@ Module DllMXFileAccess
                 groupValidFlag = 0
 380:            DllMXGetGroupInfo(lhandleInt, i, mxGroupName.Value, channelNum, groupValidFlag)
 390:            If groupValidFlag <> 0 Then
-400:                sGroupName = sGroupName & fkt_MXText(mxGroupName.Value) & " [" & CStr(channelNum) & "]  "
+400:                sGroupName = sGroupName & fkt_RecorderText(mxGroupName.Value) & " [" & CStr(channelNum) & "]  "
                 End If
             Next i
 
@@ -319,9 +310,9 @@ Module DllMXFileAccess
                                 lChannelDecPoint, lChannelColor, dChannelMinVal, dChannelMaxVal, dChannelOriginMin, dChannelOriginMax,
                                 dChannelRangeMin, dChannelRangeMax)
 90:         iChannelNo = CShort(chNo)
-100:        sChannelComment = fkt_MXText(mxComment.Value)
-110:        sChannelTag = fkt_MXText(mxTag.Value)
-120:        sChannelUnit = fkt_MXText(mxUnit.Value)
+100:        sChannelComment = fkt_RecorderText(mxComment.Value)
+110:        sChannelTag = fkt_RecorderText(mxTag.Value)
+120:        sChannelUnit = fkt_RecorderText(mxUnit.Value)
 130:        If lhandle = 0 Then
                 DllMXCloseReadFile(lhandleInt)
             End If
@@ -354,8 +345,8 @@ Module DllMXFileAccess
 90:         For i = 0 To measChNum - 1
 100:            fkt_MXChannelNo(lhandleInt, i, dataType, decPnt)
 110:            sElements(i, 0) = CStr(i)
-120:            sElements(i, 1) = fkt_MXText(mxComment.Value)
-130:            sElements(i, 2) = fkt_MXText(mxUnit.Value)
+120:            sElements(i, 1) = fkt_RecorderText(mxComment.Value)
+130:            sElements(i, 2) = fkt_RecorderText(mxUnit.Value)
 140:            sElements(i, 3) = CStr(decPnt)
 150:            sElements(i, 4) = CStr(dataType)
             Next i
@@ -503,7 +494,7 @@ Module DllMXFileAccess
                         sMarkDataType = "unknown"
                 End Select
 100:            iMarkGroup = CShort(group)
-110:            sMarkMessage = fkt_MXText(mxMessage.Value)
+110:            sMarkMessage = fkt_RecorderText(mxMessage.Value)
             End If
 120:        If lhandle = 0 Then
                 DllMXCloseReadFile(lhandleInt)
@@ -597,7 +588,7 @@ Module DllMXFileAccess
 130:                ReDim Preserve arGroupName(n)
                     ReDim Preserve arGroupChannelCount(n)
                     ReDim Preserve arGroupChannel(n)
-140:                arGroupName(n) = fkt_MXText(mxGroupName.Value)
+140:                arGroupName(n) = fkt_RecorderText(mxGroupName.Value)
 150:                arGroupChannelCount(n) = channelNum
 160:                arGroupChannel(n) = ""
 170:                For j = 0 To channelNum - 1
