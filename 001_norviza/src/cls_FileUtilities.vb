@@ -996,7 +996,7 @@ Public Class cls_FileUtilities
     Public Function INIReadAllSection(ByVal FileName As String, Optional ByVal Section As String = "") As List(Of String)
 
         Dim CurSection As String = ""
-        Dim isFound As Boolean = True
+        Dim isFound As Boolean = Section.Length = 0
         IniData = New List(Of String)
 
         Dim objReader As New System.IO.StreamReader(FileName)
@@ -1206,7 +1206,7 @@ Public Class cls_FileUtilities
 
     Public Function RandomNumber(ByVal Max As Double, ByVal min As Double) As Object
         Randomize()
-        RandomNumber = CInt(((Max - min + 1) * Rnd()) + min)
+        RandomNumber = CInt(Int(((Max - min + 1) * Rnd()) + min))
     End Function
 
     Public Function PlainBoboIt(ByVal ToBobo As String) As String

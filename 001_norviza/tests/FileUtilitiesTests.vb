@@ -13,11 +13,11 @@ Public Class FileUtilitiesTests
     <Fact>
     Public Sub IniWrittenReadAndDeleted()
         Dim ini As String = InDir("a.ini")
-        fu.INIWrite(ini, "Main", "Name", "norviza")
+        File.WriteAllText(ini, "; comment" & vbLf & "[Main]" & vbLf & "Name=Müller °C" & vbLf)
         fu.INIWrite(ini, "Main", "Rate", "9")
         fu.INIWrite(ini, "Other", "Key", "x")
         fu.INIWrite(ini, "Main", "Rate", "5")
-        Assert.Equal("norviza", fu.INIRead(ini, "Main", "Name"))
+        Assert.Equal("Müller °C", fu.INIRead(ini, "Main", "Name"))
         Assert.Equal("5", fu.INIRead(ini, "Main", "Rate"))
         fu.INIDeleteKey(ini, "Main", "Name")
         Assert.Equal("gone", fu.INIRead(ini, "Main", "Name", "gone"))
@@ -25,6 +25,7 @@ Public Class FileUtilitiesTests
         fu.INIDeleteSection(ini, "Main")
         Assert.Equal("", fu.INIRead(ini, "Main", "Rate"))
         Assert.Equal("x", fu.INIRead(ini, "Other", "Key"))
+        Assert.Equal(New List(Of String) From {"Key€x"}, fu.INIReadAllSection(ini, "Other"))
     End Sub
 
     <Fact>
@@ -39,6 +40,11 @@ Public Class FileUtilitiesTests
         Assert.False(File.Exists(InDir("d.txt")))
         Assert.False(fu.DeleteFile(InDir("d.txt")))
         Assert.False(fu.CopyFile(InDir("none.txt"), InDir("e.txt")))
+        Directory.CreateDirectory(InDir("sub"))
+        Assert.True(fu.CopyFile(InDir("a.txt"), InDir("sub")))
+        Assert.Equal("data", File.ReadAllText(InDir("sub/a.txt")))
+        Assert.True(fu.DeleteFile(InDir("sub")))
+        Assert.False(Directory.Exists(InDir("sub")))
     End Sub
 
     <Fact>
@@ -112,5 +118,7 @@ Public Class FileUtilitiesTests
         ok = False
         Assert.Equal("text ÄÖ", secret.DecryptTripleDES("key", ok))
         Assert.True(ok)
+        Assert.Equal("", CType(Nothing, String).EncryptTripleDES("key", ok))
+        Assert.False(ok)
     End Sub
 End Class

@@ -75,7 +75,9 @@ int GetPrivateProfileStringA(const char *app, const char *key, const char *def, 
     put_cstr(buf, size, value);
     for (i = 0; i < n; i++)
         free(lines[i]);
-    return (int)strlen(buf);
+    for (n = 0, i = 0; buf[i]; i++)
+        n += ((unsigned char)buf[i] & 0xC0) != 0x80;
+    return n; /* characters, not UTF-8 bytes */
 }
 
 /* Writes key=value into the section: a NULL value deletes the key, a NULL key the whole section. */

@@ -1,9 +1,13 @@
 /* Stand-in for the Windows library shell32, for cls_FileUtilities on Linux: SHFileOperationA
- * copies, moves, renames and deletes files for real; ShellExecuteA opens nothing but reports, as
- * Windows does, whether the file could be opened (a value over 32) or not (2, file not found). */
+ * copies, moves (into the target when it is a folder), renames and deletes files and folders (with
+ * their contents) for real; ShellExecuteA opens nothing but reports, as Windows does, whether the
+ * file could be opened (a value over 32) or not (2, file not found). */
+#define _XOPEN_SOURCE 500
 #include "recording.h"
+#include <ftw.h>
 #include <stdio.h>
 #include <string.h>
+#include <sys/stat.h>
 #include <unistd.h>
 
 typedef struct {
@@ -36,9 +40,19 @@ static int copy_file(const char *from, const char *to)
     return fclose(out) != 0;
 }
 
+static int remove_entry(const char *path, const struct stat *st, int flag, struct FTW *ftw)
+{
+    return remove(path);
+}
+
 int SHFileOperationA(SHFILEOPSTRUCT *op)
 {
     const char *from = op->pFrom ? op->pFrom : "", *to = op->pTo ? op->pTo : "";
+    const char *name = strrchr(from, '/');
+    char into[4096];
+    struct stat st;
+    if (op->wFunc != FO_RENAME && stat(to, &st) == 0 && S_ISDIR(st.st_mode))
+        snprintf(into, sizeof into, "%s/%s", to, name ? name + 1 : from), to = into;
     switch (op->wFunc) {
     case FO_COPY:
         return copy_file(from, to);
@@ -48,7 +62,7 @@ int SHFileOperationA(SHFILEOPSTRUCT *op)
             return 0;
         return copy_file(from, to) || unlink(from) != 0;
     case FO_DELETE:
-        return unlink(from) != 0;
+        return nftw(from, remove_entry, 16, FTW_DEPTH | FTW_PHYS) != 0;
     }
     return 1;
 }

@@ -150,6 +150,7 @@ Public Module modString
         Dim mTransform As System.Security.Cryptography.ICryptoTransform
 
         Try
+            bStatus = False
             sKey = ScrambleKey(sKey)
 
             mTripleDES.Key = mMD5.ComputeHash(System.Text.Encoding.UTF7.GetBytes(sKey))
