@@ -103,8 +103,7 @@ Partial Module DllDXADVFileAccess
 210:
       sAlarmStartDate = sTimeDate
 220:
-      ' For an unknown type only the long text is cleared. The short text keeps whatever the
-      ' caller passed in.
+      ' An unknown type clears both texts.
       Select Case alarmType
         Case 0
           sAlarmType = "OFF"
@@ -144,6 +143,7 @@ Partial Module DllDXADVFileAccess
 310:
         Case Else
           sAlarmType = ""
+          sAlarmTypeShort = ""
 320:
       End Select
 330:
@@ -353,8 +353,8 @@ Partial Module DllDXADVFileAccess
         aActualAlarm.sAlarmEndDate = sDateString
 
 470:
-        ' Unlike DXADVGetAlarmInfo, OFF gets the short text "O" here, and an unknown type clears
-        ' both texts.
+        ' Unlike DXADVGetAlarmInfo, OFF gets the short text "O" here; an unknown type clears
+        ' both texts, as there.
         Select Case alarmType
           Case 0
             sAlarmLevel = "OFF"

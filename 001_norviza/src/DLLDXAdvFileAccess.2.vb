@@ -405,7 +405,7 @@ Partial Friend Module DllDXADVFileAccess
                                                                    sStartTimeDate,
                                                                    sTimeDate,
                                                                    sTimeTime,
-                                                                   sStartTimeEasy)
+                                                                   "")
 
 670:        sEndDate = sStartTimeDate.ToShortDateString
 680:        sEndTimeEasy = sStartTimeDate.ToLongTimeString
@@ -445,7 +445,7 @@ Partial Friend Module DllDXADVFileAccess
                                                               sStartTimeDate,
                                                               sTimeDate,
                                                               sTimeTime,
-                                                              sStartTimeEasy)
+                                                              "")
 
 810:        sTriggerDate = sStartTimeDate.ToShortDateString
 820:        sTriggerTime = sStartTimeDate.ToLongTimeString

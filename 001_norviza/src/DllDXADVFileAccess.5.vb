@@ -645,8 +645,8 @@ Partial Module DllDXADVFileAccess
 70:
             sTimeEasy = MeasDateTime.ToLongTimeString()
 80:
-            ' No padding here, unlike the main reader. 45 ms gives "45", so sTime ends in ".45".
-            sTimeMsec = timemsec
+            ' Padded to three digits, e.g. 45 ms gives "045", so sTime ends in ".045".
+            sTimeMsec = timemsec.ToString("000")
 
 90:
             sTime = sTimeEasy & "." & sTimeMsec

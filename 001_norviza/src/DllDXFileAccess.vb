@@ -39,13 +39,13 @@ Module DllDXFileAccess
     ''' The inverse of DllMXFileAccess.fkt_DateTimeToMsec: lMsec milliseconds since midnight as the
     ''' texts the measured-data reader hands out (sDate short date, sTimeEasy long time, sTime date and
     ''' time, sTimeMsec time with milliseconds). The day is taken from sDate, else from sStartTime,
-    ''' else today; a count past one day runs into the next days.
+    ''' else today; of a count past one day only the time of day is used.
     ''' </summary>
     Friend Sub fkt_MsecToTime(ByVal lMsec As Long, ByVal sStartTime As String, ByRef sDate As String, ByRef sTime As String,
                               ByRef sTimeEasy As String, ByRef sTimeMsec As String, Optional ByVal sFormat As String = "")
         Dim dtDay As Date
         If Not Date.TryParse(sDate, dtDay) AndAlso Not Date.TryParse(sStartTime, dtDay) Then dtDay = Date.Today
-        Dim dtTime As Date = dtDay.Date.AddMilliseconds(lMsec)
+        Dim dtTime As Date = dtDay.Date.AddMilliseconds(lMsec Mod 86400000)
         sDate = dtTime.ToShortDateString
         sTimeEasy = dtTime.ToLongTimeString
         sTime = sDate & " " & sTimeEasy

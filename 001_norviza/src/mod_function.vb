@@ -208,7 +208,7 @@ Module mod_function
         Return sTmp
     End Function
 
-    Friend Function AddDecimal(ByVal iValue As Integer, ByVal iNachKommastellen As Integer) As Double
+    Friend Function AddDecimal(ByVal iValue As Double, ByVal iNachKommastellen As Integer) As Double
         Dim Ergebnis As Double
         Ergebnis = iValue / Math.Pow(10, iNachKommastellen)
         Return Ergebnis

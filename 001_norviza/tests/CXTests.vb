@@ -59,7 +59,8 @@ Public Class CXTests
         Dim vMin(n, 4) As Double, vMax(n, 4) As Double, alarms(n, 4) As String
         C.cCXGetMeasData(0, Sample, chNo, n, decs, sDate, sTime, sEasy, sMsec, vMin, vMax, types, alarms, lins)
         Assert.Equal({1.0, 20.0, 20.5}, {vMin(0, 1), vMin(1, 1), vMax(1, 1)})
-        Assert.Equal({10.0, 100.0, 1000.0}, {vMin(1, 2), vMin(2, 2), vMax(3, 2)})   ' log channel
+        Assert.Equal({100.0, 1000.0}, {vMin(2, 2), vMax(3, 2)})   ' log channel
+        Assert.Equal(31.6227766, vMin(1, 2), 7)                    ' 10 ^ 1.5
         Assert.Equal({1011.0, 1011.5}, {vMin(12, 3), vMax(12, 3)})                ' long data
         Assert.Equal({"1", "0"}, {alarms(4, 1), alarms(7, 1)})
         Assert.Equal(T(1700000011).ToLongTimeString & ".000", sMsec(11))

@@ -22,15 +22,16 @@ Public Class DXADVTests
     <Fact>
     Public Sub HeaderInfo()
         Dim crc, meas, math, ext, valid, trigNo, userInfo, grpNum, chInGrp, alarms, events, blocks, alarmOn, levels, logs, signs As Integer
-        Dim fType, dev, serial, msg, tStart, tEnd, rate, corr, trigDT, trigD, trigT, sUser, eUser, sBy, eBy, sCond, eCond, grpName, sDate, sMsec As String
-        cd.cDXADVGetInfo(0, WithLines("interval=50"), crc, fType, dev, serial, msg, meas, math, ext, valid, tStart, tEnd, rate, corr,
+        Dim fType, dev, serial, msg, tStart, tEnd, rate, corr, trigDT, trigD, trigT, sUser, eUser, sBy, eBy, sCond, eCond, grpName, sDate, sMsec, sEasy As String
+        cd.cDXADVGetInfo(0, WithLines("interval=50", "trigTime=1709287206"), crc, fType, dev, serial, msg, meas, math, ext, valid, tStart, tEnd, rate, corr,
                         trigDT, trigD, trigT, trigNo, userInfo, sUser, eUser, sBy, eBy, sCond, eCond, grpNum, chInGrp,
-                        grpName, alarms, events, blocks, alarmOn, levels, sDate, sMsec, "", "", logs, signs)
+                        grpName, alarms, events, blocks, alarmOn, levels, sDate, sMsec, sEasy, "", logs, signs)
         Assert.Equal("Display File", fType)
         Assert.Equal("DX2040", dev.Trim())
         Assert.Equal("S5A812345", serial.Trim())
         Assert.Equal(T0.ToShortDateString & " " & T0.ToLongTimeString, tStart)
         Assert.Equal(T0.AddSeconds(11).ToShortDateString & " " & T0.AddSeconds(11).ToLongTimeString, tEnd)
+        Assert.Equal({T0.ToLongTimeString, T0.AddSeconds(6).ToLongTimeString}, {sEasy, trigT})
         Assert.Equal("0" & gl_sDecSeparator & "050", rate)
         Assert.Equal({2, 1, 0, 12}, {meas, math, ext, valid})
         Assert.Equal("Admin", sUser.Trim())
@@ -42,7 +43,9 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub ChannelInfoAndMeasDataArrays()
-        Dim f As String = WithLines("channel.0.name=CH005")
+        ' Samples from 23:59:55 (T0 + 50395 s), so the last seven fall after midnight.
+        Dim t1 As Date = T0.AddSeconds(50395)
+        Dim f As String = WithLines("channel.0.name=CH005", "data.time=" & String.Join(",", Enumerable.Range(1709337595, 12)))
         Dim no As Short, name, tag, unit As String, chTyp, dec, col, yAx, lin, lMin, lMax, dType As Integer, dMin, dMax As Double
         For c As Integer = 0 To 2
             cd.cDXADVGetChDataInfo(0, f, c, no, name, tag, unit, chTyp, dec, col, dMin, dMax, yAx, lin, lMin, lMax, dType)
@@ -58,7 +61,7 @@ Public Class DXADVTests
         Dim types() As Integer = {0, 0, 0, 1, 0}
         Dim lins() As Integer = {0, 1, 4, 0, 0}
         Dim sDate(n - 1), sTime(n - 1), sEasy(n - 1), sMsec(n - 1) As String
-        sTime(0) = "36000000" : sEasy(0) = "10:00:00" : sMsec(0) = "1" & gl_sDecSeparator & "000"
+        sTime(0) = "86395000" : sEasy(0) = "23:59:55" : sMsec(0) = "1" & gl_sDecSeparator & "000"
         Dim vMin(n, 3), vMax(n, 3) As Double
         Dim sAlarm(n, 3) As String
         Dim h1, h2, h As Integer
@@ -68,11 +71,13 @@ Public Class DXADVTests
         Assert.Equal(h1, h2)   ' the reader closed the file it opened
 
         Assert.Equal({5.0, 20.1, 25.1, 21.2}, {vMin(0, 1), vMin(1, 1), vMax(1, 1), vMin(12, 1)})
+        Assert.Equal(0.0031622777, vMin(1, 2), 10)   ' 10 ^ -2.5
         Assert.Equal({1.0, 10.0, 100.0, 1000.0}, {vMin(2, 2), vMax(2, 2), vMax(3, 2), vMax(4, 2)})
         Assert.Equal({1000.0, 1011.5}, {vMin(1, 3), vMax(12, 3)})
         Assert.Equal("1", sAlarm(4, 1))
         Assert.Equal(T0.ToShortDateString, sDate(0))
-        Assert.Equal(T0.AddSeconds(11).ToLongTimeString & ".000", sMsec(11))
+        Assert.Equal(t1.AddSeconds(11).ToShortDateString & " " & t1.AddSeconds(11).ToLongTimeString, sTime(11))
+        Assert.Equal(t1.AddSeconds(11).ToLongTimeString & ".000", sMsec(11))
     End Sub
 
     <Fact>
@@ -92,11 +97,13 @@ Public Class DXADVTests
 
     <Fact>
     Public Sub AlarmsAndEvents()
-        Dim f As String = Sample
+        Dim f As String = WithLines("alarm.1.alarmmsec=50", "alarm.0.type=9")
         Dim chNo, startNo, level As Integer, aDate, aTime, aType, aShort, aAct As String
         cd.cDXADVGetAlarmInfo(0, f, 1, chNo, startNo, aDate, aTime, aType, aShort, level, aAct)
         Assert.Equal({3, 9, 2}, {chNo, startNo, level})
-        Assert.Equal({"Absolute value Low", "L", "OFF", T0.AddSeconds(9).ToLongTimeString & ".500"}, {aType, aShort, aAct, aTime})
+        Assert.Equal({"Absolute value Low", "L", "OFF", T0.AddSeconds(9).ToLongTimeString & ".050"}, {aType, aShort, aAct, aTime})
+        cd.cDXADVGetAlarmInfo(0, f, 0, chNo, startNo, aDate, aTime, aType, aShort, level, aAct)   ' type 9: unknown
+        Assert.Equal({"", ""}, {aType, aShort})
 
         Dim alarms = cd.cDXADVGetAlarmInfoEx(0, f)
         Assert.Equal(2, alarms.Count)
