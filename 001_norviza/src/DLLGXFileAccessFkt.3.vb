@@ -182,13 +182,13 @@ Partial Module DLLGXFileAccessFkt
 
 1010:           alarmdata = DllGXFAGetAlarmDataEx(iFHandle, DLLGXFileAccess.chIdxInFile, 0, totalNum, DLLGXFileAccess.realNum, bEventFile)
 1020:           For iRowIdx = 0 To iValidNum - 1
-1030:               sDataAlarmStatus(iRowIdx + 1, blockIdx) = Convert.ToString(alarmdata.GetValue(iRowIdx))
+1030:               sDataAlarmStatus(iRowIdx + 1, blockIdx) = Convert.ToString(alarmdata.GetValue(If(bEventFile, iRowIdx, iRowIdx * 2)))
                 Next
 
 1060:           statusdata = DllGXFAGetStatusEx(iFHandle, DLLGXFileAccess.chIdxInFile, 0, totalNum, DLLGXFileAccess.realNum, bEventFile)
 
 1070:           For iRowIdx = 0 To iValidNum - 1
-1080:               events(iRowIdx) = Convert.ToInt32(statusdata.GetValue(iRowIdx))
+1080:               events(iRowIdx) = Convert.ToInt32(statusdata.GetValue(If(bEventFile, iRowIdx, iRowIdx * 2)))
                 Next
 
 1100:           dDatamin(0, blockIdx) = Val(sChIndex(blockIdx))

@@ -650,7 +650,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2280
                 For j = 0 To tempOfNumElem1 - 1
                     i1 = 2290
-                    iSt(j) = Convert.ToString(iStatus.GetValue(j))
+                    iSt(j) = Convert.ToString(iStatus.GetValue(If(bdemov, j, j * 2)))
                     i1 = 2300
                 Next j
 
@@ -661,7 +661,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2330
                 For j = 0 To tempOfNumElem1 - 1
                     i1 = 2340
-                    iv(j) = Convert.ToInt32(aStatus.GetValue(j))
+                    iv(j) = Convert.ToInt32(aStatus.GetValue(If(bdemov, j, j * 2)))
                     i1 = 2350
                 Next j
                 ' ** si[ealready filled in month and day files for months and days there is no event line.

@@ -549,8 +549,8 @@ Partial Friend Module DLLGXFileAccessFkt
 1620:           oListLog.sLogDate = pReadTime.ToShortDateString
 1630:           oListLog.sLogTime = pReadTime.ToLongTimeString
 1640:           oListLog.sLogTimeWithMsec = pReadTime.ToLongTimeString & "." & logTimeMSec.ToString("000")
-1650:           oListLog.lTimeInSec = logTime.low.ToString() & logTimeMSec.ToString("000")
-1660:           oListLog.lTimeInMSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+1650:           oListLog.lTimeInSec = logTime.low
+1660:           oListLog.lTimeInMSec = logTimeMSec
 
 1670:           lList.Add(oListLog)
 1680:
@@ -633,8 +633,8 @@ Partial Friend Module DLLGXFileAccessFkt
 310:            oListSign.sSignDate = signTime.ToShortDateString
 320:            oListSign.sSignTime = signTime.ToLongTimeString
 330:            oListSign.sSignTimeWithMsec = signTime.ToLongTimeString & "." & logTimeMSec.ToString("000")
-340:            oListSign.lTimeInSec = logTime.low.ToString() & logTimeMSec.ToString("000")
-350:            oListSign.lTimeInMSec = logTimeMSec.ToString() & logTimeMSec.ToString("000")
+340:            oListSign.lTimeInSec = logTime.low
+350:            oListSign.lTimeInMSec = logTimeMSec
 
 360:            lList.Add(oListSign)
 370:

@@ -185,10 +185,10 @@ Partial Module DLLGXFileAccessFkt
 150:        For iGroupIndex = 0 To groupNum - 1
 160:            oGroupInfo = New cls_ListGroups
 170:            dy_iErrStatus = DllGXFAGetGroupInfo(iFileHandle, iGroupIndex, grpValidFlag, grpNo, chNumInGrp, groupName)
+190:            ReDim Preserve arGroupName(iGroupIndex)
+200:            ReDim Preserve arGroupChannelCount(iGroupIndex)
+210:            ReDim Preserve arGroupChannel(iGroupIndex)
 180:            If grpValidFlag <> 0 Then
-190:                ReDim Preserve arGroupName(iGroupIndex)
-200:                ReDim Preserve arGroupChannelCount(iGroupIndex)
-210:                ReDim Preserve arGroupChannel(iGroupIndex)
 220:                arGroupName(iGroupIndex) = DllDXFileAccess.fkt_StrFilter(groupName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
                     'Gruppennamen aktualisieren
 230:                arGroupChannelCount(iGroupIndex) = chNumInGrp

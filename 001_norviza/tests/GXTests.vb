@@ -30,7 +30,7 @@ Public Class GXTests
         Assert.Equal((0.5).ToString("0.000"), s(6))
         Assert.Equal({"admin", "[KEY IN]", "[AUTO]", "Manual", "Auto"}, {s(11), s(13), s(14), s(15), s(16)})
         Assert.Equal("Boiler [2]  Status [2]  ", s(17))
-        Assert.Equal({2, 2, 2, 5000, 5011, 60, 4, 0, 2, 2}, {n(7), n(9), n(10), n(14), n(15), n(16), n(17), n(18), n(20), n(21)})
+        Assert.Equal({3, 2, 2, 5000, 5011, 60, 4, 0, 2, 2}, {n(7), n(9), n(10), n(14), n(15), n(16), n(17), n(18), n(20), n(21)})
         Assert.Equal({"Batch", "ON"}, {s(24), sCalib})
     End Sub
 
@@ -54,7 +54,7 @@ Public Class GXTests
         Reader.cGXGetMeasData(0, Sample, sCh, 5, iDecs, sDate, sTime, sEasy, sMsec, dDataMin, dDataMax, iTypes, sAlarm, iLinear, True)
         Assert.Equal({20.3, 21.1, 10.15, 10.23}, {dDataMin(2, 1), dDataMax(2, 1), dDataMin(2, 2), dDataMax(2, 2)})
         Assert.Equal({0.0, 1.0, 154.0, 3.0}, {dDataMin(1, 3), dDataMax(1, 3), dDataMin(5, 4), dDataMax(0, 4)})
-        Assert.Equal("1", sAlarm(1, 1))
+        Assert.Equal({"1", "0"}, {sAlarm(4, 1), sAlarm(5, 1)})
         Assert.Equal({T(1700000000).ToLongTimeString & ".250", T(1700000000).ToLongTimeString & ".750", T(1700000002).ToLongTimeString & ".250"}, {sTime(0), sTime(1), sTime(4)})
     End Sub
 
@@ -66,6 +66,7 @@ Public Class GXTests
         Assert.Equal(24, lst.Count)
         Assert.Equal({1002, 1}, {lst(1).Channel, lst(1).ChannelIndex})
         Assert.Equal({10.15, 10.23}, {lst(1).ValueMin, lst(1).ValueMax})
+        Assert.Equal({0, 2}, {CInt(lst(5).AlarmStatus), CInt(lst(6).AlarmStatus)})
         Assert.Equal({0.0, 1.0}, {lst(12).ValueMin, lst(12).ValueMax})
         Assert.Equal({"Valve opened", "admin", "Key entry"}, {lst(2).sEventStr, lst(2).sEventUser, lst(2).sEventActDataType})
         Assert.Equal({5002, 1}, {CInt(lst(2).lSerial), lst(2).lEventMessageNo})
@@ -119,12 +120,13 @@ Public Class GXTests
 
         Dim arName(), arChannel() As String, arCount() As Integer
         Dim groups = Reader.cGXGetGroupInfo(0, Sample, arName, arCount, arChannel)
-        Assert.Equal({"Boiler", "Status"}, arName)
-        Assert.Equal({2, 2}, arCount)
-        Assert.Equal({"1,2,", "3,1,"}, arChannel)
-        Assert.Equal(2, groups.Count)
+        ' The group that is not valid keeps its slot, empty.
+        Assert.Equal({"Boiler", Nothing, "Status"}, arName)
+        Assert.Equal({2, 0, 2}, arCount)
+        Assert.Equal({"1,2,", Nothing, "3,1,"}, arChannel)
+        Assert.Equal(3, groups.Count)
         Assert.Equal("DEMO", Reader.cGXGetGroupInfoEx(0, Sample)(0).sGroupName)
-        Assert.Equal("CHA0003,A001,", Reader.cGXGetGroupInfoEx(0, Sample, False)(1).sGroupChannelListName)
+        Assert.Equal("CHA0003,A001,", Reader.cGXGetGroupInfoEx(0, Sample, False)(2).sGroupChannelListName)
     End Sub
 
     <Fact>
@@ -140,13 +142,13 @@ Public Class GXTests
         Dim logs = Reader.cGXGetLogInfoEx(0, Sample)
         Assert.Equal(2, logs.Count)
         Assert.Equal({"Login", "Key entry", "admin", "Useradmin | Modekey", ""}, {logs(0).sLogAction, logs(0).sLogFactor, logs(0).sLogUser, logs(0).sLogSubStr, logs(1).sLogSubStr})
-        Assert.Equal(1699999990120L, logs(0).lTimeInSec)
+        Assert.Equal({1699999990L, 120L}, {logs(0).lTimeInSec, logs(0).lTimeInMSec})
         Assert.Equal(T(1699999990).ToLongTimeString & ".120", logs(0).sLogTimeWithMsec)
 
         Dim signs = Reader.cGXGetSignEx(0, Sample)
         Assert.Equal({"Pass", "Fail"}, {signs(0).sSignStatus, signs(1).sSignStatus})
         Assert.Equal({"admin", "Checked"}, {signs(0).sSignUser, signs(0).sSignComment})
-        Assert.Equal(1700000010040L, signs(0).lTimeInSec)
+        Assert.Equal({1700000010L, 40L}, {signs(0).lTimeInSec, signs(0).lTimeInMSec})
     End Sub
 
     <Fact>
@@ -173,8 +175,14 @@ Public Class GXTests
     <Fact>
     Public Sub MissingFile()
         Dim sMissing As String = Path.Combine(Path.GetTempPath, "gx_missing.txt")
-        Reader.cGXClearValues()
-        Dim sName(), sID(), sPW() As String
+        ' Read right after a good file: nothing of it may come back.
+        Reader.cfkt_ReadGXFileInfo(Sample, Nothing) : Reader.cGXGetLogInfoEx(0, Sample) : Reader.cGXGetGroupInfoEx(0, Sample)
+        Dim info = CType(Reader.cfkt_ReadGXFileInfo(sMissing, Nothing), String(,))
+        Assert.Equal({"?:0", "0"}, {info(0, 1), info(8, 1)})
+        Assert.Equal(0, Reader.cGXGetLogInfoEx(0, sMissing).Count)
+        Assert.Equal(0, Reader.cGXGetGroupInfoEx(0, sMissing).Count)
+        Dim sName(), sID(), sPW() As String, arCount() As Integer
+        Assert.Equal(0, Reader.cGXGetGroupInfo(0, sMissing, sName, arCount, sID).Count)
         Assert.False(Reader.cGXGetUserInfo(sMissing, sName, sID, sPW))
         Assert.Equal(0, Reader.cGXGetAlarmInfoEx(0, sMissing).Count)
         Assert.Equal(0, Reader.cGXGetEventInfoEx(0, sMissing).Count)

@@ -3,9 +3,9 @@
  * (see recording.h) instead of a GX data file. Only the functions the readers call are exported.
  *
  * Conventions: every function returns 0 on success, 1 when the file cannot be opened, 5 for a
- * handle that is not open, 6 for an index out of range. Times are seconds since 1970-01-01 UTC
- * plus a separate msec key. Text outputs are UTF-16 buffers of the documented size + 1 units,
- * NUL-terminated. The path arrives as the platform's char*.
+ * handle that is not open (outputs then 0 or empty text), 6 for an index out of range. Times are
+ * seconds since 1970-01-01 UTC plus a separate msec key. Text outputs are UTF-16 buffers of the
+ * documented size + 1 units, NUL-terminated. The path arrives as the platform's char*.
  *
  * Keys read (N = index from 0, M = sub index; a missing key reads as 0 or empty text):
  *   fileSerial fileType(1 display, 2 event) recordGuid fileGuid(lists of 16 bytes) hardwareID
@@ -44,13 +44,13 @@ typedef struct {
     int32_t high;
 } T64;
 
-#define REC(h)                   \
-    recording *r = rec_get(h);   \
-    if (!r)                      \
-        return ERR_NOTREADY;
+/* A closed or unknown handle gives r = NULL: the function still runs, every key then reads as 0
+ * or empty text, so its outputs are cleared, and RET returns ERR_NOTREADY. */
+#define REC(h) recording *r = rec_get(h)
 #define CHECK(idx, n)            \
-    if ((idx) < 0 || (idx) >= (n)) \
+    if (r && ((idx) < 0 || (idx) >= (n))) \
         return ERR_INDEX;
+#define RET(r) return (r) ? OK : ERR_NOTREADY
 
 static void put64(T64 *t, long long v)
 {
@@ -114,7 +114,7 @@ static int values(int h, const char *kind, int ch, int begin, int num, void *out
                 ((int32_t *)out)[i * per + k] = (int32_t)v;
         }
     *realNum = n;
-    return OK;
+    RET(r);
 }
 
 int DllGXFAOpenFile(const char *path, int *handle)
@@ -145,7 +145,7 @@ int DllGXFAGetCommonInfo(int h, uint16_t *modeCode, uint16_t *fileHeader, int *d
     *trigIdx = rec_int(r, "trigIdx");
     put64(trigTimeSec, rec_int(r, "trigTimeSec"));
     *trigTimeMsec = rec_int(r, "trigTimeMsec");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetConnectInfo(int h, int *fileSerial, int *fileType, uint8_t *recordGuid, uint8_t *fileGuid,
@@ -171,7 +171,7 @@ int DllGXFAGetConnectInfo(int h, int *fileSerial, int *fileType, uint8_t *record
     *endTimeMsec = rec_int(r, "endTimeMsec");
     *startFactor = rec_int(r, "startFactor");
     *endFactor = rec_int(r, "endFactor");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetUserActionInfo(int h, int *startAction, int *stopAction, uint16_t *startUser, uint16_t *stopUser)
@@ -181,7 +181,7 @@ int DllGXFAGetUserActionInfo(int h, int *startAction, int *stopAction, uint16_t 
     *stopAction = rec_int(r, "stopAction");
     put_u16(startUser, 33, rec_str(r, "startUser"));
     put_u16(stopUser, 33, rec_str(r, "stopUser"));
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetBatchInfo(int h, int *usedFlag, uint16_t *batchName, int *lotNo, int *lotNoDigit)
@@ -191,14 +191,14 @@ int DllGXFAGetBatchInfo(int h, int *usedFlag, uint16_t *batchName, int *lotNo, i
     put_u16(batchName, 49, rec_str(r, "batch.name"));
     *lotNo = rec_int(r, "batch.lotNo");
     *lotNoDigit = rec_int(r, "batch.lotNoDigit");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetBatchCommentNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "batchComment", "comment");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetBatchComment(int h, int index, T64 *sec, int *msec, uint16_t *user, uint16_t *comment)
@@ -209,14 +209,14 @@ int DllGXFAGetBatchComment(int h, int index, T64 *sec, int *msec, uint16_t *user
     *msec = rec_int(r, "batchComment.%d.timeMsec", index);
     put_u16(user, 33, rec_str(r, "batchComment.%d.user", index));
     put_u16(comment, 57, rec_str(r, "batchComment.%d.comment", index));
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetBatchTextNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "batchText", "title");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetBatchText(int h, int index, uint16_t *title, uint16_t *text)
@@ -225,14 +225,14 @@ int DllGXFAGetBatchText(int h, int index, uint16_t *title, uint16_t *text)
     CHECK(index, count(r, "batchText", "title"));
     put_u16(title, 25, rec_str(r, "batchText.%d.title", index));
     put_u16(text, 73, rec_str(r, "batchText.%d.text", index));
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetGroupNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "group", "name");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetGroupInfo(int h, int index, int *validFlag, int *no, int *channelNum, uint16_t *name)
@@ -243,7 +243,7 @@ int DllGXFAGetGroupInfo(int h, int index, int *validFlag, int *no, int *channelN
     *no = rec_int(r, "group.%d.no", index);
     *channelNum = rec_count(r, "group.%d.channels", index);
     put_u16(name, 33, rec_str(r, "group.%d.name", index));
-    return OK;
+    RET(r);
 }
 
 /* Only the channel's index in the file comes from the recording; the display settings of a group
@@ -266,7 +266,7 @@ int DllGXFAGetGroupChInfo(int h, int groupIdx, int chIdxInGrp, int *chIdxInFile,
     *tripValue01 = *tripValue02 = *tripValue03 = *tripValue04 = 0;
     *min = rec_dbl(r, "channel.%d.linearMin", idx);
     *max = rec_dbl(r, "channel.%d.linearMax", idx);
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetChannelNumInfo(int h, int *measNum, int *mathNum, int *commNum)
@@ -275,7 +275,7 @@ int DllGXFAGetChannelNumInfo(int h, int *measNum, int *mathNum, int *commNum)
     *measNum = channels_of_type(r, 1);
     *mathNum = channels_of_type(r, 2);
     *commNum = channels_of_type(r, 3);
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetChannelInfo(int h, int index, int *chType, int *dataType, int *deciPos, int *scaleFmt,
@@ -300,7 +300,7 @@ int DllGXFAGetChannelInfo(int h, int index, int *chType, int *dataType, int *dec
     put_u16(unit, 17, rec_str(r, "channel.%d.unit", index));
     put_u16(low, 17, rec_str(r, "channel.%d.low", index));
     put_u16(high, 17, rec_str(r, "channel.%d.high", index));
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetBoolData(int h, int chIdx, int beginDataIdx, int dataNum, int32_t *data, int *realNum)
@@ -332,7 +332,7 @@ int DllGXFAGetAlarmNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "alarm", "chIdx");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetAlarmInfo(int h, int index, int *serial, int *chIdx, int *status, int *level, int *alarmType,
@@ -348,14 +348,14 @@ int DllGXFAGetAlarmInfo(int h, int index, int *serial, int *chIdx, int *status, 
     *dataIndex = rec_int(r, "alarm.%d.dataIndex", index);
     put64(alarmTimeSec, rec_int(r, "alarm.%d.timeSec", index));
     *alarmTimeMsec = rec_int(r, "alarm.%d.timeMsec", index);
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetMessageNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "message", "text");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetMessageInfo(int h, int index, int *no, int *serial, int *dataIndex, int *action, T64 *groupID,
@@ -375,28 +375,28 @@ int DllGXFAGetMessageInfo(int h, int index, int *no, int *serial, int *dataIndex
     *dataTimeMsec = rec_int(r, "message.%d.dataTimeMsec", index);
     put_u16(userName, 33, rec_str(r, "message.%d.user", index));
     put_u16(text, 41, rec_str(r, "message.%d.text", index));
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetImageNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "image", "no");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetProcessType(int h, int *procType)
 {
     REC(h);
     *procType = rec_int(r, "processType");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetLoginUserNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "user", "name");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetLoginUserInfo(int h, int index, int *loginMode, int *signinAuth, uint16_t *userName,
@@ -413,14 +413,14 @@ int DllGXFAGetLoginUserInfo(int h, int index, int *loginMode, int *signinAuth, u
     put_u16(userID, 33, rec_str(r, "user.%d.id", index));
     put_u16(userPW, 33, rec_str(r, "user.%d.password", index));
     *pwdStatus = rec_int(r, "user.%d.pwdStatus", index);
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetLogNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "log", "user");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetLogInfo(int h, int index, int *logSerial, T64 *logTimeSec, int *logTimeMsec, int *factor,
@@ -437,24 +437,24 @@ int DllGXFAGetLogInfo(int h, int index, int *logSerial, T64 *logTimeSec, int *lo
     *subLogNum = 0;
     while (*rec_str(r, "log.%d.sub.%d", index, *subLogNum))
         (*subLogNum)++;
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetSubLogInfo(int h, int index, int subIndex, uint16_t *subDetail)
 {
     REC(h);
     CHECK(index, count(r, "log", "user"));
-    if (subIndex < 0 || !*rec_str(r, "log.%d.sub.%d", index, subIndex))
+    if (r && (subIndex < 0 || !*rec_str(r, "log.%d.sub.%d", index, subIndex)))
         return ERR_INDEX;
     put_u16(subDetail, 257, rec_str(r, "log.%d.sub.%d", index, subIndex));
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetSignatureNum(int h, int *num)
 {
     REC(h);
     *num = count(r, "sign", "user");
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetSignatureInfo(int h, int index, int *signinSts, uint16_t *userName, uint16_t *comment,
@@ -467,7 +467,7 @@ int DllGXFAGetSignatureInfo(int h, int index, int *signinSts, uint16_t *userName
     put_u16(comment, 41, rec_str(r, "sign.%d.comment", index));
     put64(signinTimeSec, rec_int(r, "sign.%d.timeSec", index));
     *signinTimeMsec = rec_int(r, "sign.%d.timeMsec", index);
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetChannelCalibInfo(int h, int chIdx, int *calibMode, int *calibPointNum)
@@ -476,7 +476,7 @@ int DllGXFAGetChannelCalibInfo(int h, int chIdx, int *calibMode, int *calibPoint
     CHECK(chIdx, channels(r));
     *calibMode = rec_int(r, "channel.%d.calibMode", chIdx);
     *calibPointNum = rec_count(r, "channel.%d.calibInput", chIdx);
-    return OK;
+    RET(r);
 }
 
 int DllGXFAGetChannelCalibValue(int h, int chIdx, int calibPtIdx, int *inputCalibValue, int *outputCalibValue)
@@ -486,5 +486,5 @@ int DllGXFAGetChannelCalibValue(int h, int chIdx, int calibPtIdx, int *inputCali
     CHECK(calibPtIdx, rec_count(r, "channel.%d.calibInput", chIdx));
     *inputCalibValue = rec_item(r, calibPtIdx, "channel.%d.calibInput", chIdx);
     *outputCalibValue = rec_item(r, calibPtIdx, "channel.%d.calibOutput", chIdx);
-    return OK;
+    RET(r);
 }
