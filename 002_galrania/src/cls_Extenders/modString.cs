@@ -99,7 +99,14 @@ namespace galrania.cls_Extenders
                 {
                     Pos = Text.ToLower().IndexOf(Search.ToLower());
                 }
-                functionReturnValue = Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
+                if (Pos >= 0)
+                {
+                    functionReturnValue = Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
+                }
+                else
+                {
+                    functionReturnValue = Text;
+                }
             }
             catch (Exception ex)
             {
@@ -157,7 +164,14 @@ namespace galrania.cls_Extenders
                 {
                     Pos = Text.ToLower().LastIndexOf(Search.ToLower());
                 }
-                functionReturnValue = Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
+                if (Pos >= 0)
+                {
+                    functionReturnValue = Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
+                }
+                else
+                {
+                    functionReturnValue = Text;
+                }
             }
             catch (Exception ex)
             {
