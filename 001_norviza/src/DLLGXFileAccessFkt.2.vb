@@ -242,17 +242,18 @@ Partial Module DLLGXFileAccessFkt
                 Next
 990:
             End If
-1000:       If lhandle = 0 Then
-                ' Closes only a handle opened by this function. A handle passed in stays open for
-                ' the caller's further calls.
-                DllGXFACloseFile(lHandleLcal)
-            End If
 1010:
         Catch ex
 1020:       Helptext.Append("Error line: " & Err.Erl).AppendLine()
 1030:       Helptext.Append(ex.ToString).AppendLine()
 1040:       clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1050:
+        Finally
+1000:       If lhandle = 0 Then
+                ' Closes only a handle opened by this function. A handle passed in stays open for
+                ' the caller's further calls.
+                DllGXFACloseFile(lHandleLcal)
+            End If
         End Try
 1060:   Return LLstLot
 
@@ -340,16 +341,17 @@ Partial Module DLLGXFileAccessFkt
             ' 1 when the channel has a calibration correction (a mode other than Off).
 325:        dy_iErrStatus = DllGXFAGetChannelCalibInfo(lHandleLcal, chIndex, lCalibMode, lCalibPointNum)
 326:        iCC1Set = IIf(lCalibMode <> DLLGXFA_CALIBMODE_Off, 1, 0)
-330:        If lhandle = 0 Then
-                ' Closes only the handle opened above, never one supplied by the caller.
-                DllGXFACloseFile(lHandleLcal)
-            End If
 340:
         Catch ex
 350:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
 360:        Helptext.Append(ex.ToString).AppendLine()
 370:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 380:
+        Finally
+330:        If lhandle = 0 Then
+                ' Closes only the handle opened above, never one supplied by the caller.
+                DllGXFACloseFile(lHandleLcal)
+            End If
         End Try
 
     End Sub

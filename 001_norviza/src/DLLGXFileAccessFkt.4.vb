@@ -796,8 +796,8 @@ Partial Module DLLGXFileAccessFkt
         Catch ex
             ' On any error the details are logged and the items collected so far are returned. The
             ' file is still closed below.
+            sLogMessage.Append("Error line: " & i1).AppendLine()
             i1 = 2900
-            sLogMessage.Append("Error line: " & Err.Erl).AppendLine()
             i1 = 2910
             sLogMessage.Append("chIdxInFile: " & DLLGXFileAccess.chIdxInFile.ToString).AppendLine()
             i1 = 2920

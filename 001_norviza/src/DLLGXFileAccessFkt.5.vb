@@ -41,7 +41,7 @@ Partial Friend Module DLLGXFileAccessFkt
 140:                DLLGXFileAccess.num = alarmNum - k
 150:
                 End If
-160:            l = DllGXFAGetAlarmData(CInt(handle), CInt(chIdx), k, DLLGXFileAccess.num, alarmData(0), realNum)
+160:            l = DllGXFAGetAlarmData(CInt(handle), CInt(chIdx), CInt(beginAlarmIdx) + k, DLLGXFileAccess.num, alarmData(0), realNum)
 
 170:            For j = 0 To realNum * num - 1
 180:                i = j + k * num
@@ -162,7 +162,7 @@ Partial Friend Module DLLGXFileAccessFkt
 140:                DLLGXFileAccess.num = dataNum - k
 150:
                 End If
-160:            l = DLLGXFileAccess.DllGXFAGetShortData(handle, chIdx, k, DLLGXFileAccess.num, shortBuffer(0), realNum)
+160:            l = DLLGXFileAccess.DllGXFAGetShortData(handle, chIdx, beginDataIdx + k, DLLGXFileAccess.num, shortBuffer(0), realNum)
 
 170:            For j = 0 To realNum * num - 1
 180:                i = j + k * num
@@ -222,7 +222,7 @@ Partial Friend Module DLLGXFileAccessFkt
 140:                DLLGXFileAccess.num = dataNum - k
 150:
                 End If
-160:            l = DLLGXFileAccess.DllGXFAGetLongData(handle, chIdx, k, DLLGXFileAccess.num, longbuffer(0), realNum)
+160:            l = DLLGXFileAccess.DllGXFAGetLongData(handle, chIdx, beginDataIdx + k, DLLGXFileAccess.num, longbuffer(0), realNum)
 
 170:            For j = 0 To realNum * num - 1
 180:                i = j + k * num
@@ -280,7 +280,7 @@ Partial Friend Module DLLGXFileAccessFkt
 140:                DLLGXFileAccess.num = statusNum - k
 150:
                 End If
-160:            l = DllGXFAGetStatus(handle, chIdx, k, DLLGXFileAccess.num, statusBuffer(0), realNum)
+160:            l = DllGXFAGetStatus(handle, chIdx, beginStatusIdx + k, DLLGXFileAccess.num, statusBuffer(0), realNum)
 
 170:            For j = 0 To realNum * num - 1
 180:                i = j + k * num
@@ -736,12 +736,13 @@ Partial Friend Module DLLGXFileAccessFkt
 90:         lAlarmStartNo = dataIndex
 100:        ConvertRecorderTimeInSecToDateTime(alarmTimeSec.low, alarmTimeMsec, dtTime, sAlarmStartDate, sAlarmStartTime, "")
 110:        sub_GXAlarmText(level, alarmType, alarmStatus, lAlarmLevel, sAlarmType, sAlarmTypeShort, sAlarmAction)
-120:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
 130:
         Catch ex As Exception
 140:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
 150:        sbLogText.Append(ex.ToString).AppendLine()
 160:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+120:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
         End Try
     End Sub
 
@@ -791,12 +792,13 @@ Partial Friend Module DLLGXFileAccessFkt
                 End If
 290:            retList.Add(aActualAlarm)
             Next
-300:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
 310:
         Catch ex As Exception
 320:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
 330:        sbLogText.Append(ex.ToString).AppendLine()
 340:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+300:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
         End Try
 350:    Return retList
     End Function
@@ -834,12 +836,13 @@ Partial Friend Module DLLGXFileAccessFkt
 150:        sEventTime = sEventDate & " " & sTime
 160:        ConvertRecorderTimeInSecToDateTime(actTimeSec.low, actTimeMsec, dtTime, sEventActDate, sTime, "")
 170:        sEventActTime = sEventActDate & " " & sTime
-180:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
 190:
         Catch ex As Exception
 200:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
 210:        sbLogText.Append(ex.ToString).AppendLine()
 220:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+180:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
         End Try
     End Sub
 
@@ -884,12 +887,13 @@ Partial Friend Module DLLGXFileAccessFkt
 230:            aActualEvent.sEventGroupName = "ALL"
 240:            retList.Add(aActualEvent)
             Next
-250:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
 260:
         Catch ex As Exception
 270:        sbLogText.Append("Error line: " & Err.Erl).AppendLine()
 280:        sbLogText.Append(ex.ToString).AppendLine()
 290:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+250:        If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(intern_Handle)
         End Try
 300:    Return retList
     End Function

@@ -160,9 +160,7 @@ Partial Module DLLGXFileAccessFkt
         Dim iFileHandle As Integer
         Dim iChanIdxInFile As Integer
         Dim sChannelName As String
-        ' Short holds -32768 to 32767. A larger channel number raises an overflow in the
-        ' conversion, which the Catch logs.
-        Dim iChanKundenNr As Short
+        Dim iChanKundenNr As Integer
 
 10:     mystring = New StringBuilder
 20:     mystring.Append("DLLGXFileAccessFkt.GXGetGroupInfo").AppendLine
@@ -219,16 +217,17 @@ Partial Module DLLGXFileAccessFkt
 400:            oReturn.Add(oGroupInfo)
 410:
             Next
-420:        If lhandle = 0 Then
-                ' Closes only a handle opened by this call.
-                DllGXFACloseFile(iFileHandle)
-            End If
 430:
         Catch ex As Exception
 440:        mystring.Append("Error line: " & CStr(Err.Erl)).AppendLine
 450:        mystring.Append(ex.ToString).AppendLine
 460:        clsLog.Eventlog(mystring, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 470:
+        Finally
+420:        If lhandle = 0 Then
+                ' Closes only a handle opened by this call.
+                DllGXFACloseFile(iFileHandle)
+            End If
         End Try
         ' After a logged error the groups collected so far are returned, so the list can be
         ' shorter than the file's group count.
@@ -255,7 +254,7 @@ Partial Module DLLGXFileAccessFkt
         Dim sChannelNameNamelist As String
 
         Dim sChannelName As String
-        Dim iChanKundenNr As Short
+        Dim iChanKundenNr As Integer
 
 10:     mystring = New StringBuilder
 20:     mystring.Append("DLLGXFileAccessFkt.GXGetGroupInfoEx").AppendLine
@@ -319,16 +318,17 @@ Partial Module DLLGXFileAccessFkt
 400:            oReturn.Add(oGroupInfo)
 410:
             Next
-420:        If lhandle = 0 Then
-                ' Closes only a handle opened by this call.
-                DllGXFACloseFile(iFileHandle)
-            End If
 430:
         Catch ex As Exception
 440:        mystring.Append("Error line: " & CStr(Err.Erl)).AppendLine
 450:        mystring.Append(ex.ToString).AppendLine
 460:        clsLog.Eventlog(mystring, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 470:
+        Finally
+420:        If lhandle = 0 Then
+                ' Closes only a handle opened by this call.
+                DllGXFACloseFile(iFileHandle)
+            End If
         End Try
         Return oReturn
     End Function
@@ -574,15 +574,16 @@ Partial Module DLLGXFileAccessFkt
                 End If
             Next
 
-760:        If lhandle = 0 Then
-                ' Closes only the handle opened above, never one supplied by the caller.
-                DllGXFACloseFile(lHandleLcal)
-            End If
 770:
         Catch ex As Exception
 780:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
 790:        Helptext.Append(ex.ToString).AppendLine()
 800:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+760:        If lhandle = 0 Then
+                ' Closes only the handle opened above, never one supplied by the caller.
+                DllGXFACloseFile(lHandleLcal)
+            End If
         End Try
 
     End Sub
@@ -676,14 +677,15 @@ Partial Module DLLGXFileAccessFkt
 170:            sElements(iChanIdx, 4) = CStr(dataType)
 180:            sElements(iChanIdx, 5) = CStr(scaleFmt)
             Next
-190:        If lhandle = 0 Then
-                DllGXFACloseFile(lHandleLcal)
-            End If
 200:
         Catch ex As Exception
 210:        Helptext.Append("Error line: " & Err.Erl).AppendLine()
 220:        Helptext.Append(ex.ToString).AppendLine()
 230:        clsLog.Eventlog(Helptext, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+190:        If lhandle = 0 Then
+                DllGXFACloseFile(lHandleLcal)
+            End If
         End Try
 240:    Return sElements
     End Function
@@ -717,7 +719,7 @@ Partial Module DLLGXFileAccessFkt
 110:            ReDim sUserID(iUserNum - 1)
 120:            ReDim sUserPW(iUserNum - 1)
 130:            For iUserIdx = 0 To iUserNum - 1
-                    ' Only the Ex form of the call fits the native entry point; see DllGXFileAccess.
+                    ' The Ex form of the call also returns the user's ID and password.
 140:                dy_iErrStatus = DllGXFAGetLoginUserInfoEx(lHandleLcal, iUserIdx, iLoginMode, iSigninAuth, sName, sID, sPW, iPwdStatus, iAccountSts, iAccountLevel)
 150:                bReturn = bReturn And (dy_iErrStatus = DLLGXFA_ERR_Success)
 160:                sUserName(iUserIdx) = DllDXFileAccess.fkt_StrFilter(sName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)

@@ -473,10 +473,9 @@ Module DLLGXFileAccess
 	Private Declare Function GetLoginUserInfo Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer) As Integer
 
 	''' <summary>
-	''' Binds to the same native entry point as GetLoginUserInfo and passes three more arguments
-	''' after accountLevel.
+	''' The extended entry point: GetLoginUserInfo's arguments and three more after accountLevel.
 	''' </summary>
-	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As IntPtr, ByVal userPW As IntPtr, ByRef pwdStatus As Integer) As Integer
+	Private Declare Function GetLoginUserInfoEx Lib "DllGXFileAccess" Alias "DllGXFAGetLoginUserInfoEx" (ByVal handle As Integer, ByVal index As Integer, ByRef loginMode As Integer, ByRef signinAuth As Integer, ByVal userName As IntPtr, ByRef accountSts As Integer, ByRef accountLevel As Integer, ByVal userID As IntPtr, ByVal userPW As IntPtr, ByRef pwdStatus As Integer) As Integer
 
 	Private Declare Function GetSignatureInfo Lib "DllGXFileAccess" Alias "DllGXFAGetSignatureInfo" (ByVal handle As Integer, ByVal index As Integer, ByRef signinSts As Integer, ByVal userName As IntPtr, ByVal comment As IntPtr, ByRef signinTimeSec As GXFATime64, ByRef signinTimeMsec As Integer) As Integer
 
@@ -552,10 +551,10 @@ Module DLLGXFileAccess
 	Friend Declare Function DllGXFAGetTime Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal startDataIdx As Integer, ByVal dataNum As Integer, ByRef dataTimeSecArray As GXFATime64, ByRef dataTimeMsecArray As Integer, ByRef validDataNum As Integer) As Integer
 
 
-	Friend Declare Function DllGXFAGetChannelCalibInfoEx Lib "DllGXFileAccess" (ByVal handle As Long, ByVal chIdx As Long, ByRef calibMode As Long, ByRef decimalPos As Long, ByRef calibPointNum As Long) As Long
-	Friend Declare Function DllGXFAGetChannelCalibValueEx Lib "DllGXFileAccess" (ByVal handle As Long, ByVal chIdx As Long, ByVal calibPtIdx As Long, ByRef inputCalibValue As Long, ByRef outputCalibValue As Long, ByRef tcCalibValue As Long, ByRef instrumentCalibValue As Long) As Long
+	Friend Declare Function DllGXFAGetChannelCalibInfoEx Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByRef calibMode As Integer, ByRef decimalPos As Integer, ByRef calibPointNum As Integer) As Integer
+	Friend Declare Function DllGXFAGetChannelCalibValueEx Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal chIdx As Integer, ByVal calibPtIdx As Integer, ByRef inputCalibValue As Integer, ByRef outputCalibValue As Integer, ByRef tcCalibValue As Integer, ByRef instrumentCalibValue As Integer) As Integer
 
-	Friend Declare Function DllGXFAGetAlarmInfoEx Lib "DllGXFileAccess" (ByVal handle As Long, ByVal index As Long, ByRef serial As Long, ByRef chIdx As Long, ByRef status As Long, ByRef level As Long, ByRef alarmType As Long, ByRef dataIndex As Long, ByRef alarmTimeSec As GXFATime64, ByRef alarmTimeMsec As Long, ByRef mltBit As Integer) As Long
+	Friend Declare Function DllGXFAGetAlarmInfoEx Lib "DllGXFileAccess" (ByVal handle As Integer, ByVal index As Integer, ByRef serial As Integer, ByRef chIdx As Integer, ByRef status As Integer, ByRef level As Integer, ByRef alarmType As Integer, ByRef dataIndex As Integer, ByRef alarmTimeSec As GXFATime64, ByRef alarmTimeMsec As Integer, ByRef mltBit As Integer) As Integer
 
 	Private dy_Filename As String
 
@@ -584,6 +583,7 @@ Module DLLGXFileAccess
 		' The native declarations take each text pointer as an IntPtr, so the whole address reaches
 		' the library in a 32-bit and in a 64-bit process.
 		ret = OpenFile(tPath, handle)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(tPath)
 		' The library's result is returned unchanged and should be compared with the DLLGXFA_ERR_*
 		' constants. The library writes the handle through the ByRef argument.
 		DllGXFAOpenFile = ret
@@ -627,6 +627,7 @@ Module DLLGXFileAccess
 		' caller must pass the first element of an array with room for DLLGXFA_MSIZE_GUID bytes.
 		ret = GetConnectInfo(handle, fileSerial, fileType, recordGuid, datafileGuid, tHardwareID, timeChangeFlag, startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
 		hardwareID = System.Runtime.InteropServices.Marshal.PtrToStringUni(tHardwareID)
+		System.Runtime.InteropServices.Marshal.FreeHGlobal(tChars)
 		DllGXFAGetConnectInfo = ret
 	End Function
 

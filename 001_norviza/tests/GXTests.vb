@@ -59,6 +59,18 @@ Public Class GXTests
     End Sub
 
     <Fact>
+    Public Sub BlockReadersFromBeginIndex()
+        ' Display file: min and max of each entry, from the begin index on.
+        Dim h, n As Integer, nAlarm As Long
+        Reader.cDllGXOpenReadFile(Sample, h)
+        Assert.Equal({1018S, 1026S, 1021S}, DLLGXFileAccessFkt.DllGXFAGetShortDataEx(h, 1, 2, 2, n, False).Take(3))
+        Assert.Equal({207, 215}, DLLGXFileAccessFkt.DllGXFAGetLongDataEx(h, 0, 3, 1, n, False).Take(2))
+        Assert.Equal({0, 1}, DLLGXFileAccessFkt.DllGXFAGetStatusEx(h, 0, 3, 1, n, False).Take(2))
+        Assert.Equal({CByte(0), CByte(1)}, DLLGXFileAccessFkt.DllGXFAGetAlarmDataEx(h, 0, 4, 1, nAlarm, False))
+        Reader.cDllGXCloseFile(h)
+    End Sub
+
+    <Fact>
     Public Sub MeasDataExListIncludeExclude()
         Dim sDate(), sTime(), sEasy(), sMsec() As String
         ' Include CHA0002 (Short) and CHA0003 (Bool), real values.

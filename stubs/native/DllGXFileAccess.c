@@ -399,9 +399,9 @@ int DllGXFAGetLoginUserNum(int h, int *num)
     RET(r);
 }
 
-int DllGXFAGetLoginUserInfo(int h, int index, int *loginMode, int *signinAuth, uint16_t *userName,
-                            int *accountSts, int *accountLevel, uint16_t *userID, uint16_t *userPW,
-                            int *pwdStatus)
+int DllGXFAGetLoginUserInfoEx(int h, int index, int *loginMode, int *signinAuth, uint16_t *userName,
+                              int *accountSts, int *accountLevel, uint16_t *userID, uint16_t *userPW,
+                              int *pwdStatus)
 {
     REC(h);
     CHECK(index, count(r, "user", "name"));
