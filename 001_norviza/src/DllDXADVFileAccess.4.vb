@@ -224,6 +224,8 @@ Partial Module DllDXADVFileAccess
                 ' Timestamps come only from the channel of column 1 (index 0, as in the data loop),
                 ' one sample per call at offset tmpIterate.
                 DllDXADVGetShortData(Handle, ch, tmpIterate, minmax, 1, data(0), firstDataTime, firstDatamsec)
+915:
+                lArrayMSekTime(tmpIterate) = firstDataTime
 920:
                 DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(firstDataTime, firstDatamsec, tmp, "", "", "")
 930:

@@ -78,6 +78,12 @@ Public Class DXADVTests
         Assert.Equal(T0.ToShortDateString, sDate(0))
         Assert.Equal(t1.AddSeconds(11).ToShortDateString & " " & t1.AddSeconds(11).ToLongTimeString, sTime(11))
         Assert.Equal(t1.AddSeconds(11).ToLongTimeString & ".000", sMsec(11))
+
+        ' The clock set 60 s forward after sample 5: the times read from the file are kept.
+        f = WithLines("timeChangeCnt=1", "data.time=" & String.Join(",", {0, 1, 2, 3, 4, 5, 66, 67, 68, 69, 70, 71}.Select(Function(s) 1709287200 + s)))
+        sTime(0) = "36000000" : sEasy(0) = "10:00:00" : sMsec(0) = "1" & gl_sDecSeparator & "000"
+        cd.cDXADVGetMeasData(0, f, sCh, n, decs, sDate, sTime, sEasy, sMsec, vMin, vMax, types, sAlarm, lins)
+        Assert.Equal({T0.AddSeconds(5).ToLongTimeString & ".000", T0.AddSeconds(66).ToLongTimeString & ".000"}, {sMsec(5), sMsec(6)})
     End Sub
 
     <Fact>
