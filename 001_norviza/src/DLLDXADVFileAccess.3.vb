@@ -58,11 +58,6 @@ Partial Module DllDXADVFileAccess
 80:
       DllDXADVGetAlarmEventData(intern_Handle, alarmNo, chIndex, scanDataNo, alarmTime, alarmmsec, Level, alarmType, alarmaction)
 90:
-      ' From here on only the fields already fetched are used, so closing the file now does not
-      ' affect the conversions that follow.
-      If lhandle = 0 Then
-        DllDXADVCloseFile(intern_Handle)
-      End If
 
 100:
       ' chIndex is zero-based, but the channel number shown is one-based. For example, index 0
@@ -161,10 +156,6 @@ Partial Module DllDXADVFileAccess
           sAlarmAction = "UNKNOWN"
 370:
       End Select
-380:
-      If lhandle = 0 Then
-        DllDXADVCloseFile(intern_Handle)
-      End If
 390:
 
 
@@ -185,6 +176,11 @@ Partial Module DllDXADVFileAccess
       clsLog.Eventlog(err_str, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 
 430:
+    Finally
+380:
+      If lhandle = 0 Then
+        DllDXADVCloseFile(intern_Handle)
+      End If
     End Try
   End Sub
 
@@ -452,10 +448,6 @@ Partial Module DllDXADVFileAccess
       Next ia
 
 
-780:
-      If lhandle = 0 Then
-        DllDXADVCloseFile(intern_Handle)
-      End If
 790:
 
     Catch exc As Exception
@@ -470,6 +462,11 @@ Partial Module DllDXADVFileAccess
       clsLog.Eventlog(err_str, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 
 830:
+    Finally
+780:
+      If lhandle = 0 Then
+        DllDXADVCloseFile(intern_Handle)
+      End If
     End Try
 840:
     Return retList
@@ -600,10 +597,6 @@ Partial Module DllDXADVFileAccess
 350:
       s_sub_sec = s_sub_time & "." & actmsec.ToString("000")
       ' convert ok ----------------------------------------------
-360:
-      If lhandle = 0 Then
-        DllDXADVCloseFile(intern_Handle)
-      End If
 370:
 
     Catch exc As Exception
@@ -618,6 +611,11 @@ Partial Module DllDXADVFileAccess
       clsLog.Eventlog(err_str, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 
 410:
+    Finally
+360:
+      If lhandle = 0 Then
+        DllDXADVCloseFile(intern_Handle)
+      End If
     End Try
   End Sub
 

@@ -67,8 +67,8 @@ Partial Friend Module DllDXADVFileAccess
 80:         lhandleShort = lhandle
 
 90:         If lhandle = 0 Then
-                ' A handle is only opened here when none was passed. The matching close sits at
-                ' the end of the Try.
+                ' A handle is only opened here when none was passed. The matching close sits in
+                ' the Finally.
                 DllDXADVOpenReadFile(sFileName, lhandleShort)
             End If
 
@@ -121,17 +121,18 @@ Partial Friend Module DllDXADVFileAccess
 320:
             Next i
 
-330:        If lhandle = 0 Then
-                ' Only a handle opened by this method is closed. A handle passed in by the caller
-                ' stays open.
-                DllDXADVCloseFile(lhandleShort)
-            End If
 340:
         Catch ex As Exception
 350:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 360:        sbError.Append(ex.ToString()).AppendLine()
 370:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 380:
+        Finally
+330:        If lhandle = 0 Then
+                ' Only a handle opened by this method is closed. A handle passed in by the caller
+                ' stays open.
+                DllDXADVCloseFile(lhandleShort)
+            End If
         End Try
 
     End Sub    ' DXADVGetGroupInfo
@@ -211,8 +212,7 @@ Partial Friend Module DllDXADVFileAccess
 110:        lhandleShort = lhandle
 
 120:        If lhandle = 0 Then
-                ' A handle is opened only when none was passed, and it is closed at the end of the
-                ' Try.
+                ' A handle is opened only when none was passed, and it is closed in the Finally.
                 lReturn = DllDXADVOpenReadFile(sFileName, lhandleShort)
             End If
 
@@ -491,16 +491,17 @@ Partial Friend Module DllDXADVFileAccess
 1070:       DllDXADVGetSignatureNum(lhandleShort, messageNum)
 1080:       lSignatureNum = messageNum
 
-1090:       If lhandle = 0 Then
-                ' The handle is closed only when this method opened it.
-                DllDXADVCloseFile(lhandleShort)
-            End If
 1100:
         Catch ex As Exception
 1110:       sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 1120:       sbError.Append(ex.ToString()).AppendLine()
 1130:       clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1140:
+        Finally
+1090:       If lhandle = 0 Then
+                ' The handle is closed only when this method opened it.
+                DllDXADVCloseFile(lhandleShort)
+            End If
         End Try
     End Sub ' DXADVGetInfo
 

@@ -278,8 +278,6 @@ Partial Module DllDXADVFileAccess
                 Next tmpIterate
 1130:
             Next z
-1140:
-            If lhandle = 0 Then Call DllDXADVCloseFile(Handle)
 1150:
 1160:
         Catch ex As Exception
@@ -293,6 +291,9 @@ Partial Module DllDXADVFileAccess
             ' arrays.
             Call clsLog.Eventlog(buildStr, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1200:
+        Finally
+1140:
+            If lhandle = 0 Then Call DllDXADVCloseFile(Handle)
         End Try
     End Sub
 

@@ -30,15 +30,16 @@ Partial Module DllDXADVFileAccess
 
 50:
         Dim clslist As New List(Of cls_ListMeasurementValues)
+        ' This local handle hides the module field FileNo. A nonzero lhandle belongs to the
+        ' caller and is not closed here.
+        Dim FileNo As Integer
 
 60:
         Try
 70:
 
 80:
-            ' This local handle hides the module field FileNo. A nonzero lhandle belongs to the
-            ' caller and is not closed here.
-            Dim FileNo As Integer = lhandle
+            FileNo = lhandle
 90:
             If lhandle = 0 Then
                 DllDXADVOpenReadFile(sFileName, FileNo)
@@ -300,7 +301,7 @@ Partial Module DllDXADVFileAccess
             Dim w As Integer
 
 1030:
-            GCH_No = dy_sALLDA.Length
+            GCH_No = MeasChIdx + 1
 
 1040:
             ' Sized datNu + 1 elements while the loops use 0 to datNu-1. When datNu is 0 no
@@ -581,12 +582,6 @@ Partial Module DllDXADVFileAccess
 
 1960:
             Next x
-1970:
-            ' Only a file opened by this call is closed. This is done inside Try, so it is skipped
-            ' when an exception is thrown.
-            If lhandle = 0 Then
-                DllDXADVCloseFile(FileNo)
-            End If
 1980:
 1990:
         Catch myException As Exception
@@ -599,6 +594,12 @@ Partial Module DllDXADVFileAccess
 2020:
             clsLog.Eventlog(sb, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 2030:
+        Finally
+1970:
+            ' Only a file opened by this call is closed, on every path.
+            If lhandle = 0 Then
+                DllDXADVCloseFile(FileNo)
+            End If
         End Try
 2040:
         ' After an exception this still returns the entries added before the failure.

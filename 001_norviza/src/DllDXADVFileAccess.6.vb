@@ -75,14 +75,15 @@ Partial Module DllDXADVFileAccess
 220:        lChannellinScl = linScl
 230:        lChannellogMin = logMin
 240:        lChannellogMax = logMax
-250:        If lhandle = 0 Then
-                DllDXADVCloseFile(lhandleShort)
-            End If
 260:
         Catch ex As Exception
 270:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 280:        sbError.Append(ex.ToString()).AppendLine()
 290:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+250:        If lhandle = 0 Then
+                DllDXADVCloseFile(lhandleShort)
+            End If
         End Try
     End Sub
 
@@ -212,14 +213,15 @@ Partial Module DllDXADVFileAccess
                     End Select
 560:            Next i
             End If
-570:        If lhandle = 0 Then
-                DllDXADVCloseFile(lhandleShort)
-            End If
 580:
         Catch ex As Exception
 590:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 600:        sbError.Append(ex.ToString()).AppendLine()
 610:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+570:        If lhandle = 0 Then
+                DllDXADVCloseFile(lhandleShort)
+            End If
         End Try
 620:    Return LLstLot
     End Function
@@ -256,14 +258,15 @@ Partial Module DllDXADVFileAccess
 160:            sElements(i, 4) = CStr(dataType)
 170:            sElements(i, 5) = CStr(linScl)
 180:        Next i
-190:        If lhandle = 0 Then
-                DllDXADVCloseFile(lhandleShort)
-            End If
 200:
         Catch ex As Exception
 210:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 220:        sbError.Append(ex.ToString()).AppendLine()
 230:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+190:        If lhandle = 0 Then
+                DllDXADVCloseFile(lhandleShort)
+            End If
         End Try
 240:    Return sElements
     End Function
@@ -367,7 +370,6 @@ Partial Module DllDXADVFileAccess
 160:                sUserID(i) = fkt_RecorderText(loginUserID.Value)
 170:                sUserPW(i) = fkt_RecorderText(loginPassword.Value)
 180:            Next i
-190:            DllDXADVCloseFile(lhandleShort)
 200:            bRead = True
             End If
 210:
@@ -375,6 +377,8 @@ Partial Module DllDXADVFileAccess
 220:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 230:        sbError.Append(ex.ToString()).AppendLine()
 240:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
+        Finally
+190:        DllDXADVCloseFile(lhandleShort)
         End Try
 250:    Return bRead
     End Function
