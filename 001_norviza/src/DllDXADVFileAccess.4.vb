@@ -224,6 +224,8 @@ Partial Module DllDXADVFileAccess
                 ' Timestamps come only from the channel of column 1 (index 0, as in the data loop),
                 ' one sample per call at offset tmpIterate.
                 DllDXADVGetShortData(Handle, ch, tmpIterate, minmax, 1, data(0), firstDataTime, firstDatamsec)
+915:
+                lArrayMSekTime(tmpIterate) = firstDataTime
 920:
                 DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(firstDataTime, firstDatamsec, tmp, "", "", "")
 930:
@@ -276,8 +278,6 @@ Partial Module DllDXADVFileAccess
                 Next tmpIterate
 1130:
             Next z
-1140:
-            If lhandle = 0 Then Call DllDXADVCloseFile(Handle)
 1150:
 1160:
         Catch ex As Exception
@@ -291,6 +291,9 @@ Partial Module DllDXADVFileAccess
             ' arrays.
             Call clsLog.Eventlog(buildStr, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1200:
+        Finally
+1140:
+            If lhandle = 0 Then Call DllDXADVCloseFile(Handle)
         End Try
     End Sub
 
