@@ -184,9 +184,9 @@ Public Class PleaseWait
         waitSplash.Close()
     End Sub
 
-    ' Writes sText to the title of the splash form.
+    ' Writes sText to the title of the splash form, on the thread that owns the splash.
     Public Sub WriteStatus(ByVal sText As String)
-        waitSplash.Text = sText
+        waitSplash.Invoke(Sub() waitSplash.Text = sText)
     End Sub
 
     ' workerThread does all the work of creating and showing the splash form.

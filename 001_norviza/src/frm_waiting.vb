@@ -39,7 +39,7 @@ Public Class frm_waiting
     e As System.EventArgs) Handles MyBase.Load
         Dim _watch As New Stopwatch
         _watch.Start()
-        While _watch.ElapsedMilliseconds > 1
+        While _watch.ElapsedMilliseconds < 1
             Application.DoEvents()
             Me.Refresh()
         End While

@@ -69,14 +69,20 @@ Public Class ClsDataTests
     <Fact>
     Public Sub WaitDialogShowsStatusAndClosesTwice()
         Dim data As New cls_data
-        For i As Integer = 1 To 2
-            data.cPleaseWait()
-            data.cPleaseWaitStatus("reading " & i)
-            Dim form = Application.OpenForms.OfType(Of frm_waiting).Single
-            Assert.Equal("reading " & i, form.lbl_status.Text)
-            data.cPleaseWaitClose()
-            Assert.Empty(Application.OpenForms.OfType(Of frm_waiting))
-        Next
+        ' The splash runs on a thread of its own: any change of its controls from here throws.
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            For i As Integer = 1 To 2
+                data.cPleaseWait()
+                data.cPleaseWaitStatus("reading " & i)
+                Dim form = Application.OpenForms.OfType(Of frm_waiting).Single
+                Assert.Equal("reading " & i, form.lbl_status.Text)
+                data.cPleaseWaitClose()
+                Assert.Empty(Application.OpenForms.OfType(Of frm_waiting))
+            Next
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+        End Try
     End Sub
 
     <Fact>
