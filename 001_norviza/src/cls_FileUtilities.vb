@@ -19,6 +19,7 @@ Public Class cls_FileUtilities
     Private Const SelectionStart As String = "["
     Private Const SelectionEnd As String = "]"
     Private mFilename As String
+    Private Shared mWavBuf As GCHandle
     Private IniData As List(Of String)
 #Region "API"
 
@@ -35,9 +36,9 @@ Public Class cls_FileUtilities
     Private Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
     Private Declare Function GetWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
     Private Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpszShortPath As String, ByVal lpszLongPath As String, ByVal cchBuffer As Integer) As Integer
-    Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Long) As Integer
+    Private Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
     Private Declare Function SHFileOperation Lib "shell32.dll" Alias "SHFileOperationA" (ByRef lpFileOp As SHFILEOPSTRUCT) As Integer
-    Private Declare Function PlaySound Lib "winmm.dll" Alias "PlaySound" (ByVal pszSound As Byte(), ByVal hMod As Int16, ByVal fdwSound As Long) As Boolean
+    Private Declare Function PlaySound Lib "winmm.dll" Alias "PlaySound" (ByVal pszSound As Byte(), ByVal hMod As IntPtr, ByVal fdwSound As Integer) As Boolean
 
     Private Declare Function GetKeyState Lib "user32" (ByVal nVirtKey As Integer) As Short
 
@@ -685,7 +686,13 @@ Public Class cls_FileUtilities
         Dim mystream As System.IO.Stream = assembly.GetManifestResourceStream(ResFileName)
         ReDim Buf(mystream.Length - 1)
         mystream.Read(Buf, 0, mystream.Length)
-        PlaySound(Buf, Nothing, &H1 Or &H2 Or &H4 Or &H10 Or &H2000)
+        Dim hBuf As GCHandle = GCHandle.Alloc(Buf, GCHandleType.Pinned)
+        If PlaySound(Buf, Nothing, &H1 Or &H2 Or &H4 Or &H10 Or &H2000) Then
+            If mWavBuf.IsAllocated Then mWavBuf.Free()
+            mWavBuf = hBuf
+        Else
+            hBuf.Free()
+        End If
         mystream.Close()
 
     End Sub

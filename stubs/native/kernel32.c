@@ -171,7 +171,7 @@ int GetLongPathNameA(const char *shortPath, char *buf, int size)
     return (int)strlen(shortPath);
 }
 
-int GetShortPathNameA(const char *longPath, char *buf, long long size)
+int GetShortPathNameA(const char *longPath, char *buf, int size)
 {
-    return GetLongPathNameA(longPath, buf, (int)size);
+    return GetLongPathNameA(longPath, buf, size);
 }
