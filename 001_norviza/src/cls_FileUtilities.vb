@@ -20,6 +20,7 @@ Public Class cls_FileUtilities
     Private Const SelectionEnd As String = "]"
     Private mFilename As String
     Private Shared mWavBuf As GCHandle
+    Private Shared mRandomized As Boolean
     Private IniData As List(Of String)
 #Region "API"
 
@@ -153,7 +154,7 @@ Public Class cls_FileUtilities
 
         If FileExists(mFile) Then DeleteFile(mFile)
 
-        Dim fs As New FileStream(mFile, FileMode.OpenOrCreate)
+        Dim fs As New FileStream(mFile, FileMode.Create)
         Dim w As New BinaryWriter(fs)
         w.Write(mBytes)
         w.Close()
@@ -166,7 +167,7 @@ Public Class cls_FileUtilities
 
         If FileExists(mFile) Then DeleteFile(mFile)
 
-        Dim fs As New FileStream(mFile, FileMode.OpenOrCreate)
+        Dim fs As New FileStream(mFile, FileMode.Create)
         Dim sw As New StreamWriter(fs)
         sw.Write(mText)
         sw.Flush()
@@ -243,7 +244,7 @@ Public Class cls_FileUtilities
     Public Function GetFileExtension(ByVal mPath As String) As String
         Dim fil As IO.FileInfo
         fil = My.Computer.FileSystem.GetFileInfo(mPath)
-        Return fil.Extension.Substring(1, (fil.Extension.Length - 1))
+        Return fil.Extension.TrimStart(New Char() {"."c})
     End Function
 
     Public Function FolderExists(ByVal mPath As String) As Boolean
@@ -463,7 +464,7 @@ Public Class cls_FileUtilities
         ErrLine = 50
         Shell.pFrom = sSource
         ErrLine = 60
-        Shell.pTo = sDestination
+        Shell.pTo = sDestination & vbNullChar & vbNullChar
         ErrLine = 70
         Shell.fFlags = &H14
         ErrLine = 80
@@ -516,6 +517,10 @@ Public Class cls_FileUtilities
         srcdata = tmpimage.LockBits(bounds, Imaging.ImageLockMode.[ReadOnly], tmpimage.PixelFormat)
         tmpmask = New Bitmap(srcdata.Width, srcdata.Height, srcdata.Stride, Imaging.PixelFormat.Format32bppArgb, srcdata.Scan0)
         g.DrawImage(tmpmask, New Rectangle(0, 0, tmpimage.Width, tmpimage.Height), 0, 0, tmpimage.Width, tmpimage.Height, GraphicsUnit.Pixel, mAttributes)
+        tmpmask.Dispose()
+        tmpimage.UnlockBits(srcdata)
+        tmpimage.Dispose()
+        mAttributes.Dispose()
     End Sub
 
     Public Sub FitImageToPicturebox(ByVal mImage As Image, ByVal Pic As PictureBox, ByVal WH As Integer)
@@ -640,7 +645,9 @@ Public Class cls_FileUtilities
         assembly = System.Reflection.Assembly.GetExecutingAssembly()
         ResFileName = assembly.GetName().Name & "." & ResFileName
         Dim mystream As System.IO.Stream = assembly.GetManifestResourceStream(ResFileName)
-        tmpImage = System.Drawing.Image.FromStream(mystream)
+        Dim msImage As New MemoryStream
+        mystream.CopyTo(msImage)
+        tmpImage = System.Drawing.Image.FromStream(msImage)
         mystream.Close()
         Return tmpImage
 
@@ -962,14 +969,12 @@ Public Class cls_FileUtilities
     End Function
 
     Public Function AreStringArraysIdentical(ByVal Array1 As String(), ByVal Array2 As String()) As Boolean
-        Dim tmpStr1 As String = Join(Array1, " ")
-        Dim tmpStr2 As String = Join(Array2, " ")
-        Return (tmpStr1 = tmpStr2)
+        Return If(Array1, New String() {}).SequenceEqual(If(Array2, New String() {}))
     End Function
 
     Public Function VersionString() As String
         Dim fVersionInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
-        Return fVersionInfo.FileMajorPart & "." & fVersionInfo.FileMinorPart & "." & fVersionInfo.FileBuildPart.ToString.Substring(0, 1) & "." & fVersionInfo.FilePrivatePart.ToString.Substring(0, 1)
+        Return fVersionInfo.FileMajorPart & "." & fVersionInfo.FileMinorPart & "." & fVersionInfo.FileBuildPart & "." & fVersionInfo.FilePrivatePart
     End Function
 
 #End Region
@@ -1178,12 +1183,10 @@ Public Class cls_FileUtilities
 
         Dim ErrLine As Integer = 10
 
-        If File.Exists(mPath) Then DeleteFile(mPath)
-
         ErrLine = 20
         Dim Serializer As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
         ErrLine = 30
-        Dim fsObject As New FileStream(mPath, FileMode.Create, FileAccess.ReadWrite)
+        Dim fsObject As New MemoryStream
         ErrLine = 40
         Try
             ErrLine = 50
@@ -1191,8 +1194,11 @@ Public Class cls_FileUtilities
             ErrLine = 60
         Catch ex As Exception
             ErrLine = 70
+            Throw
         End Try
         ErrLine = 80
+        If File.Exists(mPath) Then DeleteFile(mPath)
+        File.WriteAllBytes(mPath, fsObject.ToArray)
         fsObject.Close()
 
     End Sub
@@ -1212,7 +1218,7 @@ Public Class cls_FileUtilities
     End Function
 
     Public Function RandomNumber(ByVal Max As Double, ByVal min As Double) As Object
-        Randomize()
+        If Not mRandomized Then Randomize() : mRandomized = True
         RandomNumber = CInt(Int(((Max - min + 1) * Rnd()) + min))
     End Function
 

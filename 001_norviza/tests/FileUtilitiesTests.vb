@@ -73,6 +73,8 @@ Public Class FileUtilitiesTests
         Assert.Equal("C:\a\", fu.AddBackSlash("C:\a"))
         Assert.Equal("C:\a\", fu.AddBackSlash("C:\a\"))
         Assert.Equal("a_b_c", fu.CleanFilename("a:b?c", "_"))
+        Assert.Equal("txt", fu.GetFileExtension("/a/b.txt"))
+        Assert.Equal("", fu.GetFileExtension("/a/b"))
     End Sub
 
     <Fact>
@@ -94,6 +96,9 @@ Public Class FileUtilitiesTests
         fu.SaveSerializedObject(f, New List(Of String) From {"c"})
         Assert.Equal(New List(Of String) From {"c"}, fu.LoadSerializedObject(f))
         Assert.Null(fu.LoadSerializedObject(InDir("none.bin")))
+        ' An object that cannot be serialized fails the call and leaves the saved one in place.
+        Assert.ThrowsAny(Of Exception)(Sub() fu.SaveSerializedObject(f, New List(Of Object) From {"d", fu}))
+        Assert.Equal(New List(Of String) From {"c"}, fu.LoadSerializedObject(f))
     End Sub
 
     <Fact>
@@ -102,6 +107,15 @@ Public Class FileUtilitiesTests
         Assert.Equal("2.00 KB", fu.GetFileSizeString(2048))
         Assert.Equal("1.50 MB", fu.GetFileSizeString(1572864))
         Assert.Equal("1.00 GB", fu.GetFileSizeString(1073741824))
+    End Sub
+
+    <Fact>
+    Public Sub RandomNumbersStayInTheirRangeAndDoNotRepeatInCycles()
+        Dim v = Enumerable.Range(0, 1024).Select(Function(i) CInt(fu.RandomNumber(10, 1))).ToArray
+        Assert.Equal(1, v.Min)
+        Assert.Equal(10, v.Max)
+        ' Seeding again on each call repeated the same 256 numbers within a tick of the timer.
+        Assert.InRange(Enumerable.Range(0, 768).Count(Function(i) v(i) = v(i + 256)), 0, 383)
     End Sub
 
     <Fact>
