@@ -145,14 +145,14 @@ Module mod_function
     '30.08.05
     '4.18.00
     Friend Function fkt_ASCIItoHEX(ByRef strText As String) As String
-        ' Hex is not zero-padded: "A" gives "41" but Chr(9) gives "9", which fkt_HEXtoASCII cannot
-        ' read back. Text over 32767 characters overflows the Short counter.
+        ' Two hex digits per character, zero-padded: "A" gives "41" and Chr(9) gives "09", so that
+        ' fkt_HEXtoASCII reads them back in pairs.
         Dim sHexWert, uebergabewert As String
-        Dim i As Short
+        Dim i As Integer
         uebergabewert = ""
 
         For i = 1 To Len(strText)
-            sHexWert = Hex(Asc(Mid(strText, i, 1)))
+            sHexWert = Hex(Asc(Mid(strText, i, 1))).PadLeft(2, "0"c)
             uebergabewert = uebergabewert + sHexWert
         Next i
 
@@ -163,7 +163,7 @@ Module mod_function
     '4.18.00
     Friend Function fkt_HEXtoASCII(ByVal strText As String) As String
         ' Reads digit pairs, so "4142" gives "AB". An odd last digit is read alone.
-        Dim i As Short
+        Dim i As Integer
         Dim uebergabewert As String
 
         uebergabewert = ""
@@ -201,7 +201,7 @@ Module mod_function
             Dim strArray As String()
             Dim sep As String = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
             strArray = sTmp.Split(sep)
-            Dim sTmp2 As String = String.Format("{0:D" & iVorkommazahlen.ToString & "}", System.Convert.ToInt32(strArray(0)))
+            Dim sTmp2 As String = If(strArray(0).StartsWith("-"), "-", "") & String.Format("{0:D" & iVorkommazahlen.ToString & "}", Math.Abs(System.Convert.ToInt32(strArray(0))))
             sTmp = sTmp2 & "," & strArray(1)
         End If
 

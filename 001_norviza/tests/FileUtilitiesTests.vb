@@ -134,5 +134,8 @@ Public Class FileUtilitiesTests
         Assert.True(ok)
         Assert.Equal("", CType(Nothing, String).EncryptTripleDES("key", ok))
         Assert.False(ok)
+        Assert.Equal("0941", fkt_ASCIItoHEX(vbTab & "A"))
+        Assert.Equal("-00000,50", SetCommaAndFormat(-50, 2, 5))
+        Assert.Equal("-00123,45", SetCommaAndFormat(-12345, 2, 5))
     End Sub
 End Class
