@@ -32,9 +32,7 @@ namespace galrania.cls_Extenders
         /// <returns></returns>
         internal static string Left(string Text, int Length)
         {
-            string functionReturnValue = "";
-            functionReturnValue = Text.Substring(0, Length);
-            return functionReturnValue;
+            return Text.Substring(0, Length);
         }
 
         /// <summary>
@@ -45,9 +43,7 @@ namespace galrania.cls_Extenders
         /// <returns></returns>
         internal static string Right(string Text, int Length)
         {
-            string functionReturnValue = "";
-            functionReturnValue = Text.Substring(Text.Length - Length);
-            return functionReturnValue;
+            return Text.Substring(Text.Length - Length);
         }
         /// <summary>
         /// Return the Left Part of a String depending on the Search-Text
@@ -58,7 +54,6 @@ namespace galrania.cls_Extenders
         /// <returns></returns>
         internal static string LeftOf(string Text, string Search, bool CaseSensitive = true)
         {
-            string functionReturnValue = "";
             try
             {
                 int Pos = 0;
@@ -70,13 +65,12 @@ namespace galrania.cls_Extenders
                 {
                     Pos = Text.ToLower().IndexOf(Search.ToLower());
                 }
-                functionReturnValue = Text.Substring(0, Pos);
+                return Text.Substring(0, Pos);
             }
             catch (Exception ex)
             {
-                functionReturnValue = Text;
+                return Text;
             }
-            return functionReturnValue;
         }
         /// <summary>
         /// Return the Right Part of a String depending on the Search-Text
@@ -87,7 +81,6 @@ namespace galrania.cls_Extenders
         /// <returns></returns>
         internal static string RightOf(string Text, string Search, bool CaseSensitive = true)
         {
-            string functionReturnValue = "";
             try
             {
                 int Pos = 0;
@@ -101,18 +94,17 @@ namespace galrania.cls_Extenders
                 }
                 if (Pos >= 0)
                 {
-                    functionReturnValue = Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
+                    return Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
                 }
                 else
                 {
-                    functionReturnValue = Text;
+                    return Text;
                 }
             }
             catch (Exception ex)
             {
-                functionReturnValue = Text;
+                return Text;
             }
-            return functionReturnValue;
         }
         /// <summary>
         /// Return the Left Last Part of a String depending on the Search-Text
@@ -123,7 +115,6 @@ namespace galrania.cls_Extenders
         /// <returns></returns>
         internal static string LeftOfRev(string Text, string Search, bool CaseSensitive = true)
         {
-            string functionReturnValue = "";
             try
             {
                 int Pos = 0;
@@ -135,13 +126,12 @@ namespace galrania.cls_Extenders
                 {
                     Pos = Text.ToLower().LastIndexOf(Search.ToLower());
                 }
-                functionReturnValue = Text.Substring(0, Pos);
+                return Text.Substring(0, Pos);
             }
             catch (Exception ex)
             {
-                functionReturnValue = Text;
+                return Text;
             }
-            return functionReturnValue;
         }
         /// <summary>
         /// Return the Right Last Part of a String depending on the Search-Text
@@ -152,7 +142,6 @@ namespace galrania.cls_Extenders
         /// <returns></returns>
         internal static string RightOfRev(string Text, string Search, bool CaseSensitive = true)
         {
-            string functionReturnValue = "";
             try
             {
                 int Pos = 0;
@@ -166,18 +155,17 @@ namespace galrania.cls_Extenders
                 }
                 if (Pos >= 0)
                 {
-                    functionReturnValue = Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
+                    return Text.Substring(Pos + Search.Length, Text.Length - Pos - Search.Length);
                 }
                 else
                 {
-                    functionReturnValue = Text;
+                    return Text;
                 }
             }
             catch (Exception ex)
             {
-                functionReturnValue = Text;
+                return Text;
             }
-            return functionReturnValue;
         }
         /// <summary>
         /// Return a Delimited String in the middle depending on the Search-Texts
