@@ -13,20 +13,12 @@ Public Module modString
 
     <System.Runtime.CompilerServices.Extension()> _
     Public Function Left(Text As String, Length As Integer) As String
-        Dim Result As String = ""
-
-        Result = Text.Substring(0, Length)
-
-        Return Result
+        Return Text.Substring(0, Length)
     End Function
 
     <System.Runtime.CompilerServices.Extension()> _
     Public Function Right(Text As String, Length As Integer) As String
-        Dim Result As String = ""
-
-        Result = Text.Substring(Text.Length - Length)
-
-        Return Result
+        Return Text.Substring(Text.Length - Length)
     End Function
 
     <System.Runtime.CompilerServices.Extension()> _
