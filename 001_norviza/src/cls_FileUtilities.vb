@@ -307,8 +307,7 @@ Public Class cls_FileUtilities
 
 
     Public Function GetSpecialFolder(ByVal mFolder As Environment.SpecialFolder) As String
-        Dim SpecialFolder As String = Environment.GetFolderPath(mFolder)
-        Return SpecialFolder
+        Return Environment.GetFolderPath(mFolder)
     End Function
 
     Public Function GetWindowsFolder(Optional ByVal LongPath As Boolean = False) As String
@@ -358,9 +357,8 @@ Public Class cls_FileUtilities
     Public Function GetLongPath(ByVal sShortFilename As String) As String
 
         Dim sLongPath As String = New String(" ", 1024)
-        Dim sDummy As Integer
 
-        sDummy = GetLongPathName(sShortFilename, sLongPath, sLongPath.Length)
+        GetLongPathName(sShortFilename, sLongPath, sLongPath.Length)
         Return StripTerminator(sLongPath)
 
     End Function
@@ -483,7 +481,7 @@ Public Class cls_FileUtilities
 
 
     Public Function CopyFile(ByVal source As String, ByVal dest As String) As Boolean
-        CopyFile = IIf(PerformShellAction(source, dest, FO_COPY) = 0, True, False)
+        CopyFile = PerformShellAction(source, dest, FO_COPY) = 0
     End Function
 
 
@@ -752,29 +750,24 @@ Public Class cls_FileUtilities
 
     Public Function StringToBytes(ByVal Data As String) As Byte()
         Dim tmp As System.Text.Encoding = System.Text.Encoding.ASCII
-        Dim dataStr As Byte() = tmp.GetBytes(Data)
-        Return dataStr
+        Return tmp.GetBytes(Data)
     End Function
 
     Public Function BytesToString(ByVal mBytes As Byte()) As String
         Dim tmp As System.Text.Encoding = System.Text.Encoding.ASCII
-        Dim Data As String = tmp.GetString(mBytes)
-        Return Data
+        Return tmp.GetString(mBytes)
     End Function
 
     Public Function UnicodeBytesToString(ByVal mBytes As Byte()) As String
         Dim tmp As System.Text.Encoding = System.Text.Encoding.Unicode
-        Dim Data As String = StripTerminator(tmp.GetString(mBytes))
-        Return Data
+        Return StripTerminator(tmp.GetString(mBytes))
     End Function
 
     Public Function ImageToBytes(ByVal mImg As Image) As Byte()
         If Not (mImg Is Nothing) Then
             Dim ms As New MemoryStream
             mImg.Save(ms, Imaging.ImageFormat.Jpeg)
-            Dim Data((ms.Length - 1)) As Byte
-            Data = ms.ToArray
-            Return Data
+            Return ms.ToArray
         End If
     End Function
 
@@ -811,16 +804,13 @@ Public Class cls_FileUtilities
 
     Public Function CompareHashes(ByVal mHash1 As Byte(), ByVal mHash2 As Byte()) As Boolean
 
-        Dim mReturn As Boolean
-        mReturn = mHash1.SequenceEqual(mHash2)
-        Return mReturn
+        Return mHash1.SequenceEqual(mHash2)
 
     End Function
 
     Public Function MakeBase64(ByVal Text As String) As String
         Dim tmp As System.Text.Encoding = System.Text.Encoding.ASCII
-        Dim dataStr As Byte() = tmp.GetBytes(Text)
-        Return Convert.ToBase64String(dataStr)
+        Return Convert.ToBase64String(tmp.GetBytes(Text))
     End Function
 
 
@@ -1077,7 +1067,6 @@ Public Class cls_FileUtilities
 
     Public Function ListviewFind(ByVal LV As ListView, ByVal FindWhat As String, Optional ByVal WholeItemText As Boolean = False) As Integer
 
-        Dim FoundAt As Integer = -1
         Dim FindInfo As LVFINDINFO
 
         If WholeItemText Then
@@ -1092,8 +1081,7 @@ Public Class cls_FileUtilities
         FindInfo.pt.Y = 0
         FindInfo.vkDirection = 0
 
-        FoundAt = SendMessage(LV.Handle, LVM_FINDITEM, -1, FindInfo)
-        Return FoundAt
+        Return SendMessage(LV.Handle, LVM_FINDITEM, -1, FindInfo)
 
     End Function
 
