@@ -96,10 +96,10 @@ Public Class cls_ThisApp
             mExeName = Dir(mAppPath)
 
             MyErr = 40
-            Dim nt As String() = Split(mExeName, ".")
+            Dim sNameParts As String() = Split(mExeName, ".")
             MyErr = 50
             ' The program name is the text before the first dot, so "Tool.Data.exe" gives "Tool".
-            mPrgName = nt(0)
+            mPrgName = sNameParts(0)
 
             MyErr = 60
             ' The file name is cut from the end of the full path, so "C:\Apps\Tool.exe" gives
@@ -118,9 +118,8 @@ Public Class cls_ThisApp
             MyErr = 110
             Dim revision As Integer = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version.Revision
             MyErr = 120
-            Dim tmp As String = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version.ToString()
+            mExeVersion = System.Reflection.Assembly.GetExecutingAssembly.GetName().Version.ToString()
             MyErr = 130
-            mExeVersion = tmp
             MyErr = 140
 
         Catch ex As Exception
