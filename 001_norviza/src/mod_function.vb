@@ -115,7 +115,7 @@ Module mod_function
             'ALLUsERPROFILE
             'C:\Documents and Settings\All Users   '' Application Data\...
 110:        gl_sPathAllUserApplication = Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData)
-120:        gl_sPathAllUserApplication = gl_sPathAllUserApplication.ToString & "\" & gl_sPrgName & "\"
+120:        gl_sPathAllUserApplication = gl_sPathAllUserApplication & "\" & gl_sPrgName & "\"
 
         Catch ex As Exception
             sError.Append("Error line: " & Err.Erl()).AppendLine()
@@ -209,9 +209,7 @@ Module mod_function
     End Function
 
     Friend Function AddDecimal(ByVal iValue As Double, ByVal iNachKommastellen As Integer) As Double
-        Dim Ergebnis As Double
-        Ergebnis = iValue / Math.Pow(10, iNachKommastellen)
-        Return Ergebnis
+        Return iValue / Math.Pow(10, iNachKommastellen)
     End Function
 #End Region
 
