@@ -294,7 +294,7 @@ Module mod_globalvariable
     Friend gl_sStartTimeMsec As String = ""
 #End Region
 
-    Friend gl_dontcopySourcefile As Boolean = CBool(False) ' '4.18.00 for test only
+    Friend gl_dontcopySourcefile As Boolean = False ' '4.18.00 for test only
 
 #Region "Klassen"
     ''' <summary>
@@ -305,32 +305,32 @@ Module mod_globalvariable
 #End Region
 
     Friend gl_sProjectName As String = ""
-    Friend gl_bProjectActive As Boolean = CBool(True)
+    Friend gl_bProjectActive As Boolean = True
 
-    Friend gl_bBinfilemodusMOVEnoconversion As Boolean = CBool(False) '2.02.04
+    Friend gl_bBinfilemodusMOVEnoconversion As Boolean = False '2.02.04
     Friend gl_sFormatfile As String = "*.*" '21.08.2006
-    Friend gl_bRunExcelmakro As Boolean = CBool(False) '"
+    Friend gl_bRunExcelmakro As Boolean = False '"
 
-    Friend gl_bMesurementdata As Boolean = CBool(True) '"
-    Friend gl_btimeselection As Boolean = CBool(False) '"
-    Friend gl_bScaleInfoInclusive As Boolean = CBool(False) '"inkludiert Format, ChNo, LeftRight, LinearScale ...
+    Friend gl_bMesurementdata As Boolean = True '"
+    Friend gl_btimeselection As Boolean = False '"
+    Friend gl_bScaleInfoInclusive As Boolean = False '"inkludiert Format, ChNo, LeftRight, LinearScale ...
 
-    Friend gl_bAlarm As Boolean = CBool(False) '"
-    Friend gl_bEvents As Boolean = CBool(False) '"
-    Friend gl_bAudittrail As Boolean = CBool(False) '"
-    Friend gl_bSignature As Boolean = CBool(False) '"
-    Friend gl_bControlevents As Boolean = CBool(False) '"
-    Friend gl_bControlPV As Boolean = CBool(False) '"
-    Friend gl_bPrinter1 As Boolean = CBool(False) '"
-    Friend gl_bPrinter2 As Boolean = CBool(False) '"
-    Friend gl_bDelreportfile As Boolean = CBool(False) '"
+    Friend gl_bAlarm As Boolean = False '"
+    Friend gl_bEvents As Boolean = False '"
+    Friend gl_bAudittrail As Boolean = False '"
+    Friend gl_bSignature As Boolean = False '"
+    Friend gl_bControlevents As Boolean = False '"
+    Friend gl_bControlPV As Boolean = False '"
+    Friend gl_bPrinter1 As Boolean = False '"
+    Friend gl_bPrinter2 As Boolean = False '"
+    Friend gl_bDelreportfile As Boolean = False '"
 
     'Form
-    Friend gl_bPrinterorientationLand As Boolean = CBool(False) '"
-    Friend gl_bExcelsourcefileAlEvSeparate As Boolean = CBool(False)
+    Friend gl_bPrinterorientationLand As Boolean = False '"
+    Friend gl_bExcelsourcefileAlEvSeparate As Boolean = False
 
-    Friend gl_bTimeSettingsChange As Boolean = CBool(False) 'vorher 1 20.03.06
-    Friend gl_bSettingsChange As Boolean = CBool(False) 'vorher 1  20.03.06
+    Friend gl_bTimeSettingsChange As Boolean = False 'vorher 1 20.03.06
+    Friend gl_bSettingsChange As Boolean = False 'vorher 1  20.03.06
 
     Friend gl_iStartRow As Integer = 1 'ev. erster Daten kann weiter unten...
     Friend gl_iStartCol As Integer = 1  '"
