@@ -16,8 +16,8 @@ Public Class cls_FileUtilities
     Private Const VK_CONTROL = &H11
     Private Const SplitChar As String = "€"
     Private Const AssignChar As String = "="
-    Private Const SelectionStart As String = "["
-    Private Const SelectionEnd As String = "]"
+    Private Const SectionStart As String = "["
+    Private Const SectionEnd As String = "]"
     Private mFilename As String
     Private Shared mWavBuf As GCHandle
     Private Shared mRandomized As Boolean
@@ -1007,7 +1007,7 @@ Public Class cls_FileUtilities
 
         While Not objReader.EndOfStream
             Line = objReader.ReadLine.Trim
-            If Line.Length And IsSelection(Line) Then
+            If Line.Length And IsSection(Line) Then
                 CurSection = RemoveBrackets(Line)
                 If Section.Length > 0 And (CurSection.ToUpper <> Section.ToUpper) Then
                     isFound = False
@@ -1017,7 +1017,7 @@ Public Class cls_FileUtilities
             End If
             If Line.Length And isFound Then
                 If Section.Length > 0 Then
-                    If Not (IsSelection(Line)) Then
+                    If Not (IsSection(Line)) Then
                         Dim tmp() As String = Line.Split(CChar(AssignChar))
                         Dim tmpString As String = tmp(0) & SplitChar
                         If tmp.Length > 1 Then
@@ -1040,7 +1040,7 @@ Public Class cls_FileUtilities
 
     End Function
 
-    Private Function GetSelection(ByVal TmpLine As String) As String
+    Private Function GetSection(ByVal TmpLine As String) As String
         Dim Pos As Integer = TmpLine.IndexOf(SplitChar)
         If Pos = 0 Then
             Return ""
@@ -1053,8 +1053,8 @@ Public Class cls_FileUtilities
         Return (StrComp(Source, FindStr, CompareMethod.Text) = 0)
     End Function
 
-    Private Function IsSelection(ByVal TempLine As String) As Boolean
-        Return (TempLine.StartsWith(SelectionStart) And TempLine.EndsWith(SelectionEnd))
+    Private Function IsSection(ByVal TempLine As String) As Boolean
+        Return (TempLine.StartsWith(SectionStart) And TempLine.EndsWith(SectionEnd))
     End Function
 
     Private Function RemoveBrackets(ByVal TempLine As String) As String
