@@ -16,8 +16,8 @@ Public Class cls_FileUtilities
     Private Const VK_CONTROL = &H11
     Private Const SplitChar As String = "€"
     Private Const AssignChar As String = "="
-    Private Const SelectionStart As String = "["
-    Private Const SelectionEnd As String = "]"
+    Private Const SectionStart As String = "["
+    Private Const SectionEnd As String = "]"
     Private mFilename As String
     Private Shared mWavBuf As GCHandle
     Private Shared mRandomized As Boolean
@@ -307,8 +307,7 @@ Public Class cls_FileUtilities
 
 
     Public Function GetSpecialFolder(ByVal mFolder As Environment.SpecialFolder) As String
-        Dim SpecialFolder As String = Environment.GetFolderPath(mFolder)
-        Return SpecialFolder
+        Return Environment.GetFolderPath(mFolder)
     End Function
 
     Public Function GetWindowsFolder(Optional ByVal LongPath As Boolean = False) As String
@@ -358,9 +357,8 @@ Public Class cls_FileUtilities
     Public Function GetLongPath(ByVal sShortFilename As String) As String
 
         Dim sLongPath As String = New String(" ", 1024)
-        Dim sDummy As Integer
 
-        sDummy = GetLongPathName(sShortFilename, sLongPath, sLongPath.Length)
+        GetLongPathName(sShortFilename, sLongPath, sLongPath.Length)
         Return StripTerminator(sLongPath)
 
     End Function
@@ -483,7 +481,7 @@ Public Class cls_FileUtilities
 
 
     Public Function CopyFile(ByVal source As String, ByVal dest As String) As Boolean
-        CopyFile = IIf(PerformShellAction(source, dest, FO_COPY) = 0, True, False)
+        CopyFile = PerformShellAction(source, dest, FO_COPY) = 0
     End Function
 
 
@@ -752,29 +750,24 @@ Public Class cls_FileUtilities
 
     Public Function StringToBytes(ByVal Data As String) As Byte()
         Dim tmp As System.Text.Encoding = System.Text.Encoding.ASCII
-        Dim dataStr As Byte() = tmp.GetBytes(Data)
-        Return dataStr
+        Return tmp.GetBytes(Data)
     End Function
 
     Public Function BytesToString(ByVal mBytes As Byte()) As String
         Dim tmp As System.Text.Encoding = System.Text.Encoding.ASCII
-        Dim Data As String = tmp.GetString(mBytes)
-        Return Data
+        Return tmp.GetString(mBytes)
     End Function
 
     Public Function UnicodeBytesToString(ByVal mBytes As Byte()) As String
         Dim tmp As System.Text.Encoding = System.Text.Encoding.Unicode
-        Dim Data As String = StripTerminator(tmp.GetString(mBytes))
-        Return Data
+        Return StripTerminator(tmp.GetString(mBytes))
     End Function
 
     Public Function ImageToBytes(ByVal mImg As Image) As Byte()
         If Not (mImg Is Nothing) Then
             Dim ms As New MemoryStream
             mImg.Save(ms, Imaging.ImageFormat.Jpeg)
-            Dim Data((ms.Length - 1)) As Byte
-            Data = ms.ToArray
-            Return Data
+            Return ms.ToArray
         End If
     End Function
 
@@ -811,16 +804,13 @@ Public Class cls_FileUtilities
 
     Public Function CompareHashes(ByVal mHash1 As Byte(), ByVal mHash2 As Byte()) As Boolean
 
-        Dim mReturn As Boolean
-        mReturn = mHash1.SequenceEqual(mHash2)
-        Return mReturn
+        Return mHash1.SequenceEqual(mHash2)
 
     End Function
 
     Public Function MakeBase64(ByVal Text As String) As String
         Dim tmp As System.Text.Encoding = System.Text.Encoding.ASCII
-        Dim dataStr As Byte() = tmp.GetBytes(Text)
-        Return Convert.ToBase64String(dataStr)
+        Return Convert.ToBase64String(tmp.GetBytes(Text))
     End Function
 
 
@@ -1017,7 +1007,7 @@ Public Class cls_FileUtilities
 
         While Not objReader.EndOfStream
             Line = objReader.ReadLine.Trim
-            If Line.Length And IsSelection(Line) Then
+            If Line.Length And IsSection(Line) Then
                 CurSection = RemoveBrackets(Line)
                 If Section.Length > 0 And (CurSection.ToUpper <> Section.ToUpper) Then
                     isFound = False
@@ -1027,7 +1017,7 @@ Public Class cls_FileUtilities
             End If
             If Line.Length And isFound Then
                 If Section.Length > 0 Then
-                    If Not (IsSelection(Line)) Then
+                    If Not (IsSection(Line)) Then
                         Dim tmp() As String = Line.Split(CChar(AssignChar))
                         Dim tmpString As String = tmp(0) & SplitChar
                         If tmp.Length > 1 Then
@@ -1050,7 +1040,7 @@ Public Class cls_FileUtilities
 
     End Function
 
-    Private Function GetSelection(ByVal TmpLine As String) As String
+    Private Function GetSection(ByVal TmpLine As String) As String
         Dim Pos As Integer = TmpLine.IndexOf(SplitChar)
         If Pos = 0 Then
             Return ""
@@ -1063,8 +1053,8 @@ Public Class cls_FileUtilities
         Return (StrComp(Source, FindStr, CompareMethod.Text) = 0)
     End Function
 
-    Private Function IsSelection(ByVal TempLine As String) As Boolean
-        Return (TempLine.StartsWith(SelectionStart) And TempLine.EndsWith(SelectionEnd))
+    Private Function IsSection(ByVal TempLine As String) As Boolean
+        Return (TempLine.StartsWith(SectionStart) And TempLine.EndsWith(SectionEnd))
     End Function
 
     Private Function RemoveBrackets(ByVal TempLine As String) As String
@@ -1077,7 +1067,6 @@ Public Class cls_FileUtilities
 
     Public Function ListviewFind(ByVal LV As ListView, ByVal FindWhat As String, Optional ByVal WholeItemText As Boolean = False) As Integer
 
-        Dim FoundAt As Integer = -1
         Dim FindInfo As LVFINDINFO
 
         If WholeItemText Then
@@ -1092,8 +1081,7 @@ Public Class cls_FileUtilities
         FindInfo.pt.Y = 0
         FindInfo.vkDirection = 0
 
-        FoundAt = SendMessage(LV.Handle, LVM_FINDITEM, -1, FindInfo)
-        Return FoundAt
+        Return SendMessage(LV.Handle, LVM_FINDITEM, -1, FindInfo)
 
     End Function
 
