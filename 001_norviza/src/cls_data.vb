@@ -111,15 +111,15 @@ Public Class cls_data
         ' The serializer is built for List(Of T), not T, so the XML root is the list and one
         ' Deserialize returns the whole list. XmlSerializer created from a plain Type reuses
         ' its generated assembly, so repeated calls don't build new assemblies.
-        Dim serialiazer As New Xml.Serialization.XmlSerializer(GetType(List(Of T)))
-        serialiazer.Serialize(writer, oldList)
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(List(Of T)))
+        serializer.Serialize(writer, oldList)
         stringValue = writer.ToString()
         ' Die xml wieder in Objekte kopieren, die einer Kopie
         ' der originalen Liste hinzugefügt werden.
         Dim reader As New System.IO.StringReader(stringValue)
         ' The same serializer instance writes and reads, so element names match on both sides
         ' and the cast gets a List(Of T).
-        Dim newList As List(Of T) = CType(serialiazer.Deserialize(reader), List(Of T))
+        Dim newList As List(Of T) = CType(serializer.Deserialize(reader), List(Of T))
         reader.Close()
         Return newList
     End Function
