@@ -105,7 +105,6 @@ Public Class cls_data
     ''' unlike the Shared clone helpers above.
     ''' </summary>
     Public Function CopyList(Of T)(ByVal oldList As List(Of T)) As List(Of T)
-        Dim stringValue As String = ""
         ' Alle Objekte in eine xml kopieren
         Dim writer As New System.IO.StringWriter()
         ' The serializer is built for List(Of T), not T, so the XML root is the list and one
@@ -113,10 +112,9 @@ Public Class cls_data
         ' its generated assembly, so repeated calls don't build new assemblies.
         Dim serializer As New Xml.Serialization.XmlSerializer(GetType(List(Of T)))
         serializer.Serialize(writer, oldList)
-        stringValue = writer.ToString()
         ' Die xml wieder in Objekte kopieren, die einer Kopie
         ' der originalen Liste hinzugefügt werden.
-        Dim reader As New System.IO.StringReader(stringValue)
+        Dim reader As New System.IO.StringReader(writer.ToString())
         ' The same serializer instance writes and reads, so element names match on both sides
         ' and the cast gets a List(Of T).
         Dim newList As List(Of T) = CType(serializer.Deserialize(reader), List(Of T))
