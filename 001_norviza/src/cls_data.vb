@@ -226,7 +226,7 @@ Public Class cls_data
     ''' </summary>
     Public Shared Function ErsterWertAusserhalbBereichAbZeitpunktInSec(ByVal lst As List(Of cls_ListMeasurementValues), ByRef ZeitInSec As Integer, ByRef MinWert As Integer, ByRef MaxWert As Integer) As cls_ListMeasurementValues
         Dim clsReturnItem As New cls_ListMeasurementValues
-        clsReturnItem = CType(lst(lst.Count - 1), cls_ListMeasurementValues) 'das letzte Element wird als ReturnValue initialisiert, z.B. falls keine Werte ausserhalb der Toleranz existieren
+        clsReturnItem = lst(lst.Count - 1) 'das letzte Element wird als ReturnValue initialisiert, z.B. falls keine Werte ausserhalb der Toleranz existieren
         ' There is no early exit: the whole list is scanned, and the time comparison, not the
         ' list order, picks the earliest hit. The last element's time also caps the search,
         ' because an element later than it can never pass the time test.
