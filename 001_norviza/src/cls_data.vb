@@ -263,10 +263,10 @@ Public Class cls_data
         Dim iAnzahlWerteImToleranzbereich As Integer = 0
         Dim clsReturnItem As New cls_ListMeasurementValues
         clsReturnItem = lst(0)
-        Dim clsErstesElementImTolleranzbereich As New cls_ListMeasurementValues
+        Dim clsVorgaengerElement As New cls_ListMeasurementValues
         ' Before the first pass the "previous element" is lst(0) itself. So a run that starts
         ' on the very first element returns lst(0), not an element before it.
-        clsErstesElementImTolleranzbereich = lst(0)
+        clsVorgaengerElement = lst(0)
         ' Example with MinWert 10, MaxWert 20, Toleranz 1, minimum 2 and values 5, 12, 12.5,
         ' 13, 13.4. 5 is outside the band. 12 is inside but 7 away from 5, so it fails as
         ' well. 12.5 is the first good step: the element with 12 becomes the result and the
@@ -281,7 +281,7 @@ Public Class cls_data
             If dblMinimumWert > MinWert AndAlso dblMinimumWert < MaxWert AndAlso Math.Abs((dblMinimumWert - dblVorgaengerWert)) <= Toleranz Then
                 ' Only the first good step of a run sets the result. Later steps in the same
                 ' run leave it unchanged, so the result always points at the run's start.
-                If iAnzahlWerteImToleranzbereich = 0 Then clsReturnItem = clsErstesElementImTolleranzbereich
+                If iAnzahlWerteImToleranzbereich = 0 Then clsReturnItem = clsVorgaengerElement
                 ' The test comes before the increment, so the loop only leaves early on the
                 ' step after the count has reached the minimum. With a minimum of 0 it leaves
                 ' on the first good step and returns that step's previous element.
@@ -298,7 +298,7 @@ Public Class cls_data
             ' always measured against the element right before it, whether or not that element
             ' was in the band.
             dblVorgaengerWert = y.ValueMin
-            clsErstesElementImTolleranzbereich = y
+            clsVorgaengerElement = y
         Next
         ' This handles a list that ends in the middle of a run. A run that reached the minimum
         ' by the last element still counts; in the example above, a list ending at 13 still
