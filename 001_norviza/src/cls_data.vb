@@ -278,7 +278,7 @@ Public Class cls_data
             ' run. MinWert and MaxWert are Integer, so the band edges are always whole
             ' numbers. Only the step is tested against Toleranz: the previous element may lie
             ' outside the band and is still returned as the start of the run.
-            If dblMinimumWert > MinWert AndAlso dblMinimumWert < MaxWert AndAlso Math.Abs((dblMinimumWert - dblVorgaengerWert)) <= Toleranz Then
+            If dblMinimumWert > MinWert AndAlso dblMinimumWert < MaxWert AndAlso Math.Abs(dblMinimumWert - dblVorgaengerWert) <= Toleranz Then
                 ' Only the first good step of a run sets the result. Later steps in the same
                 ' run leave it unchanged, so the result always points at the run's start.
                 If iAnzahlWerteImToleranzbereich = 0 Then clsReturnItem = clsVorgaengerElement
