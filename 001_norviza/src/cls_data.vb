@@ -105,21 +105,19 @@ Public Class cls_data
     ''' unlike the Shared clone helpers above.
     ''' </summary>
     Public Function CopyList(Of T)(ByVal oldList As List(Of T)) As List(Of T)
-        Dim stringValue As String = ""
         ' Alle Objekte in eine xml kopieren
         Dim writer As New System.IO.StringWriter()
         ' The serializer is built for List(Of T), not T, so the XML root is the list and one
         ' Deserialize returns the whole list. XmlSerializer created from a plain Type reuses
         ' its generated assembly, so repeated calls don't build new assemblies.
-        Dim serialiazer As New Xml.Serialization.XmlSerializer(GetType(List(Of T)))
-        serialiazer.Serialize(writer, oldList)
-        stringValue = writer.ToString()
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(List(Of T)))
+        serializer.Serialize(writer, oldList)
         ' Die xml wieder in Objekte kopieren, die einer Kopie
         ' der originalen Liste hinzugefügt werden.
-        Dim reader As New System.IO.StringReader(stringValue)
+        Dim reader As New System.IO.StringReader(writer.ToString())
         ' The same serializer instance writes and reads, so element names match on both sides
         ' and the cast gets a List(Of T).
-        Dim newList As List(Of T) = CType(serialiazer.Deserialize(reader), List(Of T))
+        Dim newList As List(Of T) = CType(serializer.Deserialize(reader), List(Of T))
         reader.Close()
         Return newList
     End Function
@@ -228,7 +226,7 @@ Public Class cls_data
     ''' </summary>
     Public Shared Function ErsterWertAusserhalbBereichAbZeitpunktInSec(ByVal lst As List(Of cls_ListMeasurementValues), ByRef ZeitInSec As Integer, ByRef MinWert As Integer, ByRef MaxWert As Integer) As cls_ListMeasurementValues
         Dim clsReturnItem As New cls_ListMeasurementValues
-        clsReturnItem = CType(lst(lst.Count - 1), cls_ListMeasurementValues) 'das letzte Element wird als ReturnValue initialisiert, z.B. falls keine Werte ausserhalb der Toleranz existieren
+        clsReturnItem = lst(lst.Count - 1) 'das letzte Element wird als ReturnValue initialisiert, z.B. falls keine Werte ausserhalb der Toleranz existieren
         ' There is no early exit: the whole list is scanned, and the time comparison, not the
         ' list order, picks the earliest hit. The last element's time also caps the search,
         ' because an element later than it can never pass the time test.
@@ -265,10 +263,10 @@ Public Class cls_data
         Dim iAnzahlWerteImToleranzbereich As Integer = 0
         Dim clsReturnItem As New cls_ListMeasurementValues
         clsReturnItem = lst(0)
-        Dim clsErstesElementImTolleranzbereich As New cls_ListMeasurementValues
+        Dim clsVorgaengerElement As New cls_ListMeasurementValues
         ' Before the first pass the "previous element" is lst(0) itself. So a run that starts
         ' on the very first element returns lst(0), not an element before it.
-        clsErstesElementImTolleranzbereich = lst(0)
+        clsVorgaengerElement = lst(0)
         ' Example with MinWert 10, MaxWert 20, Toleranz 1, minimum 2 and values 5, 12, 12.5,
         ' 13, 13.4. 5 is outside the band. 12 is inside but 7 away from 5, so it fails as
         ' well. 12.5 is the first good step: the element with 12 becomes the result and the
@@ -280,10 +278,10 @@ Public Class cls_data
             ' run. MinWert and MaxWert are Integer, so the band edges are always whole
             ' numbers. Only the step is tested against Toleranz: the previous element may lie
             ' outside the band and is still returned as the start of the run.
-            If dblMinimumWert > MinWert AndAlso dblMinimumWert < MaxWert AndAlso Math.Abs((dblMinimumWert - dblVorgaengerWert)) <= Toleranz Then
+            If dblMinimumWert > MinWert AndAlso dblMinimumWert < MaxWert AndAlso Math.Abs(dblMinimumWert - dblVorgaengerWert) <= Toleranz Then
                 ' Only the first good step of a run sets the result. Later steps in the same
                 ' run leave it unchanged, so the result always points at the run's start.
-                If iAnzahlWerteImToleranzbereich = 0 Then clsReturnItem = clsErstesElementImTolleranzbereich
+                If iAnzahlWerteImToleranzbereich = 0 Then clsReturnItem = clsVorgaengerElement
                 ' The test comes before the increment, so the loop only leaves early on the
                 ' step after the count has reached the minimum. With a minimum of 0 it leaves
                 ' on the first good step and returns that step's previous element.
@@ -300,7 +298,7 @@ Public Class cls_data
             ' always measured against the element right before it, whether or not that element
             ' was in the band.
             dblVorgaengerWert = y.ValueMin
-            clsErstesElementImTolleranzbereich = y
+            clsVorgaengerElement = y
         Next
         ' This handles a list that ends in the middle of a run. A run that reached the minimum
         ' by the last element still counts; in the example above, a list ending at 13 still
