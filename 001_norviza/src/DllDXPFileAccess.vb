@@ -414,7 +414,7 @@ Module DllDXPFileAccess
         Dim sFileType, sDeviceType, sSerialNo, sFileMessage, sStartTime, sEndTime, sSampleRate, sTimeCorrect As String
         Dim sTriggerDateTime, sTriggerDate, sTriggerTime, sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, sGroupName As String
         Dim sLabels() As String
-        Dim sValues() As Object
+        Dim oValues() As Object
 
 10:     sbError.Append("DllDXPFileAccess.fkt_ReadDXPFileInfo").AppendLine()
 20:     sbError.Append(sFileName).AppendLine()
@@ -427,11 +427,11 @@ Module DllDXPFileAccess
                        "StartTime", "EndTime", "SampleRate", "TimeCorrect", "TriggerDateTime", "TriggerDate", "TriggerTime", "TriggerNo", "UserInfo",
                        "StartUser", "StopUser", "StartedBy", "StoppedBy", "StartingCond", "DividingCond", "GroupNum", "ChInGrpNum", "GroupName",
                        "AlarmNum", "EventNum", "UserFlag", "AlarmON", "AlarmLevels", "OperatinLogNum"}
-60:         sValues = {lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lValidDataCount,
+60:         oValues = {lCRCStatus, sFileType, sDeviceType, sSerialNo, sFileMessage, lMeasChannelCount, lMathChannelCount, lValidDataCount,
                        sStartTime, sEndTime, sSampleRate, sTimeCorrect, sTriggerDateTime, sTriggerDate, sTriggerTime, lTriggerNo, lUserInfo,
                        sStartUser, sStopUser, sStartedBy, sStoppedBy, sStartingCond, sDividingCond, lGroupNum, lChInGrpNum, sGroupName,
                        lAlarmNum, lEventNum, lUserFlag, lAlarmON, lAlarmLevels, lOperatinLogNum}
-70:         sInfo = fkt_FileInfoPairs(sLabels, sValues, obj_lstview)
+70:         sInfo = fkt_FileInfoPairs(sLabels, oValues, obj_lstview)
         Catch ex As Exception
             sub_DXPLogError(sbError, ex, Err.Erl)
         End Try
