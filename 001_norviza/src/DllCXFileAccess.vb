@@ -855,9 +855,9 @@ Module DllCXFileAccess
     Friend Sub CXGetCtrlModeInfo(ByVal lhandle As Long, ByVal sFileName As String, ByVal CtrlModeNo As Integer, _
         ByRef lCtrlModeDataNo As Integer, ByRef sCtrlModeDate As String, ByRef sCtrlModeTime As String, _
         ByRef sCtrlModeProgRun As String, ByRef sCtrlModeHold As String, ByRef sCtrlModeWait As String, _
-        ByRef sCtrlModeAdv As String, ByRef sCtrlModeProgExsit As String, ByRef lCtrlModeLoopNo As Integer, _
+        ByRef sCtrlModeAdv As String, ByRef sCtrlModeProgExist As String, ByRef lCtrlModeLoopNo As Integer, _
         ByRef sCtrlModeRun As String, ByRef sCtrlModeChangeMode As String, ByRef sCtrlModeStatus As String, _
-        ByRef sCtrlModeTag As String, ByRef sCtrModeComment As String, ByRef sCtrlModeRemote As String)
+        ByRef sCtrlModeTag As String, ByRef sCtrlModeComment As String, ByRef sCtrlModeRemote As String)
 10:     Dim sbError As New StringBuilder
         Dim lHandleLocal As Integer
         Dim iFlags(8) As Integer
@@ -881,13 +881,13 @@ Module DllCXFileAccess
 140:        sCtrlModeHold = IIf(iFlags(3) <> 0, "ON", "OFF")
 150:        sCtrlModeWait = IIf(iFlags(4) <> 0, "ON", "OFF")
 160:        sCtrlModeAdv = IIf(iFlags(5) <> 0, "ON", "OFF")
-170:        sCtrlModeProgExsit = IIf(iFlags(6) <> 0, "ON", "OFF")
+170:        sCtrlModeProgExist = IIf(iFlags(6) <> 0, "ON", "OFF")
 180:        sCtrlModeRun = IIf(iFlags(7) <> 0, "RUN", "STOP")
 190:        sCtrlModeRemote = IIf(iFlags(8) <> 0, "REMOTE", "LOCAL")
 200:        sCtrlModeChangeMode = fkt_RecorderText(modeText.Value)
 210:        sCtrlModeStatus = fkt_RecorderText(statusText.Value)
 220:        sCtrlModeTag = fkt_RecorderText(chTag.Value)
-230:        sCtrModeComment = fkt_RecorderText(comment.Value)
+230:        sCtrlModeComment = fkt_RecorderText(comment.Value)
 240:        If lhandle = 0 Then
                 DllCXcloseReadFile(lHandleLocal)
             End If
