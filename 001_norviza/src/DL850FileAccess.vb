@@ -51,7 +51,7 @@ Friend Module DL850FileAccess
 110:            For iBlock = 0 To lBlockCount - 1
 120:                oChannel = New DL850Channel
 130:                oChannel.iBlockNo = iBlock
-140:                sbText = New StringBuilder(AnonymousEnum.MAX_WDF_TRACE_NAME)
+140:                sbText = New StringBuilder(WDFMaxLength.MAX_WDF_TRACE_NAME)
                     DL850APIPublic.WdfGetTraceName(hFile, iTrace, sbText)
                     oChannel.sTraceName = DllDXFileAccess.fkt_StrFilter(sbText.ToString, sTextChars, True).Trim
 150:                DL850APIPublic.WdfGetVDataType(hFile, iTrace, iBlock, iDataType)
@@ -61,16 +61,16 @@ Friend Module DL850FileAccess
 190:                DL850APIPublic.WdfGetVOffset(hFile, iTrace, iBlock, oChannel.dTraceVOffset)
 200:                DL850APIPublic.WdfGetHOffset(hFile, iTrace, iBlock, oChannel.dTraceHOffset)
 210:                DL850APIPublic.WdfGetVIllegalData(hFile, iTrace, iBlock, oChannel.dTraceVIllegalData)
-220:                sbText = New StringBuilder(AnonymousEnum.MAX_WDF_V_UNIT)
+220:                sbText = New StringBuilder(WDFMaxLength.MAX_WDF_V_UNIT)
                     DL850APIPublic.WdfGetVUnit(hFile, iTrace, iBlock, sbText)
                     oChannel.sTraceVUnit = DllDXFileAccess.fkt_StrFilter(sbText.ToString, sTextChars, True).Trim
-230:                sbText = New StringBuilder(AnonymousEnum.MAX_WDF_H_UNIT)
+230:                sbText = New StringBuilder(WDFMaxLength.MAX_WDF_H_UNIT)
                     DL850APIPublic.WdfGetHUnit(hFile, iTrace, iBlock, sbText)
                     oChannel.sTraceHUnit = DllDXFileAccess.fkt_StrFilter(sbText.ToString, sTextChars, True).Trim
-240:                sbText = New StringBuilder(AnonymousEnum.MAX_WDF_DATE)
+240:                sbText = New StringBuilder(WDFMaxLength.MAX_WDF_DATE)
                     DL850APIPublic.WdfGetDate(hFile, iTrace, iBlock, sbText)
                     oChannel.sTraceDate = DllDXFileAccess.fkt_StrFilter(sbText.ToString, sTextChars, True).Trim
-250:                sbText = New StringBuilder(AnonymousEnum.MAX_WDF_TIME)
+250:                sbText = New StringBuilder(WDFMaxLength.MAX_WDF_TIME)
                     DL850APIPublic.WdfGetTime(hFile, iTrace, iBlock, sbText)
                     oChannel.sTraceTime = DllDXFileAccess.fkt_StrFilter(sbText.ToString, sTextChars, True).Trim
 260:                DL850APIPublic.WdfGetBlockSize64(hFile, iTrace, iBlock, lBlockSize)
@@ -78,7 +78,7 @@ Friend Module DL850FileAccess
 
 280:                If iDataType = WDFVDataType.wdfDataTypeLOGIC16 Then
 290:                    For i = 0 To 7
-300:                        sbText = New StringBuilder(AnonymousEnum.MAX_WDF_BIT_NAME)
+300:                        sbText = New StringBuilder(WDFMaxLength.MAX_WDF_BIT_NAME)
                             DL850APIPublic.WdfGetLogicBitName(hFile, iTrace, i, sbText)
                             sBitName(i) = DllDXFileAccess.fkt_StrFilter(sbText.ToString, sTextChars, True).Trim
                         Next

@@ -41,7 +41,7 @@ End Enum
 ''' Four members share 17 and two share 33. VB allows this, but converting a value back to a name
 ''' returns only one of them.
 ''' </summary>
-Enum AnonymousEnum
+Enum WDFMaxLength
     MAX_WDF_TRACE_NAME = 17
     MAX_WDF_BIT_NAME = 17
     MAX_WDF_V_UNIT = 17
@@ -73,7 +73,7 @@ Enum WDFResultKind
 
 End Enum
 
-Enum AnonymousEnum2
+Enum WDFAccessParam64Default
     ''' <summary>
     ''' The &amp; suffix makes Long literals; &amp;H20000 is 131072 and still fits the Integer enum.
     ''' </summary>
