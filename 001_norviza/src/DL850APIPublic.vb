@@ -158,7 +158,7 @@ End Class
 ''' Each value equals the entry point name of the matching declaration above, so renaming an import
 ''' means updating its constant too.
 ''' </summary>
-Friend NotInheritable Class DefineConstants
+Friend NotInheritable Class WDFFunctionNames
 
     Friend Const WDF_FUNCNAME_WdfOpenFileEx As String = "WdfOpenFileEx"
     Friend Const WDF_FUNCNAME_WdfCloseFile As String = "WdfCloseFile"
