@@ -101,15 +101,15 @@ Module mod_function
 
         Try
 10:         fkt_ReadVersion = True
-20:         Dim clsFS As New cls_ThisApp
+20:         Dim clsThisApp As New cls_ThisApp
 30:         Dim clsFileUtil As New cls_FileUtilities
 
-40:         gl_sPathApplication = clsFU.AddBackSlash(clsFS.AppPath)
-50:         gl_sAppExeName = clsFileUtil.FileOnly(clsFS.ExeName, True)
-60:         gl_sExeName = clsFS.ExeName
-70:         gl_sPrgName = clsFS.PrgName
-80:         gl_sExeVersion = clsFS.ExeVersion
-90:         gl_sLocalPCName = clsFS.LocalPCName
+40:         gl_sPathApplication = clsFU.AddBackSlash(clsThisApp.AppPath)
+50:         gl_sAppExeName = clsFileUtil.FileOnly(clsThisApp.ExeName, True)
+60:         gl_sExeName = clsThisApp.ExeName
+70:         gl_sPrgName = clsThisApp.PrgName
+80:         gl_sExeVersion = clsThisApp.ExeVersion
+90:         gl_sLocalPCName = clsThisApp.LocalPCName
 100:        gl_bAdmin = clsFileUtil.isAdministrator
 
             'ALLUsERPROFILE
