@@ -10,10 +10,6 @@ Module mod_function
     Friend gl_sPassword As String
     Friend gl_sServiceName As String = "AdvRptSvc"
     Friend gl_bPasswordLock As String = CBool(False)
-    ''' <summary>
-    ''' Code in this module resolves the name to this field (9), not to mod_globalvariable's field
-    ''' (0).
-    ''' </summary>
     Friend gl_iEventlogRate As Integer = EventPriority.Events9All
     Public dllydatagx As Object
 

@@ -71,11 +71,6 @@ Module mod_globalvariable
 
     Friend gl_sPathApplication As String = ""
     Friend gl_sPathAllUserApplication As String = ""
-    ''' <summary>
-    ''' Shares its name with a field in mod_function that starts at 9. Other modules must qualify
-    ''' the name, or the reference is ambiguous.
-    ''' </summary>
-    Friend gl_iEventlogRate As Integer = 0
 #End Region
 
 #Region "ev access database but no impossible"
