@@ -183,11 +183,11 @@ Module DllDXPFileAccess
     End Function
 
     ''' <summary>
-    ''' Start and stop action texts; code 0 reads sZero ("[USER]" for start, "[AUTO]" for stop).
+    ''' Start and stop action texts; code 0 reads sUserOrAutoText ("[USER]" for start, "[AUTO]" for stop).
     ''' </summary>
-    Private Function fkt_DXPActionText(ByVal action As Integer, ByVal sZero As String) As String
+    Private Function fkt_DXPActionText(ByVal action As Integer, ByVal sUserOrAutoText As String) As String
         Select Case action
-            Case 0 : Return sZero
+            Case 0 : Return sUserOrAutoText
             Case 1 : Return "[KEY IN]"
             Case 2 : Return "[REMOTE]"
             Case 3 : Return "[COMMUNICATION]"
@@ -198,13 +198,13 @@ Module DllDXPFileAccess
     End Function
 
     ''' <summary>
-    ''' Start and end factor texts; code 3 reads sThree ("Restart after Black Out" or "Black Out").
+    ''' Start and end factor texts; code 3 reads sPowerFailText ("Restart after Black Out" or "Black Out").
     ''' </summary>
-    Private Function fkt_DXPFactorText(ByVal factor As Integer, ByVal sThree As String) As String
+    Private Function fkt_DXPFactorText(ByVal factor As Integer, ByVal sPowerFailText As String) As String
         Select Case factor
             Case 1 : Return "Manual"
             Case 2 : Return "Auto"
-            Case 3 : Return sThree
+            Case 3 : Return sPowerFailText
             Case 4 : Return "TRIGGER"
             Case 5 : Return "INSAMPLE"
             Case 20 : Return "RESERVED"

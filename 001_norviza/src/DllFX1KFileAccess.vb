@@ -376,16 +376,16 @@ Module DllFX1KFileAccess
     End Sub
 
     ''' <summary>
-    ''' The text of a start or division factor; code 3 (power failure) reads sThree.
+    ''' The text of a start or division factor; code 3 (power failure) reads sPowerFailText.
     ''' </summary>
-    Private Function fkt_FX1KFactorText(ByVal iFactor As Integer, ByVal sThree As String) As String
+    Private Function fkt_FX1KFactorText(ByVal iFactor As Integer, ByVal sPowerFailText As String) As String
         Select Case iFactor
             Case 1
                 Return "Manual"
             Case 2
                 Return "Auto"
             Case 3
-                Return sThree
+                Return sPowerFailText
             Case 4
                 Return "TRIGGER"
             Case 5
@@ -398,13 +398,13 @@ Module DllFX1KFileAccess
     End Function
 
     ''' <summary>
-    ''' The text of a batch start or stop action; code 0 reads sZero ("[USER]" for the start,
+    ''' The text of a batch start or stop action; code 0 reads sUserOrAutoText ("[USER]" for the start,
     ''' "[AUTO]" for the stop), an unlisted code keeps its number, e.g. "[UNKNOWN-7]".
     ''' </summary>
-    Private Function fkt_FX1KActionText(ByVal iAction As Integer, ByVal sZero As String) As String
+    Private Function fkt_FX1KActionText(ByVal iAction As Integer, ByVal sUserOrAutoText As String) As String
         Select Case iAction
             Case 0
-                Return sZero
+                Return sUserOrAutoText
             Case 1
                 Return "[KEY IN]"
             Case 2
