@@ -59,7 +59,7 @@ Partial Module DllDXADVFileAccess
 140:
 
 150:
-            Dim bisFilehlt As Boolean = False
+            Dim bEventFile As Boolean = False
 
 160:
             ' The last argument is the module-level FileNo, not the local handle.
@@ -73,10 +73,10 @@ Partial Module DllDXADVFileAccess
 180:
             Dim dy_sFileType_ending As String = Right(dy_sFileType, 1)
             If dy_sFileType_ending = "1" Then
-                bisFilehlt = True
+                bEventFile = True
 190:
             ElseIf dy_sFileType_ending = "2" Then
-                bisFilehlt = False
+                bEventFile = False
 200:
             End If
 
@@ -306,11 +306,11 @@ Partial Module DllDXADVFileAccess
 1040:
             ' Sized datNu + 1 elements while the loops use 0 to datNu-1. When datNu is 0 no
             ' samples are read and nothing is added for any channel.
-            Dim dy_sLIN_G_Daten(datNu) As Double
+            Dim dy_sMIN_G_Daten(datNu) As Double
 
 
 1050:
-            Dim dy_sLOG_G_Daten(datNu) As Double
+            Dim dy_sMAX_G_Daten(datNu) As Double
 1060:
             Dim Dy_intLOG_G_Daten(datNu) As Integer
 1070:
@@ -346,9 +346,9 @@ Partial Module DllDXADVFileAccess
 
 1200:
 
-            Dim startDataNo_sek As Integer = startTime
+            Dim sampleTime As Integer = startTime
 1210:
-            Dim startmsec_msec As Integer = startTime_msec
+            Dim samplemsec As Integer = startTime_msec
 
 1220:
             Dim dy_Zaehler As Integer
@@ -369,10 +369,10 @@ Partial Module DllDXADVFileAccess
                 ' Reads a count of 1 at sample w only to obtain that sample's seconds and
                 ' milliseconds. The value left in dy_Shortdata(0) is overwritten when the channel
                 ' data is read.
-                DllDXADVGetShortData(FileNo, dy_Zaehler, w, Messung, 1, dy_Shortdata(0), startDataNo_sek, startmsec_msec)
+                DllDXADVGetShortData(FileNo, dy_Zaehler, w, Messung, 1, dy_Shortdata(0), sampleTime, samplemsec)
                 'Sekunden
 1270:
-                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(startDataNo_sek, startmsec_msec, MeasDateTime, "", "", "")
+                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(sampleTime, samplemsec, MeasDateTime, "", "", "")
 
 1280:
                 sDate(w) = MeasDateTime.ToShortDateString
@@ -383,15 +383,15 @@ Partial Module DllDXADVFileAccess
 1310:
                 ' Milliseconds are padded to three digits here. A time of 14:03:07 with 45 ms
                 ' gives "14:03:07.045".
-                sTime(w) = sTimeEasy(w) & "." & startmsec_msec.ToString("000")
+                sTime(w) = sTimeEasy(w) & "." & samplemsec.ToString("000")
 1320:
-                sTimeMsec(w) = startmsec_msec.ToString("000")
+                sTimeMsec(w) = samplemsec.ToString("000")
 
 1330:
                 ' Whole seconds only; the milliseconds are stored beside them.
                 intileseconds(w) = cls_convert.DateTimeToUnixTimestamp(MeasDateTime)
 1340:
-                intilemseconds(w) = startmsec_msec
+                intilemseconds(w) = samplemsec
 1350:
             Next w
 
@@ -411,7 +411,7 @@ Partial Module DllDXADVFileAccess
                         For w = 0 To datNu - 1
                             ' For linear-scale codes 4 and 5 the raw short is a power of ten in
                             ' thousandths. Raw 2000 with decPnt 1 gives 10^2 / 10 = 10.
-                            dy_sLIN_G_Daten(w) = 10 ^ (dy_Shortdata(w) / 1000) / 10 ^ (dy_sDEC(x))
+                            dy_sMIN_G_Daten(w) = 10 ^ (dy_Shortdata(w) / 1000) / 10 ^ (dy_sDEC(x))
 
                         Next w
                     Else
@@ -420,7 +420,7 @@ Partial Module DllDXADVFileAccess
 1420:
                             ' Plain scaling by the decimal point. Raw 1234 with decPnt 2 gives
                             ' 12.34.
-                            dy_sLIN_G_Daten(w) = dy_Shortdata(w) / 10 ^ (dy_sDEC(x))
+                            dy_sMIN_G_Daten(w) = dy_Shortdata(w) / 10 ^ (dy_sDEC(x))
 1430:
                         Next w
                     End If
@@ -435,7 +435,7 @@ Partial Module DllDXADVFileAccess
 1460:
                     For w = 0 To datNu - 1
 1470:
-                        dy_sLIN_G_Daten(w) = intData(w) / 10 ^ (dy_sDEC(x))
+                        dy_sMIN_G_Daten(w) = intData(w) / 10 ^ (dy_sDEC(x))
 1480:
                     Next w
 
@@ -445,7 +445,7 @@ Partial Module DllDXADVFileAccess
 1500:
                 ' With the flag set there is no second series, so ValueMax gets a copy of the
                 ' first one and min equals max for every sample.
-                If bisFilehlt = False Then
+                If bEventFile = False Then
 
 421:
 
@@ -460,13 +460,13 @@ Partial Module DllDXADVFileAccess
 
                         If (intLINDATA(x) = 4 Or intLINDATA(x) = 5) Then
                             For w = 0 To datNu - 1
-                                dy_sLOG_G_Daten(w) = 10 ^ (dy_Shortdata(w) / 1000) / 10 ^ (dy_sDEC(x))
+                                dy_sMAX_G_Daten(w) = 10 ^ (dy_Shortdata(w) / 1000) / 10 ^ (dy_sDEC(x))
                             Next w
                         Else
 1540:
                             For w = 0 To datNu - 1
 1550:
-                                dy_sLOG_G_Daten(w) = dy_Shortdata(w) / 10 ^ (dy_sDEC(x))
+                                dy_sMAX_G_Daten(w) = dy_Shortdata(w) / 10 ^ (dy_sDEC(x))
 1560:
                             Next w
                         End If
@@ -480,7 +480,7 @@ Partial Module DllDXADVFileAccess
 1590:
                         For w = 0 To datNu - 1
 1600:
-                            dy_sLOG_G_Daten(w) = intData(w) / 10 ^ (dy_sDEC(x))
+                            dy_sMAX_G_Daten(w) = intData(w) / 10 ^ (dy_sDEC(x))
 1610:
                         Next w
 
@@ -492,7 +492,7 @@ Partial Module DllDXADVFileAccess
 1640:
                     For w = 0 To datNu - 1
 1650:
-                        dy_sLOG_G_Daten(w) = dy_sLIN_G_Daten(w)
+                        dy_sMAX_G_Daten(w) = dy_sMIN_G_Daten(w)
 1660:
                     Next w
 1670:
@@ -515,9 +515,9 @@ Partial Module DllDXADVFileAccess
                     If bDemoVersion And w Mod 5 = 0 Then ' only every 5th value
 
 1710:
-                        dy_sLIN_G_Daten(w) = 0 ' must be zero
+                        dy_sMIN_G_Daten(w) = 0 ' must be zero
 1720:
-                        dy_sLOG_G_Daten(w) = 0 ' must be zero
+                        dy_sMAX_G_Daten(w) = 0 ' must be zero
 
 1730:
                         ' The date and time arrays are shared by all channels, so once a slot is
@@ -546,9 +546,9 @@ Partial Module DllDXADVFileAccess
                     actvalueObj.ChannelIndex = dy_Zaehler
 1830:
                     ' The first series goes to ValueMin and the second to ValueMax.
-                    actvalueObj.ValueMin = dy_sLIN_G_Daten(w)
+                    actvalueObj.ValueMin = dy_sMIN_G_Daten(w)
 1840:
-                    actvalueObj.ValueMax = dy_sLOG_G_Daten(w)
+                    actvalueObj.ValueMax = dy_sMAX_G_Daten(w)
 1850:
                     actvalueObj.DecPoint = dy_sDEC(x)
 
