@@ -208,14 +208,14 @@ Partial Module DllDXADVFileAccess
     Dim sTime As String
     Dim sDate As String
 
-    Dim sAlarmLevel As String
-    Dim sAlarmChannel As String
+    Dim sAlarmType As String
+    Dim sAlarmTypeShort As String
 
 
-    Dim s_Test_Time As System.DateTime
+    Dim dtAlarmTime As System.DateTime
 
     Dim sDateString As String
-    Dim sMsg As String
+    Dim sAlarmAction As String
 
 10:
     err_str = New StringBuilder()
@@ -300,7 +300,7 @@ Partial Module DllDXADVFileAccess
 290:
         End Select
 300:
-        aActualAlarm.lAlarmStartNo = CInt(scanDataNo)
+        aActualAlarm.lAlarmStartNo = scanDataNo
 
         '      Zeit 1. Start RT = Recordertime = TIME_REL
         '      zeit 2. Start PC - zeit 
@@ -316,11 +316,11 @@ Partial Module DllDXADVFileAccess
         ' The end time below is built from the same alarmTime and alarmmsec, so end and start are
         ' always equal.
         aActualAlarm.lAlarmStartTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, _
-                                                           s_Test_Time, "", "", "")
+                                                           dtAlarmTime, "", "", "")
 340:
-        sDateString = s_Test_Time.ToShortDateString
+        sDateString = dtAlarmTime.ToShortDateString
 350:
-        sTime = s_Test_Time.ToLongTimeString
+        sTime = dtAlarmTime.ToLongTimeString
 360:
         sDate = sDateString & " " & sTime
 370:
@@ -334,11 +334,11 @@ Partial Module DllDXADVFileAccess
 400:
         ' convert ok ----------------------------------------------
         aActualAlarm.lAlarmEndTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, _
-                                                           s_Test_Time, "", "", "")
+                                                           dtAlarmTime, "", "", "")
 410:
-        sDateString = s_Test_Time.ToShortDateString
+        sDateString = dtAlarmTime.ToShortDateString
 420:
-        sTime = s_Test_Time.ToLongTimeString
+        sTime = dtAlarmTime.ToLongTimeString
 430:
         sDate = sDateString & " " & sTime
 440:
@@ -353,67 +353,67 @@ Partial Module DllDXADVFileAccess
         ' both texts, as there.
         Select Case alarmType
           Case 0
-            sAlarmLevel = "OFF"
-            sAlarmChannel = "O"
+            sAlarmType = "OFF"
+            sAlarmTypeShort = "O"
 480:
           Case 1
-            sAlarmLevel = "Absolute value High"
-            sAlarmChannel = "H"
+            sAlarmType = "Absolute value High"
+            sAlarmTypeShort = "H"
 490:
           Case 2
-            sAlarmLevel = "Absolute value Low"
-            sAlarmChannel = "L"
+            sAlarmType = "Absolute value Low"
+            sAlarmTypeShort = "L"
 500:
           Case 3
-            sAlarmLevel = "Difference High"
-            sAlarmChannel = "dH"
+            sAlarmType = "Difference High"
+            sAlarmTypeShort = "dH"
 510:
           Case 4
-            sAlarmLevel = "Difference Low"
-            sAlarmChannel = "dL"
+            sAlarmType = "Difference Low"
+            sAlarmTypeShort = "dL"
 520:
           Case 5
-            sAlarmLevel = "Rate of change High"
-            sAlarmChannel = "rH"
+            sAlarmType = "Rate of change High"
+            sAlarmTypeShort = "rH"
 530:
           Case 6
-            sAlarmLevel = "Rate of change Low"
-            sAlarmChannel = "rL"
+            sAlarmType = "Rate of change Low"
+            sAlarmTypeShort = "rL"
 540:
           Case 7
-            sAlarmLevel = "Delay High"
-            sAlarmChannel = "tH"
+            sAlarmType = "Delay High"
+            sAlarmTypeShort = "tH"
 550:
           Case 8
-            sAlarmLevel = "Delay Low"
-            sAlarmChannel = "tL"
+            sAlarmType = "Delay Low"
+            sAlarmTypeShort = "tL"
 560:
           Case Else
-            sAlarmLevel = ""
-            sAlarmChannel = ""
+            sAlarmType = ""
+            sAlarmTypeShort = ""
 570:
         End Select
 580:
-        aActualAlarm.sAlarmType = sAlarmLevel
+        aActualAlarm.sAlarmType = sAlarmType
 590:
-        aActualAlarm.sAlarmTypeShort = sAlarmChannel
+        aActualAlarm.sAlarmTypeShort = sAlarmTypeShort
 600:
         Select Case alarmaction
           Case 1
-            sMsg = "ON"
+            sAlarmAction = "ON"
 610:
           Case 2
-            sMsg = "OFF"
+            sAlarmAction = "OFF"
 620:
           Case 3
-            sMsg = "ACK"
+            sAlarmAction = "ACK"
 630:
           Case Else
-            sMsg = "UNKNOWN"
+            sAlarmAction = "UNKNOWN"
 640:
         End Select
 650:
-        aActualAlarm.sAlarmAction = sMsg
+        aActualAlarm.sAlarmAction = sAlarmAction
 
 
 660:
@@ -489,7 +489,7 @@ Partial Module DllDXADVFileAccess
     Dim s_sub_time As String
     Dim s_sub_sec As String
 
-    Dim s_Test_Time As System.DateTime
+    Dim dtEventTime As System.DateTime
 
 
     Dim intern_Handle As Integer
@@ -568,11 +568,11 @@ Partial Module DllDXADVFileAccess
 240:
 250:
       ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, _
-                                                         s_Test_Time, "", "", "")
+                                                         dtEventTime, "", "", "")
 260:
-      sEventDate = s_Test_Time.ToShortDateString
+      sEventDate = dtEventTime.ToShortDateString
 270:
-      s_sub_time = s_Test_Time.ToLongTimeString
+      s_sub_time = dtEventTime.ToLongTimeString
 280:
       ' sEventTime holds the date and the time together, not the time alone.
       sEventTime = sEventDate & " " & s_sub_time
@@ -586,11 +586,11 @@ Partial Module DllDXADVFileAccess
       ' convert HEX Time to DateTime ----------------------------
 310:
       ConvertRecorderTimeInSecToDateTime(actTime, actmsec, _
-                                                         s_Test_Time, "", "", "")
+                                                         dtEventTime, "", "", "")
 320:
-      sEventActDate = s_Test_Time.ToShortDateString
+      sEventActDate = dtEventTime.ToShortDateString
 330:
-      s_sub_time = s_Test_Time.ToLongTimeString
+      s_sub_time = dtEventTime.ToLongTimeString
 340:
       ' As with the message time, sEventActTime holds the date and the time together.
       sEventActTime = sEventActDate & " " & s_sub_time
