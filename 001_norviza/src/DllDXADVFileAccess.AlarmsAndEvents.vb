@@ -31,7 +31,6 @@ Partial Module DllDXADVFileAccess
                                ByRef sAlarmAction As String)
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
-    Dim ex As Exception
 
 10:
     err_str = New StringBuilder()
@@ -159,8 +158,7 @@ Partial Module DllDXADVFileAccess
 390:
 
 
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 400:
       ' Err.Erl reports the last numeric label passed before the failure, which is why the body is
       ' sprinkled with numbered labels. Keep them when adding steps, or the logged location points
@@ -200,7 +198,6 @@ Partial Module DllDXADVFileAccess
 
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
-    Dim ex As Exception
 
     Dim amount_alarm_events As Integer
 
@@ -450,8 +447,7 @@ Partial Module DllDXADVFileAccess
 
 790:
 
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 800:
       err_str.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 
@@ -494,7 +490,6 @@ Partial Module DllDXADVFileAccess
 
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
-    Dim ex As Exception
 
 10:
     err_str = New StringBuilder()
@@ -599,8 +594,7 @@ Partial Module DllDXADVFileAccess
       ' convert ok ----------------------------------------------
 370:
 
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 380:
       err_str.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 
@@ -640,7 +634,6 @@ Partial Module DllDXADVFileAccess
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
     Dim ia As Integer
-    Dim ex As Exception
 
     Dim amount_events As Integer
 
@@ -772,8 +765,7 @@ Partial Module DllDXADVFileAccess
 440:
       Next
 450:
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 460:
       err_str.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 
