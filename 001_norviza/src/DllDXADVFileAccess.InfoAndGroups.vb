@@ -194,8 +194,6 @@ Partial Friend Module DllDXADVFileAccess
         ' and the Catch logs it.
         Dim lhandleShort As Integer
 
-        Dim lReturn As Integer
-
         Dim i As Integer
         Dim sEndDate As String
         Dim sEndTimeMsec As String
@@ -213,7 +211,7 @@ Partial Friend Module DllDXADVFileAccess
 
 120:        If lhandle = 0 Then
                 ' A handle is opened only when none was passed, and it is closed in the Finally.
-                lReturn = DllDXADVOpenReadFile(sFileName, lhandleShort)
+                DllDXADVOpenReadFile(sFileName, lhandleShort)
             End If
 
 130:        DllDXADVGetCnctInfo(lhandleShort,
@@ -273,23 +271,23 @@ Partial Friend Module DllDXADVFileAccess
                 ' These start-condition codes match the division codes below, except that code 3
                 ' reads "Restart after Black Out" here. Any code not listed gives "UNKNOWN" rather
                 ' than an error.
-                Case 1
+                Case DLLDXADV_StartFactor_User
                     sStartingCond = "Manual"
 260:
-                Case 2
+                Case DLLDXADV_StartFactor_Autosave
                     sStartingCond = "Auto"
 270:
-                Case 3
+                Case DLLDXADV_StartFactor_Poweroff
                     sStartingCond = "Restart after Black Out"
 280:
-                Case 4  'gc_lTRIGGER
+                Case DLLDXADV_StartFactor_Trigger
                     sStartingCond = "TRIGGER"
 290:
-                Case 5  'gc_lINSAMPLE
+                Case DLLDXADV_StartFactor_InSample
                     sStartingCond = "INSAMPLE"
 300:
                 ' Code 20 has its own case so it shows as "RESERVED" and not as "UNKNOWN".
-                Case 20
+                Case DLLDXADV_StartFactor_Reserved
                     sStartingCond = "RESERVED"
 310:
                 Case Else
@@ -299,22 +297,22 @@ Partial Friend Module DllDXADVFileAccess
 
 330:        Select Case endFactor
                 ' Division (end) condition, using the same codes as the start condition above.
-                Case 1
+                Case DLLDXADV_StopFactor_User
                     sDividingCond = "Manual"
 340:
-                Case 2
+                Case DLLDXADV_StopFactor_Autosave
                     sDividingCond = "Auto"
 350:
-                Case 3
+                Case DLLDXADV_StopFactor_Poweroff
                     sDividingCond = "Black Out"
 360:
-                Case 4  'gc_lTRIGGER
+                Case DLLDXADV_StopFactor_Trigger
                     sDividingCond = "TRIGGER"
 370:
-                Case 5  'gc_lINSAMPLE
+                Case DLLDXADV_StopFactor_InSample
                     sDividingCond = "INSAMPLE"
 380:
-                Case 20
+                Case DLLDXADV_StopFactor_Reserved
                     sDividingCond = "RESERVED"
 390:
                 Case Else
