@@ -10,7 +10,7 @@ Partial Module DllDXADVFileAccess
     Friend Sub DXADVGetMeasData(ByVal lhandle As Long, ByVal sFileName As String, ByRef sChIndex() As String, ByRef iValidNum As Integer, ByRef iDecPoint() As Integer, ByRef sDate() As String, ByRef sTime() As String, ByRef sTimeEasy() As String, ByRef sTimeMsec() As String, ByRef dDatamin(,) As Double, ByRef dDatamax(,) As Double, ByRef lChannelDataType() As Integer, ByRef sDataAlarmStatus(,) As String, ByRef lArrayLinearScaleFlag() As Integer, Optional ByRef bEventFile As Boolean = False)
 
         Dim buildStr As System.Text.StringBuilder
-        Dim ChSettings() As Byte
+        Dim ChAlarmData() As Byte
         Dim tmp As DateTime
         Dim sStartTime As String
         Dim auxTime As Long
@@ -98,7 +98,7 @@ Partial Module DllDXADVFileAccess
 340:
 350:
 360:
-            ReDim ChSettings(lLen_Array)
+            ReDim ChAlarmData(lLen_Array)
 370:
             Handle = CInt(lhandle)
 380:
@@ -114,7 +114,7 @@ Partial Module DllDXADVFileAccess
 410:
                 ch = z - 1
 420:
-                minmax = 0
+                minmax = DLLDXADV_FData_Min
 430:
                 If lChannelDataType(z) = 0 Then 'Hex
 440:
@@ -157,7 +157,7 @@ Partial Module DllDXADVFileAccess
                 If Not bEventFile Then
 421:
 610:
-                    minmax = 1
+                    minmax = DLLDXADV_FData_Max
 620:
                     If lChannelDataType(z) = 0 Then 'Hex
 630:
@@ -195,11 +195,11 @@ Partial Module DllDXADVFileAccess
 790:
                 End If
 800:
-                DllDXADVGetAlarmData(Handle, ch, 0, iValidNum, ChSettings(0))
+                DllDXADVGetAlarmData(Handle, ch, 0, iValidNum, ChAlarmData(0))
 810:
-                For tmpIterate = 0 To CInt(iValidNum) - 1
+                For tmpIterate = 0 To iValidNum - 1
 820:
-                    sDataAlarmStatus(tmpIterate + 1, z) = ChSettings(tmpIterate)
+                    sDataAlarmStatus(tmpIterate + 1, z) = ChAlarmData(tmpIterate)
 830:
                 Next tmpIterate
 840:
@@ -215,10 +215,10 @@ Partial Module DllDXADVFileAccess
 870:
             ch = 0
 880:
-            minmax = 0
+            minmax = DLLDXADV_FData_Min
 890:
 900:
-            For tmpIterate = 0 To CInt(iValidNum) - 1
+            For tmpIterate = 0 To iValidNum - 1
 
 910:
                 ' Timestamps come only from the channel of column 1 (index 0, as in the data loop),

@@ -356,7 +356,7 @@ Partial Module DllDXADVFileAccess
             ' exported below.
             dy_Zaehler = Val(dy_sALLDA(0))
 1230:
-            Dim Messung As Integer = 0
+            Dim Messung As Integer = DLLDXADV_FData_Min
 
 1240:
             Dim MeasDateTime As Date
@@ -401,7 +401,7 @@ Partial Module DllDXADVFileAccess
                 dy_Zaehler = Val(dy_sALLDA(x))
 
 1380:
-                Messung = 0
+                Messung = DLLDXADV_FData_Min
 1390:
                 If dy_sTyp(x) = 0 Then 'kurze Messwerte
 1400:
@@ -451,7 +451,7 @@ Partial Module DllDXADVFileAccess
 
 
 1510:
-                    Messung = 1
+                    Messung = DLLDXADV_FData_Max
 
 1520:
                     If dy_sTyp(x) = 0 Then 'kurze Messwerte
