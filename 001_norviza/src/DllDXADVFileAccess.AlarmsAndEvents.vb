@@ -67,16 +67,16 @@ Partial Module DllDXADVFileAccess
       ' Level is a single bit: 1, 2, 4 and 8 map to levels 1 to 4, and 16 maps to the marker 1234.
       ' Any other value, including combined bits such as 3, gives 0.
       Select Case Level
-        Case 1
+        Case DLLDXADV_ALARM_Level_1
           lAlarmLevel = 1
 120:
-        Case 2
+        Case DLLDXADV_ALARM_Level_2
           lAlarmLevel = 2
 130:
-        Case 4
+        Case DLLDXADV_ALARM_Level_3
           lAlarmLevel = 3
 140:
-        Case 8
+        Case DLLDXADV_ALARM_Level_4
           lAlarmLevel = 4
 150:
 
@@ -276,16 +276,16 @@ Partial Module DllDXADVFileAccess
 
 230:
         Select Case Level
-          Case 1
+          Case DLLDXADV_ALARM_Level_1
             aActualAlarm.lAlarmLevel = 1
 240:
-          Case 2
+          Case DLLDXADV_ALARM_Level_2
             aActualAlarm.lAlarmLevel = 2
 250:
-          Case 4
+          Case DLLDXADV_ALARM_Level_3
             aActualAlarm.lAlarmLevel = 3
 260:
-          Case 8
+          Case DLLDXADV_ALARM_Level_4
             aActualAlarm.lAlarmLevel = 4
 270:
           Case 16

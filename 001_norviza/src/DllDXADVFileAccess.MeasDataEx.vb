@@ -630,7 +630,6 @@ Partial Module DllDXADVFileAccess
             Dim dTime_minute As Integer
             Dim dTime_second As Integer
             Dim MeasDateTime As Date
-            Dim lseconds As Integer
 
 20:
 
@@ -665,10 +664,9 @@ Partial Module DllDXADVFileAccess
             Dim MeasDateTimeReConvert As DateTime = Convert.ToDateTime(sDateTime)
 
 120:
-            lseconds = cls_convert.DateTimeToUnixTimestamp(MeasDateTimeReConvert)
+            Return cls_convert.DateTimeToUnixTimestamp(MeasDateTimeReConvert)
 
 130:
-            Return lseconds
 
         Catch myException As Exception
             sb.Append("Error line: " & Err.Erl).AppendLine()
