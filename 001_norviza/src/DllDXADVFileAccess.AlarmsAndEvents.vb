@@ -31,7 +31,6 @@ Partial Module DllDXADVFileAccess
                                ByRef sAlarmAction As String)
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
-    Dim ex As Exception
 
 10:
     err_str = New StringBuilder()
@@ -68,16 +67,16 @@ Partial Module DllDXADVFileAccess
       ' Level is a single bit: 1, 2, 4 and 8 map to levels 1 to 4, and 16 maps to the marker 1234.
       ' Any other value, including combined bits such as 3, gives 0.
       Select Case Level
-        Case 1
+        Case DLLDXADV_ALARM_Level_1
           lAlarmLevel = 1
 120:
-        Case 2
+        Case DLLDXADV_ALARM_Level_2
           lAlarmLevel = 2
 130:
-        Case 4
+        Case DLLDXADV_ALARM_Level_3
           lAlarmLevel = 3
 140:
-        Case 8
+        Case DLLDXADV_ALARM_Level_4
           lAlarmLevel = 4
 150:
 
@@ -159,8 +158,7 @@ Partial Module DllDXADVFileAccess
 390:
 
 
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 400:
       ' Err.Erl reports the last numeric label passed before the failure, which is why the body is
       ' sprinkled with numbered labels. Keep them when adding steps, or the logged location points
@@ -200,7 +198,6 @@ Partial Module DllDXADVFileAccess
 
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
-    Dim ex As Exception
 
     Dim amount_alarm_events As Integer
 
@@ -208,14 +205,14 @@ Partial Module DllDXADVFileAccess
     Dim sTime As String
     Dim sDate As String
 
-    Dim sAlarmLevel As String
-    Dim sAlarmChannel As String
+    Dim sAlarmType As String
+    Dim sAlarmTypeShort As String
 
 
-    Dim s_Test_Time As System.DateTime
+    Dim dtAlarmTime As System.DateTime
 
     Dim sDateString As String
-    Dim sMsg As String
+    Dim sAlarmAction As String
 
 10:
     err_str = New StringBuilder()
@@ -279,16 +276,16 @@ Partial Module DllDXADVFileAccess
 
 230:
         Select Case Level
-          Case 1
+          Case DLLDXADV_ALARM_Level_1
             aActualAlarm.lAlarmLevel = 1
 240:
-          Case 2
+          Case DLLDXADV_ALARM_Level_2
             aActualAlarm.lAlarmLevel = 2
 250:
-          Case 4
+          Case DLLDXADV_ALARM_Level_3
             aActualAlarm.lAlarmLevel = 3
 260:
-          Case 8
+          Case DLLDXADV_ALARM_Level_4
             aActualAlarm.lAlarmLevel = 4
 270:
           Case 16
@@ -300,7 +297,7 @@ Partial Module DllDXADVFileAccess
 290:
         End Select
 300:
-        aActualAlarm.lAlarmStartNo = CInt(scanDataNo)
+        aActualAlarm.lAlarmStartNo = scanDataNo
 
         '      Zeit 1. Start RT = Recordertime = TIME_REL
         '      zeit 2. Start PC - zeit 
@@ -316,11 +313,11 @@ Partial Module DllDXADVFileAccess
         ' The end time below is built from the same alarmTime and alarmmsec, so end and start are
         ' always equal.
         aActualAlarm.lAlarmStartTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, _
-                                                           s_Test_Time, "", "", "")
+                                                           dtAlarmTime, "", "", "")
 340:
-        sDateString = s_Test_Time.ToShortDateString
+        sDateString = dtAlarmTime.ToShortDateString
 350:
-        sTime = s_Test_Time.ToLongTimeString
+        sTime = dtAlarmTime.ToLongTimeString
 360:
         sDate = sDateString & " " & sTime
 370:
@@ -334,11 +331,11 @@ Partial Module DllDXADVFileAccess
 400:
         ' convert ok ----------------------------------------------
         aActualAlarm.lAlarmEndTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTime, alarmmsec, _
-                                                           s_Test_Time, "", "", "")
+                                                           dtAlarmTime, "", "", "")
 410:
-        sDateString = s_Test_Time.ToShortDateString
+        sDateString = dtAlarmTime.ToShortDateString
 420:
-        sTime = s_Test_Time.ToLongTimeString
+        sTime = dtAlarmTime.ToLongTimeString
 430:
         sDate = sDateString & " " & sTime
 440:
@@ -353,67 +350,67 @@ Partial Module DllDXADVFileAccess
         ' both texts, as there.
         Select Case alarmType
           Case 0
-            sAlarmLevel = "OFF"
-            sAlarmChannel = "O"
+            sAlarmType = "OFF"
+            sAlarmTypeShort = "O"
 480:
           Case 1
-            sAlarmLevel = "Absolute value High"
-            sAlarmChannel = "H"
+            sAlarmType = "Absolute value High"
+            sAlarmTypeShort = "H"
 490:
           Case 2
-            sAlarmLevel = "Absolute value Low"
-            sAlarmChannel = "L"
+            sAlarmType = "Absolute value Low"
+            sAlarmTypeShort = "L"
 500:
           Case 3
-            sAlarmLevel = "Difference High"
-            sAlarmChannel = "dH"
+            sAlarmType = "Difference High"
+            sAlarmTypeShort = "dH"
 510:
           Case 4
-            sAlarmLevel = "Difference Low"
-            sAlarmChannel = "dL"
+            sAlarmType = "Difference Low"
+            sAlarmTypeShort = "dL"
 520:
           Case 5
-            sAlarmLevel = "Rate of change High"
-            sAlarmChannel = "rH"
+            sAlarmType = "Rate of change High"
+            sAlarmTypeShort = "rH"
 530:
           Case 6
-            sAlarmLevel = "Rate of change Low"
-            sAlarmChannel = "rL"
+            sAlarmType = "Rate of change Low"
+            sAlarmTypeShort = "rL"
 540:
           Case 7
-            sAlarmLevel = "Delay High"
-            sAlarmChannel = "tH"
+            sAlarmType = "Delay High"
+            sAlarmTypeShort = "tH"
 550:
           Case 8
-            sAlarmLevel = "Delay Low"
-            sAlarmChannel = "tL"
+            sAlarmType = "Delay Low"
+            sAlarmTypeShort = "tL"
 560:
           Case Else
-            sAlarmLevel = ""
-            sAlarmChannel = ""
+            sAlarmType = ""
+            sAlarmTypeShort = ""
 570:
         End Select
 580:
-        aActualAlarm.sAlarmType = sAlarmLevel
+        aActualAlarm.sAlarmType = sAlarmType
 590:
-        aActualAlarm.sAlarmTypeShort = sAlarmChannel
+        aActualAlarm.sAlarmTypeShort = sAlarmTypeShort
 600:
         Select Case alarmaction
           Case 1
-            sMsg = "ON"
+            sAlarmAction = "ON"
 610:
           Case 2
-            sMsg = "OFF"
+            sAlarmAction = "OFF"
 620:
           Case 3
-            sMsg = "ACK"
+            sAlarmAction = "ACK"
 630:
           Case Else
-            sMsg = "UNKNOWN"
+            sAlarmAction = "UNKNOWN"
 640:
         End Select
 650:
-        aActualAlarm.sAlarmAction = sMsg
+        aActualAlarm.sAlarmAction = sAlarmAction
 
 
 660:
@@ -450,8 +447,7 @@ Partial Module DllDXADVFileAccess
 
 790:
 
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 800:
       err_str.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 
@@ -489,12 +485,11 @@ Partial Module DllDXADVFileAccess
     Dim s_sub_time As String
     Dim s_sub_sec As String
 
-    Dim s_Test_Time As System.DateTime
+    Dim dtEventTime As System.DateTime
 
 
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
-    Dim ex As Exception
 
 10:
     err_str = New StringBuilder()
@@ -568,11 +563,11 @@ Partial Module DllDXADVFileAccess
 240:
 250:
       ConvertRecorderTimeInSecToDateTime(msgTime, msgmsec, _
-                                                         s_Test_Time, "", "", "")
+                                                         dtEventTime, "", "", "")
 260:
-      sEventDate = s_Test_Time.ToShortDateString
+      sEventDate = dtEventTime.ToShortDateString
 270:
-      s_sub_time = s_Test_Time.ToLongTimeString
+      s_sub_time = dtEventTime.ToLongTimeString
 280:
       ' sEventTime holds the date and the time together, not the time alone.
       sEventTime = sEventDate & " " & s_sub_time
@@ -586,11 +581,11 @@ Partial Module DllDXADVFileAccess
       ' convert HEX Time to DateTime ----------------------------
 310:
       ConvertRecorderTimeInSecToDateTime(actTime, actmsec, _
-                                                         s_Test_Time, "", "", "")
+                                                         dtEventTime, "", "", "")
 320:
-      sEventActDate = s_Test_Time.ToShortDateString
+      sEventActDate = dtEventTime.ToShortDateString
 330:
-      s_sub_time = s_Test_Time.ToLongTimeString
+      s_sub_time = dtEventTime.ToLongTimeString
 340:
       ' As with the message time, sEventActTime holds the date and the time together.
       sEventActTime = sEventActDate & " " & s_sub_time
@@ -599,8 +594,7 @@ Partial Module DllDXADVFileAccess
       ' convert ok ----------------------------------------------
 370:
 
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 380:
       err_str.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 
@@ -640,7 +634,6 @@ Partial Module DllDXADVFileAccess
     Dim intern_Handle As Integer
     Dim err_str As StringBuilder
     Dim ia As Integer
-    Dim ex As Exception
 
     Dim amount_events As Integer
 
@@ -772,8 +765,7 @@ Partial Module DllDXADVFileAccess
 440:
       Next
 450:
-    Catch exc As Exception
-      ex = exc
+    Catch ex As Exception
 460:
       err_str.Append("Error line: " & CStr(Err.Erl)).AppendLine()
 
