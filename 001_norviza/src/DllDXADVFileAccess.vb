@@ -38,10 +38,10 @@ Module DllDXADVFileAccess
     ''' &amp;HFF000000 does not fit a positive Integer, so this constant is -16777216; And-ing a
     ''' file type with it keeps only the top byte.
     ''' </summary>
-    Friend Const DllCX_FType_hardMask As Integer = &HFF000000            ' ≥ľĖŤ–
+    Friend Const DllDXADV_FType_hardMask As Integer = &HFF000000            ' ≥ľĖŤ–
     ''' <summary>
     ''' The hardware values below are whole top-byte patterns, not single bits: &amp;HA000000 and
-    ''' &amp;HB000000 share bits. Compare (fileType And DllCX_FType_hardMask) for equality, e.g.
+    ''' &amp;HB000000 share bits. Compare (fileType And DllDXADV_FType_hardMask) for equality, e.g.
     ''' &amp;HA010000 And &amp;HFF000000 = &amp;HA000000; a nonzero And test would match more than
     ''' one hardware type.
     ''' </summary>
