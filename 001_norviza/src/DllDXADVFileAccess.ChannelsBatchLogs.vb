@@ -47,19 +47,19 @@ Partial Module DllDXADVFileAccess
                                   ByRef lChannelyAxis As Integer, ByRef lChannellinScl As Integer, ByRef lChannellogMin As Integer,
                                   ByRef lChannellogMax As Integer, ByRef lChannelDataType As Integer)
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
 
 20:     sbError.Append("DllDXADVFileAccess.DXADVGetChDataInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = lhandle
+50:         lHandleLocal = lhandle
 60:         If lhandle = 0 Then
-                DllDXADVOpenReadFile(sFileName, lhandleShort)
+                DllDXADVOpenReadFile(sFileName, lHandleLocal)
             End If
 70:         chname.Value = ""
 80:         tag.Value = ""
 90:         Unit.Value = ""
-100:        DllDXADVGetChannelInfo(lhandleShort, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value,
+100:        DllDXADVGetChannelInfo(lHandleLocal, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value,
                                    decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 110:        sChannelName = fkt_RecorderText(chname.Value)
 120:        iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
@@ -82,7 +82,7 @@ Partial Module DllDXADVFileAccess
 290:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
         Finally
 250:        If lhandle = 0 Then
-                DllDXADVCloseFile(lhandleShort)
+                DllDXADVCloseFile(lHandleLocal)
             End If
         End Try
     End Sub
@@ -104,7 +104,7 @@ Partial Module DllDXADVFileAccess
                                       ByRef sBatchCMMTusername2 As String, ByRef sBatchCMMTTime2 As String,
                                       ByRef sBatchCMMTusername3 As String, ByRef sBatchCMMTTime3 As String) As List(Of cls_ListBatchData)
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim LLstLot As New List(Of cls_ListBatchData)
         Dim LLstLotData As cls_ListBatchData
         Dim dtComment As Date
@@ -116,13 +116,13 @@ Partial Module DllDXADVFileAccess
 20:     sbError.Append("DllDXADVFileAccess.DXADVGetBatchInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = lhandle
+50:         lHandleLocal = lhandle
 60:         If lhandle = 0 Then
-                DllDXADVOpenReadFile(sFileName, lhandleShort)
+                DllDXADVOpenReadFile(sFileName, lHandleLocal)
             End If
 70:         startUser.Value = ""
 80:         stopUser.Value = ""
-90:         DllDXADVGetBatchInfo(lhandleShort, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
+90:         DllDXADVGetBatchInfo(lHandleLocal, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
 100:        sBatchStartUser = fkt_RecorderText(startUser.Value)
 110:        sBatchStopUser = fkt_RecorderText(stopUser.Value)
             ' The same code tables as DXADVGetInfo: code 0 is "[USER]" at the start, "[AUTO]" at the stop.
@@ -146,7 +146,7 @@ Partial Module DllDXADVFileAccess
             End Select
 140:        lBatchFlag = batchValidFlag
 150:        batchName.Value = ""
-160:        DllDXADVGetBatchNames(lhandleShort, batchName.Value, lotNo, lotNoDigit)
+160:        DllDXADVGetBatchNames(lHandleLocal, batchName.Value, lotNo, lotNoDigit)
 170:        sBatchName = fkt_RecorderText(batchName.Value)
 180:        lBatchNo = lotNo
 
@@ -154,7 +154,7 @@ Partial Module DllDXADVFileAccess
 200:            For i = 0 To DLLDXADV_BatchCMMT_Num - 1
 210:                userName.Value = ""
 220:                comment.Value = ""
-230:                DllDXADVGetBatchComment(lhandleShort, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
+230:                DllDXADVGetBatchComment(lHandleLocal, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
 240:                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtComment, "", "", "")
 250:                sComment = fkt_RecorderText(comment.Value)
 260:                sBatchCMMTusername = fkt_RecorderText(userName.Value)
@@ -187,11 +187,11 @@ Partial Module DllDXADVFileAccess
 400:            Next i
 
                 ' The description count is the function's return value.
-410:            iTextNum = DllDXADVGetBatchDescriptionNum(lhandleShort)
+410:            iTextNum = DllDXADVGetBatchDescriptionNum(lHandleLocal)
 420:            For i = 0 To iTextNum - 1
 430:                title.Value = ""
 440:                text.Value = ""
-450:                DllDXADVGetBatchDescription(lhandleShort, i, title.Value, text.Value)
+450:                DllDXADVGetBatchDescription(lHandleLocal, i, title.Value, text.Value)
 460:                sText = fkt_RecorderText(text.Value)
 470:                LLstLotData = New cls_ListBatchData
 480:                LLstLotData.lBatchLotNo = lotNo
@@ -220,7 +220,7 @@ Partial Module DllDXADVFileAccess
 610:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
         Finally
 570:        If lhandle = 0 Then
-                DllDXADVCloseFile(lhandleShort)
+                DllDXADVCloseFile(lHandleLocal)
             End If
         End Try
 620:    Return LLstLot
@@ -233,7 +233,7 @@ Partial Module DllDXADVFileAccess
     ''' </summary>
     Friend Function DXADVGetFileElements(ByVal lhandle As Long, ByVal sFileName As String) As Array
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim sElements(,) As String = Nothing
         Dim sChannelName As String
         Dim i As Integer
@@ -241,14 +241,14 @@ Partial Module DllDXADVFileAccess
 20:     sbError.Append("DllDXADVFileAccess.DXADVGetFileElements").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = lhandle
+50:         lHandleLocal = lhandle
 60:         If lhandle = 0 Then
-                DllDXADVOpenReadFile(sFileName, lhandleShort)
+                DllDXADVOpenReadFile(sFileName, lHandleLocal)
             End If
-70:         DllDXADVGetChannelNumInfo(lhandleShort, totalNum, measChNum, mathChNum, extChNum)
+70:         DllDXADVGetChannelNumInfo(lHandleLocal, totalNum, measChNum, mathChNum, extChNum)
 80:         ReDim sElements(totalNum - 1, 5)
 90:         For i = 0 To totalNum - 1
-100:            DllDXADVGetChannelInfo(lhandleShort, i, chType, dataType, chname.Value, tag.Value, Unit.Value,
+100:            DllDXADVGetChannelInfo(lHandleLocal, i, chType, dataType, chname.Value, tag.Value, Unit.Value,
                                        decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 110:            sChannelName = fkt_RecorderText(chname.Value)
 120:            sElements(i, 0) = CStr(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
@@ -265,7 +265,7 @@ Partial Module DllDXADVFileAccess
 230:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
         Finally
 190:        If lhandle = 0 Then
-                DllDXADVCloseFile(lhandleShort)
+                DllDXADVCloseFile(lHandleLocal)
             End If
         End Try
 240:    Return sElements
@@ -348,15 +348,15 @@ Partial Module DllDXADVFileAccess
     Friend Function DXAdvGetUserInfo(ByRef sFileName As String, ByRef sUserName() As String,
                                      ByRef sUserID() As String, ByRef sUserPW() As String) As Boolean
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim bRead As Boolean = False
         Dim i As Integer
 
 20:     sbError.Append("DllDXADVFileAccess.DXAdvGetUserInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         If DllDXADVOpenReadFile(sFileName, lhandleShort) = DllDXADV_FRet_noError Then
-60:             DllDXADVGetLoginUserNum(lhandleShort, num)
+50:         If DllDXADVOpenReadFile(sFileName, lHandleLocal) = DllDXADV_FRet_noError Then
+60:             DllDXADVGetLoginUserNum(lHandleLocal, num)
 70:             ReDim sUserName(num - 1)
 80:             ReDim sUserID(num - 1)
 90:             ReDim sUserPW(num - 1)
@@ -364,7 +364,7 @@ Partial Module DllDXADVFileAccess
 110:                loginUserName.Value = ""
 120:                loginUserID.Value = ""
 130:                loginPassword.Value = ""
-140:                DllDXADVGetLoginUserInfo(lhandleShort, i, loginMode, signinAuth, loginUserName.Value, loginUserID.Value,
+140:                DllDXADVGetLoginUserInfo(lHandleLocal, i, loginMode, signinAuth, loginUserName.Value, loginUserID.Value,
                                              loginPassword.Value, pwdStatus, accountStatus, accountLevel)
 150:                sUserName(i) = fkt_RecorderText(loginUserName.Value)
 160:                sUserID(i) = fkt_RecorderText(loginUserID.Value)
@@ -378,7 +378,7 @@ Partial Module DllDXADVFileAccess
 230:        sbError.Append(ex.ToString()).AppendLine()
 240:        clsLog.Eventlog(sbError, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
         Finally
-190:        DllDXADVCloseFile(lhandleShort)
+190:        DllDXADVCloseFile(lHandleLocal)
         End Try
 250:    Return bRead
     End Function

@@ -226,21 +226,21 @@ Module DllFX1KFileAccess
     ''' </summary>
     Friend Function FX1KDeviceTypIfFX1k(ByVal lhandle As Long, ByVal sFileName As String, Optional ByRef sDeviceType As String = "", Optional ByRef sFileMessage As String = "", Optional ByRef lCRCStatus As Integer = 0) As Boolean
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim bFX1K As Boolean = False
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KDeviceTypIfFX1k").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                If DllFX1KOpenReadFile(sFileName, lhandleShort) <> 0 Then Return False
+                If DllFX1KOpenReadFile(sFileName, lHandleLocal) <> 0 Then Return False
             End If
 70:         hardName.Value = ""
 80:         fileText.Value = ""
-90:         DllFX1KGetCommonInfo(lhandleShort, hardName.Value, dstFlag, timeZone, tagChannel, logDigit, fileText.Value, langCode, crcStatus)
+90:         DllFX1KGetCommonInfo(lHandleLocal, hardName.Value, dstFlag, timeZone, tagChannel, logDigit, fileText.Value, langCode, crcStatus)
 100:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
 110:        sDeviceType = fkt_RecorderText(hardName.Value)
 120:        sFileMessage = fkt_RecorderText(fileText.Value)
@@ -275,19 +275,19 @@ Module DllFX1KFileAccess
             Optional ByRef sStartTimeEasy As String = "", Optional ByRef sEndTimeEasy As String = "")
 10:     Dim sbError As New StringBuilder
         Dim dtTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim i As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
 
 70:         serialNo.Value = ""
-80:         DllFX1KGetCnctInfo(lhandleShort, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec,
+80:         DllFX1KGetCnctInfo(lHandleLocal, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec,
                 fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
 
             ' The last hex digit of the file type gives the file kind; the model is in sDeviceType.
@@ -305,7 +305,7 @@ Module DllFX1KFileAccess
 
 120:        startUser.Value = ""
 130:        stopUser.Value = ""
-140:        DllFX1KGetBatchInfo(lhandleShort, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
+140:        DllFX1KGetBatchInfo(lHandleLocal, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
 150:        sStartUser = fkt_RecorderText(startUser.Value)
 160:        sStopUser = fkt_RecorderText(stopUser.Value)
 170:        sStartedBy = fkt_FX1KActionText(startAction, "[USER]")
@@ -326,12 +326,12 @@ Module DllFX1KFileAccess
 
 290:        hardName.Value = ""
 300:        fileText.Value = ""
-310:        DllFX1KGetCommonInfo(lhandleShort, hardName.Value, dstFlag, timeZone, tagChannel, logDigit, fileText.Value, langCode, crcStatus)
+310:        DllFX1KGetCommonInfo(lHandleLocal, hardName.Value, dstFlag, timeZone, tagChannel, logDigit, fileText.Value, langCode, crcStatus)
 320:        sDeviceType = fkt_RecorderText(hardName.Value)
 330:        sFileMessage = fkt_RecorderText(fileText.Value)
 340:        lCRCStatus = crcStatus
 
-350:        DllFX1KGetSampleDataInfo(lhandleShort, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
+350:        DllFX1KGetSampleDataInfo(lHandleLocal, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
 360:        lValidDataCount = dataNum
 370:        lAlarmNum = alarmEventNum
 380:        lAlarmLevels = alarmLevelNum
@@ -346,27 +346,27 @@ Module DllFX1KFileAccess
 440:        lTriggerNo = trigIdx
 
 450:        sGroupName = ""
-460:        DllFX1KGetGroupNumInfo(lhandleShort, groupNum, chNumPerGroup)
+460:        DllFX1KGetGroupNumInfo(lHandleLocal, groupNum, chNumPerGroup)
 470:        lGroupNum = groupNum
 480:        lChInGrpNum = chNumPerGroup
 490:        For i = 0 To groupNum - 1
 500:            grpName.Value = ""
-510:            DllFX1KGetGroupInfo(lhandleShort, i, grpName.Value, channelNumInGroup, groupNo, groupValidFlag)
+510:            DllFX1KGetGroupInfo(lHandleLocal, i, grpName.Value, channelNumInGroup, groupNo, groupValidFlag)
 520:            If groupValidFlag <> 0 Then
                     sGroupName = sGroupName & fkt_RecorderText(grpName.Value) & " [" & CStr(channelNumInGroup) & "]  "
                 End If
             Next i
 
-530:        DllFX1KGetMessageNum(lhandleShort, messageNum)
+530:        DllFX1KGetMessageNum(lHandleLocal, messageNum)
 540:        lEventNum = messageNum
 
-550:        DllFX1KGetChannelNumInfo(lhandleShort, totalNum, measChNum, mathChNum, extChNum)
+550:        DllFX1KGetChannelNumInfo(lHandleLocal, totalNum, measChNum, mathChNum, extChNum)
 560:        lMeasChannelCount = measChNum
 570:        lMathChannelCount = mathChNum
 580:        lExtChannelCount = IIf(extChNum >= 0, extChNum, 0)
 
 590:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 600:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -439,7 +439,7 @@ Module DllFX1KFileAccess
         Dim LLstLot As New List(Of cls_ListBatchData)
         Dim LLstLotData As cls_ListBatchData
         Dim dtTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim sUser As String
         Dim sText As String
         Dim i As Integer
@@ -447,21 +447,21 @@ Module DllFX1KFileAccess
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetBatchInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
 
 70:         startUser.Value = ""
 80:         stopUser.Value = ""
-90:         DllFX1KGetBatchInfo(lhandleShort, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
+90:         DllFX1KGetBatchInfo(lHandleLocal, startAction, stopAction, startUser.Value, stopUser.Value, batchValidFlag)
 100:        sBatchStartUser = fkt_RecorderText(startUser.Value)
 110:        sBatchStopUser = fkt_RecorderText(stopUser.Value)
 120:        sBatchstartAction = fkt_FX1KActionText(startAction, "[USER]")
 130:        sBatchstopAction = fkt_FX1KActionText(stopAction, "[AUTO]")
 
 140:        batchName.Value = ""
-150:        DllFX1KGetBatchNames(lhandleShort, batchName.Value, lotNo, lotNoDigit)
+150:        DllFX1KGetBatchNames(lHandleLocal, batchName.Value, lotNo, lotNoDigit)
 160:        lBatchFlag = batchValidFlag
 170:        sBatchName = fkt_RecorderText(batchName.Value)
 180:        lBatchNo = lotNo
@@ -470,7 +470,7 @@ Module DllFX1KFileAccess
 200:            For i = 0 To 2
 210:                userName.Value = ""
 220:                comment.Value = ""
-230:                DllFX1KGetBatchComment(lhandleShort, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
+230:                DllFX1KGetBatchComment(lHandleLocal, i, CmtTime, Cmtmsec, userName.Value, comment.Value)
 240:                DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(CmtTime, Cmtmsec, dtTime, sTimeDate, sTimeTime, "")
 250:                sUser = fkt_RecorderText(userName.Value)
 260:                sText = fkt_RecorderText(comment.Value)
@@ -502,10 +502,10 @@ Module DllFX1KFileAccess
                     End Select
                 Next i
 
-400:            For i = 0 To DllFX1KGetBatchDescriptionNum(lhandleShort) - 1
+400:            For i = 0 To DllFX1KGetBatchDescriptionNum(lHandleLocal) - 1
 410:                title.Value = ""
 420:                batchText.Value = ""
-430:                DllFX1KGetBatchDescription(lhandleShort, i, title.Value, batchText.Value)
+430:                DllFX1KGetBatchDescription(lHandleLocal, i, title.Value, batchText.Value)
 440:                sText = fkt_RecorderText(batchText.Value)
 450:                LLstLotData = New cls_ListBatchData
 460:                LLstLotData.lBatchLotNo = lotNo
@@ -537,7 +537,7 @@ Module DllFX1KFileAccess
             End If
 
 540:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 550:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -560,19 +560,19 @@ Module DllFX1KFileAccess
             ByRef lChannellinScl As Integer, ByRef lChannellogMin As Integer, ByRef lChannellogMax As Integer,
             ByRef lChannelDataType As Integer, Optional ByRef iCC1Set As Integer = 0)
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetChDataInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
 70:         chname.Value = ""
 80:         tag.Value = ""
 90:         chUnit.Value = ""
-100:        DllFX1KGetChannelInfo(lhandleShort, chIndex, chType, dataType, chname.Value, tag.Value, chUnit.Value,
+100:        DllFX1KGetChannelInfo(lHandleLocal, chIndex, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
 110:        sChannelName = fkt_RecorderText(chname.Value)
 120:        iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
@@ -589,7 +589,7 @@ Module DllFX1KFileAccess
 230:        lChannellogMin = logMin
 240:        lChannellogMax = logMax
 250:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 260:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -605,22 +605,22 @@ Module DllFX1KFileAccess
     Friend Function FX1KGetFileElements(ByVal lhandle As Long, ByVal sFileName As String) As Array
 10:     Dim sbError As New StringBuilder
         Dim sElements(-1, 5) As String
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim i As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetFileElements").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
-70:         DllFX1KGetChannelNumInfo(lhandleShort, totalNum, measChNum, mathChNum, extChNum)
+70:         DllFX1KGetChannelNumInfo(lHandleLocal, totalNum, measChNum, mathChNum, extChNum)
 80:         ReDim sElements(measChNum + mathChNum + IIf(extChNum >= 0, extChNum, 0) - 1, 5)
 90:         For i = 0 To sElements.GetUpperBound(0)
 100:            chname.Value = ""
 110:            chUnit.Value = ""
-120:            DllFX1KGetChannelInfo(lhandleShort, i, chType, dataType, chname.Value, tag.Value, chUnit.Value,
+120:            DllFX1KGetChannelInfo(lHandleLocal, i, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
 130:            sElements(i, 1) = fkt_RecorderText(chname.Value)
 140:            sElements(i, 0) = CStr(Val(DllDXFileAccess.fkt_StrFilter(sElements(i, 1), "0123456789", True)))
@@ -630,7 +630,7 @@ Module DllFX1KFileAccess
 180:            sElements(i, 5) = CStr(linScl)
             Next i
 190:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 200:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -679,21 +679,21 @@ Module DllFX1KFileAccess
             ByVal sFileName As String, ByRef arGroupName() As String, ByRef arGroupChannelCount() As Integer,
             ByRef arGroupChannel() As String)
 10:     Dim sbError As New StringBuilder
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim i As Integer
         Dim j As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetGroupInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
-70:         DllFX1KGetGroupNumInfo(lhandleShort, groupNum, chNumPerGroup)
+70:         DllFX1KGetGroupNumInfo(lHandleLocal, groupNum, chNumPerGroup)
 80:         For i = 0 To groupNum - 1
 90:             grpName.Value = ""
-100:            DllFX1KGetGroupInfo(lhandleShort, i, grpName.Value, channelNumInGroup, groupNo, groupValidFlag)
+100:            DllFX1KGetGroupInfo(lHandleLocal, i, grpName.Value, channelNumInGroup, groupNo, groupValidFlag)
 110:            If groupValidFlag <> 0 Then
 120:                ReDim Preserve arGroupName(i)
 130:                ReDim Preserve arGroupChannelCount(i)
@@ -701,11 +701,11 @@ Module DllFX1KFileAccess
 150:                arGroupName(i) = fkt_RecorderText(grpName.Value)
 160:                arGroupChannelCount(i) = channelNumInGroup
 170:                For j = 0 To channelNumInGroup - 1
-180:                    DllFX1KGetGroupChInfo(lhandleShort, i, j, chIdx, show, min, max, minPos, maxPos,
+180:                    DllFX1KGetGroupChInfo(lHandleLocal, i, j, chIdx, show, min, max, minPos, maxPos,
                 tripASw, tripBSw, tripA, tripB, chColor, yaxisShow, yAxis)
 190:                    If chIdx >= 0 Then
 200:                        chname.Value = ""
-210:                        DllFX1KGetChannelInfo(lhandleShort, chIdx, chType, dataType, chname.Value, tag.Value, chUnit.Value,
+210:                        DllFX1KGetChannelInfo(lHandleLocal, chIdx, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
 220:                        arGroupChannel(i) = arGroupChannel(i) & CStr(Val(DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789", True))) & ","
                         End If
@@ -713,7 +713,7 @@ Module DllFX1KFileAccess
                 End If
             Next i
 230:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 240:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -818,18 +818,18 @@ Module DllFX1KFileAccess
             ByRef sAlarmAction As String)
 10:     Dim sbError As New StringBuilder
         Dim dtTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetAlarmInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
-70:         DllFX1KGetAlarmEventData(lhandleShort, alarmNo, chIdx, scanDataNo, alarmTime, alarmmsec, Level, alarmType, alarmaction)
+70:         DllFX1KGetAlarmEventData(lHandleLocal, alarmNo, chIdx, scanDataNo, alarmTime, alarmmsec, Level, alarmType, alarmaction)
 80:         If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
 90:         lAlarmChannelNo = chIdx + 1
 100:        lAlarmLevel = fkt_FX1KAlarmLevel(Level)
@@ -856,22 +856,22 @@ Module DllFX1KFileAccess
         Dim retList As New List(Of cls_ListAlarmValues)
         Dim aActualAlarm As cls_ListAlarmValues
         Dim dtTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim ia As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetAlarmInfoEx").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
-70:         DllFX1KGetSampleDataInfo(lhandleShort, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
+70:         DllFX1KGetSampleDataInfo(lHandleLocal, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
 80:         For ia = 0 To alarmEventNum - 1
 90:             aActualAlarm = New cls_ListAlarmValues
-100:            DllFX1KGetAlarmEventData(lhandleShort, ia, chIdx, scanDataNo, alarmTime, alarmmsec, Level, alarmType, alarmaction)
+100:            DllFX1KGetAlarmEventData(lHandleLocal, ia, chIdx, scanDataNo, alarmTime, alarmmsec, Level, alarmType, alarmaction)
 110:            chname.Value = ""
-120:            DllFX1KGetChannelInfo(lhandleShort, chIdx, chType, dataType, chname.Value, tag.Value, chUnit.Value,
+120:            DllFX1KGetChannelInfo(lHandleLocal, chIdx, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
 130:            aActualAlarm.sAlarmChannelName = fkt_RecorderText(chname.Value)
 140:            aActualAlarm.lAlarmChannelNo = CInt(Val(DllDXFileAccess.fkt_StrFilter(aActualAlarm.sAlarmChannelName, "0123456789", True)))
@@ -897,7 +897,7 @@ Module DllFX1KFileAccess
 230:            retList.Add(aActualAlarm)
             Next ia
 240:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 250:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -919,18 +919,18 @@ Module DllFX1KFileAccess
             ByRef sEventActDate As String, ByRef sEventActTime As String, ByRef sEventActDataType As String)
 10:     Dim sbError As New StringBuilder
         Dim dtTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetEventInfo").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
 50:         msgStr.Value = ""
 60:         userName.Value = ""
-70:         lhandleShort = CInt(lhandle)
+70:         lHandleLocal = CInt(lhandle)
 80:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
-90:         DllFX1KGetMessage(lhandleShort, EventNo, dataIdx, userName.Value, msgNo, msgStr.Value, action, writeGroup, msgTime, msgmsec, actTime, actmsec)
+90:         DllFX1KGetMessage(lHandleLocal, EventNo, dataIdx, userName.Value, msgNo, msgStr.Value, action, writeGroup, msgTime, msgmsec, actTime, actmsec)
 100:        lEventScanNo = dataIdx
 110:        lEventMessageNo = msgNo + 1
 120:        sEventStr = fkt_RecorderText(msgStr.Value)
@@ -943,7 +943,7 @@ Module DllFX1KFileAccess
 190:        DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(actTime, actmsec, dtTime, sEventActDate, sTimeTime, "")
 200:        sEventActTime = sEventActDate & " " & sTimeTime
 210:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 220:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -963,22 +963,22 @@ Module DllFX1KFileAccess
         Dim retList As New List(Of cls_ListEvents)
         Dim aActualEvent As cls_ListEvents
         Dim dtTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim ia As Integer
 
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetEventInfoEx").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
-70:         DllFX1KGetMessageNum(lhandleShort, messageNum)
+70:         DllFX1KGetMessageNum(lHandleLocal, messageNum)
 80:         For ia = 0 To messageNum - 1
 90:             msgStr.Value = ""
 100:            userName.Value = ""
 110:            aActualEvent = New cls_ListEvents
-120:            DllFX1KGetMessage(lhandleShort, ia, dataIdx, userName.Value, msgNo, msgStr.Value, action, writeGroup, msgTime, msgmsec, actTime, actmsec)
+120:            DllFX1KGetMessage(lHandleLocal, ia, dataIdx, userName.Value, msgNo, msgStr.Value, action, writeGroup, msgTime, msgmsec, actTime, actmsec)
 130:            aActualEvent.EventNo = ia
 140:            aActualEvent.lEventScanNo = dataIdx
 150:            aActualEvent.lEventMessageNo = msgNo + 1
@@ -997,7 +997,7 @@ Module DllFX1KFileAccess
 260:            retList.Add(aActualEvent)
             Next ia
 270:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 280:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -1018,10 +1018,10 @@ Module DllFX1KFileAccess
 10:     Dim sbError As New StringBuilder
         Dim dtTime As Date
         Dim data() As Short
-        Dim ChSettings() As Byte
+        Dim ChAlarmData() As Byte
         Dim dTarget(,) As Double
         Dim dValue As Double
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim z As Integer
         Dim w As Integer
         Dim minmax As Integer
@@ -1033,10 +1033,10 @@ Module DllFX1KFileAccess
 40:     Try
 50:         ReDim data(iValidNum)
 60:         ReDim intData(iValidNum)
-70:         ReDim ChSettings(iValidNum)
-80:         lhandleShort = CInt(lhandle)
+70:         ReDim ChAlarmData(iValidNum)
+80:         lHandleLocal = CInt(lhandle)
 90:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
 
 100:        For z = 1 To UBound(sChIndex) - 1
@@ -1044,9 +1044,9 @@ Module DllFX1KFileAccess
                     ' The min series goes to dDatamin, the max series to dDatamax.
 120:                dTarget = IIf(minmax = 0, dDatamin, dDatamax)
 130:                If lChannelDataType(z) = 0 Then
-140:                    DllFX1KGetShortData(lhandleShort, z - 1, 0, minmax, iValidNum, data(0), firstDataTime, firstDatamsec)
+140:                    DllFX1KGetShortData(lHandleLocal, z - 1, 0, minmax, iValidNum, data(0), firstDataTime, firstDatamsec)
                     Else
-150:                    DllFX1KGetLongData(lhandleShort, z - 1, 0, minmax, iValidNum, intData(0), firstDataTime, firstDatamsec)
+150:                    DllFX1KGetLongData(lHandleLocal, z - 1, 0, minmax, iValidNum, intData(0), firstDataTime, firstDatamsec)
                     End If
 160:                For w = 0 To iValidNum - 1
 170:                    dValue = IIf(lChannelDataType(z) = 0, data(w), intData(w))
@@ -1057,20 +1057,20 @@ Module DllFX1KFileAccess
                     Next w
 200:                dTarget(0, z) = Val(sChIndex(z))
                 Next minmax
-210:            DllFX1KGetAlarmData(lhandleShort, z - 1, 0, iValidNum, ChSettings(0))
+210:            DllFX1KGetAlarmData(lHandleLocal, z - 1, 0, iValidNum, ChAlarmData(0))
 220:            For w = 0 To iValidNum - 1
-230:                sDataAlarmStatus(w + 1, z) = ChSettings(w)
+230:                sDataAlarmStatus(w + 1, z) = ChAlarmData(w)
                 Next w
             Next z
 
 240:        For w = 0 To iValidNum - 1
-250:            DllFX1KGetShortData(lhandleShort, 0, w, 0, 1, data(0), firstDataTime, firstDatamsec)
+250:            DllFX1KGetShortData(lHandleLocal, 0, w, 0, 1, data(0), firstDataTime, firstDatamsec)
 260:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(firstDataTime, firstDatamsec, dtTime, sDate(w), sTimeEasy(w), sTimeMsec(w))
 270:            sTime(w) = sDate(w) & " " & sTimeEasy(w)
             Next w
 
 280:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 290:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
@@ -1097,7 +1097,7 @@ Module DllFX1KFileAccess
         Dim actvalueObj As cls_ListMeasurementValues
         Dim lvalues As List(Of String) = Nothing
         Dim MeasDateTime As Date
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         Dim bEventFile As Boolean
         Dim bTake As Boolean
         Dim iChNo As Integer
@@ -1111,17 +1111,17 @@ Module DllFX1KFileAccess
 20:     sbError.Append("DllFX1KFileAccess.FX1KGetMeasDataEx").AppendLine()
 30:     sbError.Append(sFileName).AppendLine()
 40:     Try
-50:         lhandleShort = CInt(lhandle)
+50:         lHandleLocal = CInt(lhandle)
 60:         If lhandle = 0 Then
-                DllFX1KOpenReadFile(sFileName, lhandleShort)
+                DllFX1KOpenReadFile(sFileName, lHandleLocal)
             End If
 70:         serialNo.Value = ""
-80:         DllFX1KGetCnctInfo(lhandleShort, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec,
+80:         DllFX1KGetCnctInfo(lHandleLocal, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec,
                 fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
             ' The last hex digit of the file type is 1 for an event file, which has no max series.
 90:         bEventFile = (Right(Hex(fileType), 1) = "1")
-100:        DllFX1KGetSampleDataInfo(lhandleShort, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
-110:        DllFX1KGetChannelNumInfo(lhandleShort, totalNum, measChNum, mathChNum, extChNum)
+100:        DllFX1KGetSampleDataInfo(lHandleLocal, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
+110:        DllFX1KGetChannelNumInfo(lHandleLocal, totalNum, measChNum, mathChNum, extChNum)
 
             ' Selected channels: index, number, data type, decimal places and linear-scale flag.
 120:        Dim iChIdx(measChNum + mathChNum + IIf(extChNum >= 0, extChNum, 0)) As Integer
@@ -1136,7 +1136,7 @@ Module DllFX1KFileAccess
             End If
 180:        For x = 0 To iChIdx.Length - 2
 190:            chname.Value = ""
-200:            DllFX1KGetChannelInfo(lhandleShort, x, chType, dataType, chname.Value, tag.Value, chUnit.Value,
+200:            DllFX1KGetChannelInfo(lHandleLocal, x, chType, dataType, chname.Value, tag.Value, chUnit.Value,
                 decPnt, min, max, chColor, yAxis, linScl, logMin, logMax)
 210:            iChNo = Val(DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789", True))
 220:            bTake = IsNothing(lvalues) OrElse (lvalues.Contains(iChNo.ToString) = IsNothing(sExcludeChannel))
@@ -1163,7 +1163,7 @@ Module DllFX1KFileAccess
 340:        ReDim sTimeMsec(dataNum)
 
 350:        For w = 0 To dataNum - 1
-360:            DllFX1KGetShortData(lhandleShort, iChIdx(0), w, 0, 1, shortData(0), firstDataTime, firstDatamsec)
+360:            DllFX1KGetShortData(lHandleLocal, iChIdx(0), w, 0, 1, shortData(0), firstDataTime, firstDatamsec)
 370:            DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(firstDataTime, firstDatamsec, MeasDateTime, sDate(w), sTimeEasy(w), sTime(w))
 380:            sMeasDateTime(w) = sDate(w) & " " & sTimeEasy(w)
 390:            sTimeMsec(w) = firstDatamsec.ToString("000")
@@ -1174,9 +1174,9 @@ Module DllFX1KFileAccess
 420:        For x = 0 To iCount - 1
 430:            For minmax = 0 To IIf(bEventFile, 0, 1)
 440:                If iChTyp(x) = 0 Then
-450:                    DllFX1KGetShortData(lhandleShort, iChIdx(x), 0, minmax, dataNum, shortData(0), firstDataTime, firstDatamsec)
+450:                    DllFX1KGetShortData(lHandleLocal, iChIdx(x), 0, minmax, dataNum, shortData(0), firstDataTime, firstDatamsec)
                     Else
-460:                    DllFX1KGetLongData(lhandleShort, iChIdx(x), 0, minmax, dataNum, intData(0), firstDataTime, firstDatamsec)
+460:                    DllFX1KGetLongData(lHandleLocal, iChIdx(x), 0, minmax, dataNum, intData(0), firstDataTime, firstDatamsec)
                     End If
 470:                For w = 0 To dataNum - 1
 480:                    dValues(minmax, w) = IIf(iChTyp(x) = 0, shortData(w), intData(w))
@@ -1187,7 +1187,7 @@ Module DllFX1KFileAccess
 510:                    If bEventFile Then dValues(1, w) = dValues(0, w)
                     Next w
                 Next minmax
-520:            DllFX1KGetAlarmData(lhandleShort, iChIdx(x), 0, dataNum, AlarmData(0))
+520:            DllFX1KGetAlarmData(lHandleLocal, iChIdx(x), 0, dataNum, AlarmData(0))
 
 530:            For w = 0 To dataNum - 1
 540:                actvalueObj = New cls_ListMeasurementValues
@@ -1219,7 +1219,7 @@ Module DllFX1KFileAccess
             Next x
 
 710:        If lhandle = 0 Then
-                DllFX1KCloseFile(lhandleShort)
+                DllFX1KCloseFile(lHandleLocal)
             End If
         Catch ex As Exception
 720:        sbError.Append("Error line: " & CStr(Err.Erl)).AppendLine()
