@@ -99,39 +99,39 @@ Partial Module DllDXADVFileAccess
 220:
       ' An unknown type clears both texts.
       Select Case alarmType
-        Case 0
+        Case DLLDXADV_ALARM_None
           sAlarmType = "OFF"
           sAlarmTypeShort = "OFF"
 230:
-        Case 1
+        Case DLLDXADV_ALARM_High
           sAlarmType = "Absolute value High"
           sAlarmTypeShort = "H"
 240:
-        Case 2
+        Case DLLDXADV_ALARM_Low
           sAlarmType = "Absolute value Low"
           sAlarmTypeShort = "L"
 250:
-        Case 3
+        Case DLLDXADV_ALARM_DiffHigh
           sAlarmType = "Difference High"
           sAlarmTypeShort = "dH"
 260:
-        Case 4
+        Case DLLDXADV_ALARM_DiffLow
           sAlarmType = "Difference Low"
           sAlarmTypeShort = "dL"
 270:
-        Case 5
+        Case DLLDXADV_ALARM_RateHigh
           sAlarmType = "Rate of change High"
           sAlarmTypeShort = "rH"
 280:
-        Case 6
+        Case DLLDXADV_ALARM_RateLow
           sAlarmType = "Rate of change Low"
           sAlarmTypeShort = "rL"
 290:
-        Case 7
+        Case DLLDXADV_ALARM_DelayHigh
           sAlarmType = "Delay High"
           sAlarmTypeShort = "tH"
 300:
-        Case 8
+        Case DLLDXADV_ALARM_DelayLow
           sAlarmType = "Delay Low"
           sAlarmTypeShort = "tL"
 310:
@@ -142,13 +142,13 @@ Partial Module DllDXADVFileAccess
       End Select
 330:
       Select Case alarmaction
-        Case 1
+        Case DLLDXADV_ALARM_On
           sAlarmAction = "ON"
 340:
-        Case 2
+        Case DLLDXADV_ALARM_Off
           sAlarmAction = "OFF"
 350:
-        Case 3
+        Case DLLDXADV_ALARM_Ack
           sAlarmAction = "ACK"
 360:
         Case Else
@@ -266,7 +266,7 @@ Partial Module DllDXADVFileAccess
 
 
 210:
-        aActualAlarm.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+        aActualAlarm.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, sRecorderTextChars, True)
 220:
         ' Here the channel number comes from the digits in the channel name, not from chIndex as
         ' in DXADVGetAlarmInfo. If the filtered text is empty, Val yields 0 and the channel number
@@ -349,39 +349,39 @@ Partial Module DllDXADVFileAccess
         ' Unlike DXADVGetAlarmInfo, OFF gets the short text "O" here; an unknown type clears
         ' both texts, as there.
         Select Case alarmType
-          Case 0
+          Case DLLDXADV_ALARM_None
             sAlarmType = "OFF"
             sAlarmTypeShort = "O"
 480:
-          Case 1
+          Case DLLDXADV_ALARM_High
             sAlarmType = "Absolute value High"
             sAlarmTypeShort = "H"
 490:
-          Case 2
+          Case DLLDXADV_ALARM_Low
             sAlarmType = "Absolute value Low"
             sAlarmTypeShort = "L"
 500:
-          Case 3
+          Case DLLDXADV_ALARM_DiffHigh
             sAlarmType = "Difference High"
             sAlarmTypeShort = "dH"
 510:
-          Case 4
+          Case DLLDXADV_ALARM_DiffLow
             sAlarmType = "Difference Low"
             sAlarmTypeShort = "dL"
 520:
-          Case 5
+          Case DLLDXADV_ALARM_RateHigh
             sAlarmType = "Rate of change High"
             sAlarmTypeShort = "rH"
 530:
-          Case 6
+          Case DLLDXADV_ALARM_RateLow
             sAlarmType = "Rate of change Low"
             sAlarmTypeShort = "rL"
 540:
-          Case 7
+          Case DLLDXADV_ALARM_DelayHigh
             sAlarmType = "Delay High"
             sAlarmTypeShort = "tH"
 550:
-          Case 8
+          Case DLLDXADV_ALARM_DelayLow
             sAlarmType = "Delay Low"
             sAlarmTypeShort = "tL"
 560:
@@ -396,13 +396,13 @@ Partial Module DllDXADVFileAccess
         aActualAlarm.sAlarmTypeShort = sAlarmTypeShort
 600:
         Select Case alarmaction
-          Case 1
+          Case DLLDXADV_ALARM_On
             sAlarmAction = "ON"
 610:
-          Case 2
+          Case DLLDXADV_ALARM_Off
             sAlarmAction = "OFF"
 620:
-          Case 3
+          Case DLLDXADV_ALARM_Ack
             sAlarmAction = "ACK"
 630:
           Case Else
@@ -529,9 +529,9 @@ Partial Module DllDXADVFileAccess
       ' msgNo is zero-based in the file, and the number shown is one-based.
       lEventMessageNo = msgNo + 1
 130:
-      sEventStr = Trim$(DllDXFileAccess.fkt_StrFilter(msgStr.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+      sEventStr = Trim$(DllDXFileAccess.fkt_StrFilter(msgStr.Value, sRecorderTextChars, True))
 140:
-      sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+      sEventUser = Trim$(DllDXFileAccess.fkt_StrFilter(userName.Value, sRecorderTextChars, True))
 150:
       lEventUserInfo = action
 160:
@@ -540,16 +540,16 @@ Partial Module DllDXADVFileAccess
         Case 0
           sEventDataType = "Key entry"
 170:
-        Case 1
+        Case DLLDXADV_UserAct_Key
           sEventDataType = "Key entry"
 180:
-        Case 2
+        Case DLLDXADV_UserAct_Remote
           sEventDataType = "Remote entry"
 190:
-        Case 3
+        Case DLLDXADV_UserAct_CommIn
           sEventDataType = "Communication entry"
 200:
-        Case 4
+        Case DLLDXADV_UserAct_EventIn
           sEventDataType = "Event entry"
 210:
         Case Else
@@ -697,9 +697,9 @@ Partial Module DllDXADVFileAccess
 210:
         aActualEvent.lEventMessageNo = msgNo + 1
 220:
-        aActualEvent.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+        aActualEvent.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(msgStr.Value, sRecorderTextChars, True))
 230:
-        aActualEvent.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+        aActualEvent.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(userName.Value, sRecorderTextChars, True))
 240:
         aActualEvent.lEventUserInfo = action
 
@@ -708,16 +708,16 @@ Partial Module DllDXADVFileAccess
           Case 0
             aActualEvent.sEventActDataType = "Key entry"
 260:
-          Case 1
+          Case DLLDXADV_UserAct_Key
             aActualEvent.sEventActDataType = "Key entry"
 270:
-          Case 2
+          Case DLLDXADV_UserAct_Remote
             aActualEvent.sEventActDataType = "Remote entry"
 280:
-          Case 3
+          Case DLLDXADV_UserAct_CommIn
             aActualEvent.sEventActDataType = "Communication entry"
 290:
-          Case 4
+          Case DLLDXADV_UserAct_EventIn
             aActualEvent.sEventActDataType = "Event entry"
 300:
           Case Else

@@ -49,7 +49,7 @@ Partial Friend Module DllDXADVFileAccess
 10:     Dim sbError As New StringBuilder
         ' The Long handle is narrowed into this Integer. A value outside the Integer range throws,
         ' and the error is logged by the Catch.
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
         ' Val returns a Double, and storing it in a Short throws above 32767. A channel name
         ' carrying five or more digits, such as "CH99999", ends in the Catch.
         Dim lChno As Short
@@ -64,23 +64,23 @@ Partial Friend Module DllDXADVFileAccess
 50:
 60:
 70:
-80:         lhandleShort = lhandle
+80:         lHandleLocal = lhandle
 
 90:         If lhandle = 0 Then
                 ' A handle is only opened here when none was passed. The matching close sits in
                 ' the Finally.
-                DllDXADVOpenReadFile(sFileName, lhandleShort)
+                DllDXADVOpenReadFile(sFileName, lHandleLocal)
             End If
 
-100:        DllDXADVGetGroupNumInfo(lhandleShort, groupNum, chNumPerGroup)
+100:        DllDXADVGetGroupNumInfo(lHandleLocal, groupNum, chNumPerGroup)
 110:        For i = 0 To groupNum - 1
 120:            name.Value = ""
-130:            DllDXADVGetGroupInfo(lhandleShort, i, name.Value, channelNumInGroup, groupNo, groupValidFlag)
+130:            DllDXADVGetGroupInfo(lHandleLocal, i, name.Value, channelNumInGroup, groupNo, groupValidFlag)
 140:            If groupValidFlag <> 0 Then
 150:                ReDim Preserve arGroupName(i)
 160:                ReDim Preserve arGroupChannelCount(i)
 170:                ReDim Preserve arGroupChannel(i)
-180:                arGroupName(i) = DllDXFileAccess.fkt_StrFilter(name.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+180:                arGroupName(i) = DllDXFileAccess.fkt_StrFilter(name.Value, sRecorderTextChars, True)
 190:                arGroupChannelCount(i) = channelNumInGroup
 200:
                 End If
@@ -90,7 +90,7 @@ Partial Friend Module DllDXADVFileAccess
 210:            For j = 0 To 9
 220:                chIdxInGr = j
 
-230:                DllDXADVGetGroupChInfo(lhandleShort, groupIdx, chIdxInGr, chIdx,
+230:                DllDXADVGetGroupChInfo(lHandleLocal, groupIdx, chIdxInGr, chIdx,
                                             show,
                                             min, max, minPos, maxPos,
                                             tripASw, tripBSw, tripA, tripB, Color,
@@ -99,7 +99,7 @@ Partial Friend Module DllDXADVFileAccess
 
 250:                    chIndex = chIdx
 
-260:                    DllDXADVGetChannelInfo(lhandleShort, chIndex,
+260:                    DllDXADVGetChannelInfo(lHandleLocal, chIndex,
                                                 chType, dataType,
                                                 chname.Value,
                                                 tag.Value,
@@ -107,7 +107,7 @@ Partial Friend Module DllDXADVFileAccess
                                                 decPnt,
                                                 min, max, Color, yAxis,
                                                 linScl, logMin, logMax)
-270:                    sChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+270:                    sChannelName = DllDXFileAccess.fkt_StrFilter(chname.Value, sRecorderTextChars, True)
 280:                    lChno = Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
 
 290:                    arGroupChannel(i) = arGroupChannel(i) & CStr(lChno) & ","
@@ -131,7 +131,7 @@ Partial Friend Module DllDXADVFileAccess
 330:        If lhandle = 0 Then
                 ' Only a handle opened by this method is closed. A handle passed in by the caller
                 ' stays open.
-                DllDXADVCloseFile(lhandleShort)
+                DllDXADVCloseFile(lHandleLocal)
             End If
         End Try
 
@@ -192,7 +192,7 @@ Partial Friend Module DllDXADVFileAccess
         Dim sStartTimeDate As Date
         ' The Long handle is narrowed into this Integer. A value outside the Integer range throws,
         ' and the Catch logs it.
-        Dim lhandleShort As Integer
+        Dim lHandleLocal As Integer
 
         Dim i As Integer
         Dim sEndDate As String
@@ -207,14 +207,14 @@ Partial Friend Module DllDXADVFileAccess
 80:
 90:
 100:
-110:        lhandleShort = lhandle
+110:        lHandleLocal = lhandle
 
 120:        If lhandle = 0 Then
                 ' A handle is opened only when none was passed, and it is closed in the Finally.
-                DllDXADVOpenReadFile(sFileName, lhandleShort)
+                DllDXADVOpenReadFile(sFileName, lHandleLocal)
             End If
 
-130:        DllDXADVGetCnctInfo(lhandleShort,
+130:        DllDXADVGetCnctInfo(lHandleLocal,
                                  serialNo.Value,
                                  startDataNo,
                                  endDataNo,
@@ -320,14 +320,14 @@ Partial Friend Module DllDXADVFileAccess
 400:
             End Select
 
-410:        DllDXADVGetBatchInfo(lhandleShort,
+410:        DllDXADVGetBatchInfo(lHandleLocal,
                                   startAction,
                                   stopAction,
                                   startUser.Value,
                                   stopUser.Value,
                                   batchValidFlag)
 
-420:        sStartUser = DllDXFileAccess.fkt_StrFilter(startUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+420:        sStartUser = DllDXFileAccess.fkt_StrFilter(startUser.Value, sRecorderTextChars, True)
 
 430:        Select Case startAction
                 ' For the start action, code 0 means "[USER]". For the stop action further down,
@@ -356,7 +356,7 @@ Partial Friend Module DllDXADVFileAccess
 500:
             End Select
 
-510:        sStopUser = DllDXFileAccess.fkt_StrFilter(stopUser.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+510:        sStopUser = DllDXFileAccess.fkt_StrFilter(stopUser.Value, sRecorderTextChars, True)
 
 520:        Select Case stopAction
                 ' Code 0 reads "[AUTO]" here but "[USER]" for the start action. Codes 1 to 5 read
@@ -410,22 +410,22 @@ Partial Friend Module DllDXADVFileAccess
 690:        sEndTime = sEndDate & " " & sEndTimeEasy
 700:        sEndTimeMsec = sEndTimeEasy & "." & endmsec.ToString("000")
 
-710:        sSerialNo = DllDXFileAccess.fkt_StrFilter(serialNo.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+710:        sSerialNo = DllDXFileAccess.fkt_StrFilter(serialNo.Value, sRecorderTextChars, True)
 
 720:        sTimeCorrect = CStr(timeChangeCnt)
 
-730:        DllDXADVGetCommonInfo(lhandleShort, hardName.Value, dstFlag,
+730:        DllDXADVGetCommonInfo(lHandleLocal, hardName.Value, dstFlag,
                                    timeZone,
                                    tagChannel,
                                    logDigit, fileText.Value, langCode, crcStatus)
 
-740:        sDeviceType = DllDXFileAccess.fkt_StrFilter(hardName.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+740:        sDeviceType = DllDXFileAccess.fkt_StrFilter(hardName.Value, sRecorderTextChars, True)
 
-750:        sFileMessage = DllDXFileAccess.fkt_StrFilter(fileText.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+750:        sFileMessage = DllDXFileAccess.fkt_StrFilter(fileText.Value, sRecorderTextChars, True)
 
 760:        lCRCStatus = crcStatus
 
-770:        DllDXADVGetSampleDataInfo(lhandleShort,
+770:        DllDXADVGetSampleDataInfo(lHandleLocal,
                                       trigIdx,
                                       trigTime,
                                       trig_msec,
@@ -460,33 +460,33 @@ Partial Friend Module DllDXADVFileAccess
 890:        lTriggerNo = trigIdx
 
 900:        sGroupName = ""
-910:        DllDXADVGetGroupNumInfo(lhandleShort, groupNum, chNumPerGroup)
+910:        DllDXADVGetGroupNumInfo(lHandleLocal, groupNum, chNumPerGroup)
             lGroupNum = groupNum
             lChInGrpNum = chNumPerGroup
 920:        For i = 0 To groupNum - 1
 930:            name.Value = ""
-940:            DllDXADVGetGroupInfo(lhandleShort, i, name.Value, channelNumInGroup, groupNo, groupValidFlag)
+940:            DllDXADVGetGroupInfo(lHandleLocal, i, name.Value, channelNumInGroup, groupNo, groupValidFlag)
 950:            If groupValidFlag <> 0 Then
-960:                sGroupName = sGroupName & DllDXFileAccess.fkt_StrFilter(name.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True) & " [" & Trim(Str(channelNumInGroup)) & "]  "
+960:                sGroupName = sGroupName & DllDXFileAccess.fkt_StrFilter(name.Value, sRecorderTextChars, True) & " [" & Trim(Str(channelNumInGroup)) & "]  "
 970:
                 End If
 980:
             Next i
 
-990:        DllDXADVGetMessageNum(lhandleShort, messageNum)
+990:        DllDXADVGetMessageNum(lHandleLocal, messageNum)
 
 1000:       lEventNum = messageNum
 
-1010:       DllDXADVGetChannelNumInfo(lhandleShort, totalNum, measChNum, mathChNum, extChNum)
+1010:       DllDXADVGetChannelNumInfo(lHandleLocal, totalNum, measChNum, mathChNum, extChNum)
 
 1020:       lMeasChannelCount = measChNum
 1030:       lMathChannelCount = mathChNum
 1040:       lExtChannelCount = IIf(extChNum >= 0, extChNum, 0)
 
-1050:       DllDXADVGetLogNum(lhandleShort, messageNum)
+1050:       DllDXADVGetLogNum(lHandleLocal, messageNum)
 1060:       lLogNum = messageNum
 
-1070:       DllDXADVGetSignatureNum(lhandleShort, messageNum)
+1070:       DllDXADVGetSignatureNum(lHandleLocal, messageNum)
 1080:       lSignatureNum = messageNum
 
 1100:
@@ -498,7 +498,7 @@ Partial Friend Module DllDXADVFileAccess
         Finally
 1090:       If lhandle = 0 Then
                 ' The handle is closed only when this method opened it.
-                DllDXADVCloseFile(lhandleShort)
+                DllDXADVCloseFile(lHandleLocal)
             End If
         End Try
     End Sub ' DXADVGetInfo

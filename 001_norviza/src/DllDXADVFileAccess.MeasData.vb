@@ -116,12 +116,12 @@ Partial Module DllDXADVFileAccess
 420:
                 minmax = DLLDXADV_FData_Min
 430:
-                If lChannelDataType(z) = 0 Then 'Hex
+                If lChannelDataType(z) = DLLDXADV_FData_shortData Then 'Hex
 440:
                     ' Passing data(0) ByRef hands the library the start of the buffer it fills.
                     Call DllDXADVGetShortData(Handle, ch, 0, minmax, iValidNum, data(0), firstDataTime, firstDatamsec)
 450:
-                    If lArrayLinearScaleFlag(z) = 4 Or lArrayLinearScaleFlag(z) = 5 Then 'pow10
+                    If lArrayLinearScaleFlag(z) = DLLDXADV_FData_linearLogCommon Or lArrayLinearScaleFlag(z) = DLLDXADV_FData_linearLogLinear Then 'pow10
 460:
                         For tmpIterate = 0 To lLen_Array - 1
 470:
@@ -159,11 +159,11 @@ Partial Module DllDXADVFileAccess
 610:
                     minmax = DLLDXADV_FData_Max
 620:
-                    If lChannelDataType(z) = 0 Then 'Hex
+                    If lChannelDataType(z) = DLLDXADV_FData_shortData Then 'Hex
 630:
                         Call DllDXADVGetShortData(Handle, ch, 0, minmax, iValidNum, data(0), firstDataTime, firstDatamsec)
 640:
-                        If lArrayLinearScaleFlag(z) = 4 Or lArrayLinearScaleFlag(z) = 5 Then 'pow10
+                        If lArrayLinearScaleFlag(z) = DLLDXADV_FData_linearLogCommon Or lArrayLinearScaleFlag(z) = DLLDXADV_FData_linearLogLinear Then 'pow10
 650:
                             For tmpIterate = 0 To lLen_Array - 1
 660:

@@ -30,19 +30,18 @@ Partial Module DllDXADVFileAccess
 
 50:
         Dim clslist As New List(Of cls_ListMeasurementValues)
-        ' This local handle hides the module field FileNo. A nonzero lhandle belongs to the
-        ' caller and is not closed here.
-        Dim FileNo As Integer
+        ' A nonzero lhandle belongs to the caller and is not closed here.
+        Dim lHandleLocal As Integer
 
 60:
         Try
 70:
 
 80:
-            FileNo = lhandle
+            lHandleLocal = lhandle
 90:
             If lhandle = 0 Then
-                DllDXADVOpenReadFile(sFileName, FileNo)
+                DllDXADVOpenReadFile(sFileName, lHandleLocal)
             End If
 
 100:
@@ -62,8 +61,7 @@ Partial Module DllDXADVFileAccess
             Dim bEventFile As Boolean = False
 
 160:
-            ' The last argument is the module-level FileNo, not the local handle.
-            DllDXADVGetCnctInfo(FileNo, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), DllDXADVFileAccess.FileNo)
+            DllDXADVGetCnctInfo(lHandleLocal, serialNo.Value, startDataNo, endDataNo, startTime, startmsec, endTime, endmsec, fileType, timeChangeCnt, startFactor, endFactor, GUID(0), FileNo)
 
 170:
             ' Hex gives the last digit of the type code. Only an ending of "1" sets the flag. "2"
@@ -81,7 +79,7 @@ Partial Module DllDXADVFileAccess
             End If
 
 210:
-            DllDXADVGetSampleDataInfo(FileNo, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
+            DllDXADVGetSampleDataInfo(lHandleLocal, trigIdx, trigTime, trig_msec, interval, dataNum, channelNum, alarmEventNum, alarmLevelNum)
 
 220:
             Dim datNu As Integer = dataNum
@@ -115,7 +113,7 @@ Partial Module DllDXADVFileAccess
             Dim MeasChIdx As Integer = -1
 
 330:
-            Call DllDXADVGetChannelNumInfo(FileNo, totalNum, measChNum, mathChNum, extChNum)
+            Call DllDXADVGetChannelNumInfo(lHandleLocal, totalNum, measChNum, mathChNum, extChNum)
 340:
             Dim MXChnumI As Int32 = measChNum
 350:
@@ -138,10 +136,10 @@ Partial Module DllDXADVFileAccess
 410:
                     chIndex = x
 420:
-                    Call DllDXADVGetChannelInfo(FileNo, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
+                    Call DllDXADVGetChannelInfo(lHandleLocal, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 
 430:
-                    kanalname = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    kanalname = DllDXFileAccess.fkt_StrFilter(chname.Value, sRecorderTextChars, True)
 440:
                     kanalname_number = Val(DllDXFileAccess.fkt_StrFilter(kanalname, "0123456789", True))
 
@@ -192,10 +190,10 @@ Partial Module DllDXADVFileAccess
 600:
                     chIndex = x - 1
 610:
-                    Call DllDXADVGetChannelInfo(FileNo, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
+                    Call DllDXADVGetChannelInfo(lHandleLocal, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 
 620:
-                    kanalname = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    kanalname = DllDXFileAccess.fkt_StrFilter(chname.Value, sRecorderTextChars, True)
 630:
                     kanalname_number = Val(DllDXFileAccess.fkt_StrFilter(kanalname, "0123456789", True))
 
@@ -246,10 +244,10 @@ Partial Module DllDXADVFileAccess
 810:
                     chIndex = x - 1
 820:
-                    Call DllDXADVGetChannelInfo(FileNo, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
+                    Call DllDXADVGetChannelInfo(lHandleLocal, chIndex, chType, dataType, chname.Value, tag.Value, Unit.Value, decPnt, min, max, Color, yAxis, linScl, logMin, logMax)
 
 830:
-                    kanalname = DllDXFileAccess.fkt_StrFilter(chname.Value, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    kanalname = DllDXFileAccess.fkt_StrFilter(chname.Value, sRecorderTextChars, True)
 840:
                     kanalname_number = Val(DllDXFileAccess.fkt_StrFilter(kanalname, "0123456789", True))
 
@@ -369,7 +367,7 @@ Partial Module DllDXADVFileAccess
                 ' Reads a count of 1 at sample w only to obtain that sample's seconds and
                 ' milliseconds. The value left in dy_Shortdata(0) is overwritten when the channel
                 ' data is read.
-                DllDXADVGetShortData(FileNo, dy_Zaehler, w, Messung, 1, dy_Shortdata(0), sampleTime, samplemsec)
+                DllDXADVGetShortData(lHandleLocal, dy_Zaehler, w, Messung, 1, dy_Shortdata(0), sampleTime, samplemsec)
                 'Sekunden
 1270:
                 DLLGXFileAccessFkt.ConvertRecorderTimeInSecToDateTime(sampleTime, samplemsec, MeasDateTime, "", "", "")
@@ -403,11 +401,11 @@ Partial Module DllDXADVFileAccess
 1380:
                 Messung = DLLDXADV_FData_Min
 1390:
-                If dy_sTyp(x) = 0 Then 'kurze Messwerte
+                If dy_sTyp(x) = DLLDXADV_FData_shortData Then 'kurze Messwerte
 1400:
-                    DllDXADVGetShortData(FileNo, dy_Zaehler, 0, Messung, datNu, dy_Shortdata(0), startTime, startTime_msec)
+                    DllDXADVGetShortData(lHandleLocal, dy_Zaehler, 0, Messung, datNu, dy_Shortdata(0), startTime, startTime_msec)
 
-                    If (intLINDATA(x) = 4 Or intLINDATA(x) = 5) Then
+                    If (intLINDATA(x) = DLLDXADV_FData_linearLogCommon Or intLINDATA(x) = DLLDXADV_FData_linearLogLinear) Then
                         For w = 0 To datNu - 1
                             ' For linear-scale codes 4 and 5 the raw short is a power of ten in
                             ' thousandths. Raw 2000 with decPnt 1 gives 10^2 / 10 = 10.
@@ -429,7 +427,7 @@ Partial Module DllDXADVFileAccess
 1450:
                     ' Long samples never take the power-of-ten path, whatever the linear-scale
                     ' code.
-                    DllDXADVGetLongData(FileNo, dy_Zaehler, 0, Messung, datNu, intData(0), startTime, startTime_msec)
+                    DllDXADVGetLongData(lHandleLocal, dy_Zaehler, 0, Messung, datNu, intData(0), startTime, startTime_msec)
                     'werte von 1 bis dataNum werden ausgelesen
 
 1460:
@@ -454,11 +452,11 @@ Partial Module DllDXADVFileAccess
                     Messung = DLLDXADV_FData_Max
 
 1520:
-                    If dy_sTyp(x) = 0 Then 'kurze Messwerte
+                    If dy_sTyp(x) = DLLDXADV_FData_shortData Then 'kurze Messwerte
 1530:
-                        DllDXADVGetShortData(FileNo, dy_Zaehler, 0, Messung, datNu, dy_Shortdata(0), startTime, startTime_msec)
+                        DllDXADVGetShortData(lHandleLocal, dy_Zaehler, 0, Messung, datNu, dy_Shortdata(0), startTime, startTime_msec)
 
-                        If (intLINDATA(x) = 4 Or intLINDATA(x) = 5) Then
+                        If (intLINDATA(x) = DLLDXADV_FData_linearLogCommon Or intLINDATA(x) = DLLDXADV_FData_linearLogLinear) Then
                             For w = 0 To datNu - 1
                                 dy_sMAX_G_Daten(w) = 10 ^ (dy_Shortdata(w) / 1000) / 10 ^ (dy_sDEC(x))
                             Next w
@@ -474,7 +472,7 @@ Partial Module DllDXADVFileAccess
 1570:
                     Else 'lange Messwerte
 1580:
-                        DllDXADVGetLongData(FileNo, dy_Zaehler, 0, Messung, datNu, intData(0), startTime, startTime_msec)
+                        DllDXADVGetLongData(lHandleLocal, dy_Zaehler, 0, Messung, datNu, intData(0), startTime, startTime_msec)
 
                         'werte von 1 bis dataNum werden ausgelesen
 1590:
@@ -499,7 +497,7 @@ Partial Module DllDXADVFileAccess
                 End If
 1680:
 
-                DllDXADVGetAlarmData(FileNo, dy_Zaehler, 0, datNu, AlarmData(0))
+                DllDXADVGetAlarmData(lHandleLocal, dy_Zaehler, 0, datNu, AlarmData(0))
 
 1690:
 
@@ -598,7 +596,7 @@ Partial Module DllDXADVFileAccess
 1970:
             ' Only a file opened by this call is closed, on every path.
             If lhandle = 0 Then
-                DllDXADVCloseFile(FileNo)
+                DllDXADVCloseFile(lHandleLocal)
             End If
         End Try
 2040:
