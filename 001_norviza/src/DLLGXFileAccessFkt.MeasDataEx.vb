@@ -88,7 +88,7 @@ Partial Module DLLGXFileAccessFkt
         i1 = 30
         sLogMessage.Append(sFileName).AppendLine()
         i1 = 40
-        Dim bdemov As Boolean
+        Dim bEventFile As Boolean
         Dim iFileHandle As Integer = 0
         i1 = 50
         i1 = 60
@@ -125,10 +125,10 @@ Partial Module DLLGXFileAccessFkt
             i1 = 210
             lMSecStep = 0
             i1 = 220
-            ' bdemov follows the file type, not demo mode. It is True only for a circular file and
+            ' bEventFile follows the file type, not demo mode. It is True only for an event file and
             ' is passed to every data reader; masking of values and events is controlled by
             ' bDemoVersion instead.
-            bdemov = False
+            bEventFile = False
 
             i1 = 240
 
@@ -138,11 +138,11 @@ Partial Module DLLGXFileAccessFkt
 
             i1 = 260
             Select Case DLLGXFileAccess.fileType
-                Case 1
-                    bdemov = False ' normal
+                Case DLLGXFA_FTYPE_Display
+                    bEventFile = False
                     i1 = 270
-                Case 2
-                    bdemov = True ' circular
+                Case DLLGXFA_FTYPE_Event
+                    bEventFile = True
                     i1 = 280
             End Select
             i1 = 290
@@ -531,14 +531,14 @@ Partial Module DLLGXFileAccessFkt
                 ' error. It holds the zero-based file index stored as text in SaveGxChan_Now.
                 DLLGXFileAccess.chIdxInFile = Val(SaveGxChan_Now(i))
                 i1 = 1810
-                If bdemov = True Then
+                If bEventFile = True Then
                     i1 = 1820
                     If SaveDeciPos(i) = 1 Then
                         i1 = 1830
-                        ' For circular files each reader returns one value per sample and only the
+                        ' For event files each reader returns one value per sample and only the
                         ' first realNum samples are written, so ValueMin and ValueMax end up
                         ' equal.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1840
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1850
@@ -553,7 +553,7 @@ Partial Module DLLGXFileAccessFkt
 
                     ElseIf SaveDeciPos(i) = 2 Then
                         i1 = 1890
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1900
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1910
@@ -569,7 +569,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1940
                     Else
                         i1 = 1950
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1960
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1970
@@ -592,7 +592,7 @@ Partial Module DLLGXFileAccessFkt
                         ' For normal files the readers return two values per sample, at 2*j and
                         ' 2*j+1, which go to ValueMin and ValueMax respectively. The returned
                         ' array must therefore hold at least 2*dataNum entries.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2050
                         For j = 0 To tempOfNumElem1 - 1
                             i1 = 2060
@@ -609,7 +609,7 @@ Partial Module DLLGXFileAccessFkt
 
                     ElseIf SaveDeciPos(i) = 2 Then
                         i1 = 2110
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2120
                         For j = 0 To tempOfNumElem1 - 1
                             i1 = 2130
@@ -625,7 +625,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2170
                     Else
                         i1 = 2180
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2190
                         For j = 0 To tempOfNumElem1 - 1
                             i1 = 2200
@@ -646,22 +646,22 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2270
                 ' Alarm and status arrays are read for dataNum samples, whatever realNum was
                 ' returned.
-                iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2280
                 For j = 0 To tempOfNumElem1 - 1
                     i1 = 2290
-                    iSt(j) = Convert.ToString(iStatus.GetValue(If(bdemov, j, j * 2)))
+                    iSt(j) = Convert.ToString(iStatus.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2300
                 Next j
 
                 i1 = 2310
                 ' ** read ALARM values from file
                 i1 = 2320
-                aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2330
                 For j = 0 To tempOfNumElem1 - 1
                     i1 = 2340
-                    iv(j) = Convert.ToInt32(aStatus.GetValue(If(bdemov, j, j * 2)))
+                    iv(j) = Convert.ToInt32(aStatus.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2350
                 Next j
                 ' ** si[ealready filled in month and day files for months and days there is no event line.
