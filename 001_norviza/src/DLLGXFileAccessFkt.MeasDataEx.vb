@@ -62,8 +62,8 @@ Partial Module DLLGXFileAccessFkt
         Dim iChanCount As Integer
         Dim SaveDeciPos() As Integer
         Dim iGxType() As Integer
-        Dim iChanNo As Integer
-        Dim iwBn As Integer
+        Dim iCommNum As Integer
+        Dim iMathNum As Integer
         Dim iAnzahl As Integer
         Dim iEndMsec As Integer
         Dim SaveDeciPosint() As Object
@@ -160,10 +160,10 @@ Partial Module DLLGXFileAccessFkt
             iAnzahl = DLLGXFileAccess.measNum
 
             i1 = 340
-            iwBn = DLLGXFileAccess.mathNum
+            iMathNum = DLLGXFileAccess.mathNum
             i1 = 350
             ' A negative commNum counts as zero in the channel loops.
-            iChanNo = IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0)
+            iCommNum = IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0)
             i1 = 360
             tempOfNumElem1 = DLLGXFileAccess.dataNum
 
@@ -191,7 +191,7 @@ Partial Module DLLGXFileAccessFkt
             If IsNothing(sIncludeChannel) And IsNothing(sExcludeChannel) Then
                 i1 = 480
                 ' Get data for channels
-                For i = 0 To iwBn + iAnzahl + iChanNo - 1
+                For i = 0 To iMathNum + iAnzahl + iCommNum - 1
                     i1 = 490
                     iChanIdx = i
                     i1 = 500
@@ -262,7 +262,7 @@ Partial Module DLLGXFileAccessFkt
                 ChanList = mod_globalvariable.clsConvert.ConvArray2ListObject(sIncludeChannel)
                 i1 = 750
                 ' Get data for channels
-                For i = 1 To iwBn + iAnzahl + iChanNo
+                For i = 1 To iMathNum + iAnzahl + iCommNum
                     i1 = 760
 
                     iChanIdx = i - 1
@@ -327,7 +327,7 @@ Partial Module DLLGXFileAccessFkt
                 ChanList = mod_globalvariable.clsConvert.ConvArray2ListObject(sExcludeChannel)
                 ' Get data for channels
                 i1 = 1040
-                For i = 1 To iwBn + iAnzahl + iChanNo
+                For i = 1 To iMathNum + iAnzahl + iCommNum
                     i1 = 1050
                     iChanIdx = i - 1
                     i1 = 1060
