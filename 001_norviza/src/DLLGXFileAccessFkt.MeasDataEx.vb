@@ -34,7 +34,7 @@ Partial Module DLLGXFileAccessFkt
         Dim lItem As cls_ListMeasurementValues
         Dim sLogMessage As StringBuilder
 
-        Dim tempOfNumElem1 As Integer
+        Dim iDataNum As Integer
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
@@ -165,7 +165,7 @@ Partial Module DLLGXFileAccessFkt
             ' A negative commNum counts as zero in the channel loops.
             iCommNum = IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0)
             i1 = 360
-            tempOfNumElem1 = DLLGXFileAccess.dataNum
+            iDataNum = DLLGXFileAccess.dataNum
 
             i1 = 370
             ' last reading device
@@ -387,7 +387,7 @@ Partial Module DLLGXFileAccessFkt
             sDeviceName = ""
             i1 = 1320
             ' dataNum is passed to every reader as the end position, with reading starting at 0.
-            iEndMsec = tempOfNumElem1
+            iEndMsec = iDataNum
             i1 = 1330
             sDeviceStartTimeMSec = ""
 
@@ -399,36 +399,36 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1350
             ' ReDim with upper bound dataNum gives dataNum + 1 elements. Only indices 0 to dataNum
             ' - 1 are filled, so the returned date and time arrays end with one empty entry.
-            ReDim SaveSingleT(tempOfNumElem1)
+            ReDim SaveSingleT(iDataNum)
             i1 = 1360
-            ReDim SavesValueT(tempOfNumElem1)
+            ReDim SavesValueT(iDataNum)
             i1 = 1351
-            ReDim SavesValueTStr(tempOfNumElem1)
+            ReDim SavesValueTStr(iDataNum)
             i1 = 1361
-            ReDim SaveDeciPosTStr(tempOfNumElem1)
+            ReDim SaveDeciPosTStr(iDataNum)
             i1 = 1370
-            ReDim Savelng(tempOfNumElem1)
+            ReDim Savelng(iDataNum)
             i1 = 1380
-            ReDim Savelng2(tempOfNumElem1)
+            ReDim Savelng2(iDataNum)
             i1 = 1381
-            ReDim Savelng3(tempOfNumElem1)
+            ReDim Savelng3(iDataNum)
 
             i1 = 1390
             ' These ByRef arrays replace whatever arrays the caller passed in.
-            ReDim sDate(tempOfNumElem1)
+            ReDim sDate(iDataNum)
             i1 = 1400
-            ReDim sTime(tempOfNumElem1)
+            ReDim sTime(iDataNum)
             i1 = 1410
-            ReDim sTimeEasy(tempOfNumElem1)
+            ReDim sTimeEasy(iDataNum)
             i1 = 1420
-            ReDim sTimeMsec(tempOfNumElem1)
+            ReDim sTimeMsec(iDataNum)
             i1 = 1430
             i1 = 1440
-            ReDim sDateTime(tempOfNumElem1)
+            ReDim sDateTime(iDataNum)
             i1 = 1450
-            ReDim iSt(tempOfNumElem1)
+            ReDim iSt(iDataNum)
             i1 = 1460
-            ReDim iv(tempOfNumElem1)
+            ReDim iv(iDataNum)
             i1 = 1470
             i1 = 1480
             i1 = 1490
@@ -471,7 +471,7 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1590
             ' Index 0 was filled above from the file's start time, and each further sample follows
             ' one scan interval later.
-            For i = 1 To tempOfNumElem1 - 1
+            For i = 1 To iDataNum - 1
                 i1 = 1600
                 Savelng3(i) = Savelng3(i - 1) + iSamplingClock
                 i1 = 1610
@@ -515,13 +515,13 @@ Partial Module DLLGXFileAccessFkt
 
             i1 = 1760
             i1 = 1770
-            ReDim SaveSingleT(tempOfNumElem1)
+            ReDim SaveSingleT(iDataNum)
             i1 = 1780
-            ReDim SavesValueT(tempOfNumElem1)
+            ReDim SavesValueT(iDataNum)
             i1 = 1771
-            ReDim SavesValueTStr(tempOfNumElem1)
+            ReDim SavesValueTStr(iDataNum)
             i1 = 1781
-            ReDim SaveDeciPosTStr(tempOfNumElem1)
+            ReDim SaveDeciPosTStr(iDataNum)
             i1 = 1790
 
             ' ** outer loop is for Channel
@@ -594,7 +594,7 @@ Partial Module DLLGXFileAccessFkt
                         ' array must therefore hold at least 2*dataNum entries.
                         bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2050
-                        For j = 0 To tempOfNumElem1 - 1
+                        For j = 0 To iDataNum - 1
                             i1 = 2060
                             k = (j * 2)
                             i1 = 2070
@@ -611,7 +611,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2110
                         bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2120
-                        For j = 0 To tempOfNumElem1 - 1
+                        For j = 0 To iDataNum - 1
                             i1 = 2130
                             k = (j * 2)
                             i1 = 2140
@@ -627,7 +627,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2180
                         bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2190
-                        For j = 0 To tempOfNumElem1 - 1
+                        For j = 0 To iDataNum - 1
                             i1 = 2200
                             k = (j * 2)
                             i1 = 2210
@@ -648,7 +648,7 @@ Partial Module DLLGXFileAccessFkt
                 ' returned.
                 iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2280
-                For j = 0 To tempOfNumElem1 - 1
+                For j = 0 To iDataNum - 1
                     i1 = 2290
                     iSt(j) = Convert.ToString(iStatus.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2300
@@ -659,14 +659,14 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2320
                 aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2330
-                For j = 0 To tempOfNumElem1 - 1
+                For j = 0 To iDataNum - 1
                     i1 = 2340
                     iv(j) = Convert.ToInt32(aStatus.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2350
                 Next j
                 ' ** si[ealready filled in month and day files for months and days there is no event line.
                 i1 = 2360
-                For j = 0 To tempOfNumElem1 - 1
+                For j = 0 To iDataNum - 1
                     i1 = 2370
                     lItem = New cls_ListMeasurementValues
                     i1 = 2380
