@@ -65,7 +65,7 @@ Partial Module DLLGXFileAccessFkt
         Dim iCommNum As Integer
         Dim iMathNum As Integer
         Dim iAnzahl As Integer
-        Dim iEndMsec As Integer
+        Dim iEndDataIdx As Integer
         Dim SaveDeciPosint() As Object
         Dim SaveSstr() As Object
         Dim sSaveGxChan_Now2 As String
@@ -387,7 +387,7 @@ Partial Module DLLGXFileAccessFkt
             sDeviceName = ""
             i1 = 1320
             ' dataNum is passed to every reader as the end position, with reading starting at 0.
-            iEndMsec = iDataNum
+            iEndDataIdx = iDataNum
             i1 = 1330
             sDeviceStartTimeMSec = ""
 
@@ -538,7 +538,7 @@ Partial Module DLLGXFileAccessFkt
                         ' For event files each reader returns one value per sample and only the
                         ' first realNum samples are written, so ValueMin and ValueMax end up
                         ' equal.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1840
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1850
@@ -553,7 +553,7 @@ Partial Module DLLGXFileAccessFkt
 
                     ElseIf SaveDeciPos(i) = 2 Then
                         i1 = 1890
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1900
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1910
@@ -569,7 +569,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1940
                     Else
                         i1 = 1950
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1960
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1970
@@ -592,7 +592,7 @@ Partial Module DLLGXFileAccessFkt
                         ' For normal files the readers return two values per sample, at 2*j and
                         ' 2*j+1, which go to ValueMin and ValueMax respectively. The returned
                         ' array must therefore hold at least 2*dataNum entries.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2050
                         For j = 0 To iDataNum - 1
                             i1 = 2060
@@ -609,7 +609,7 @@ Partial Module DLLGXFileAccessFkt
 
                     ElseIf SaveDeciPos(i) = 2 Then
                         i1 = 2110
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2120
                         For j = 0 To iDataNum - 1
                             i1 = 2130
@@ -625,7 +625,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2170
                     Else
                         i1 = 2180
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2190
                         For j = 0 To iDataNum - 1
                             i1 = 2200
@@ -646,7 +646,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2270
                 ' Alarm and status arrays are read for dataNum samples, whatever realNum was
                 ' returned.
-                iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2280
                 For j = 0 To iDataNum - 1
                     i1 = 2290
@@ -657,7 +657,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2310
                 ' ** read ALARM values from file
                 i1 = 2320
-                aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bEventFile)
+                aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2330
                 For j = 0 To iDataNum - 1
                     i1 = 2340
