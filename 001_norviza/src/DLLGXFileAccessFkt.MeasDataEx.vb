@@ -48,7 +48,7 @@ Partial Module DLLGXFileAccessFkt
         Dim EvList As List(Of cls_ListEvents)
         Dim EvItem As cls_ListEvents
         Dim icount As Integer
-        Dim SaveDataTyp As Integer() = Nothing
+        Dim iChannelNo As Integer() = Nothing
         Dim iSamplingClock As Long
         Dim lSec As Long
         Dim lMSecStep As Long
@@ -58,9 +58,9 @@ Partial Module DLLGXFileAccessFkt
         Dim sDeviceName As String
         Dim bArray, bArray3, bArray4 As Array
         Dim lSaveGxChan_Now As Integer
-        Dim SavelGxChan_Now() As Integer
+        Dim iDecPoint() As Integer
         Dim iChanCount As Integer
-        Dim SaveDeciPos() As Integer
+        Dim iDataType() As Integer
         Dim iGxType() As Integer
         Dim iCommNum As Integer
         Dim iMathNum As Integer
@@ -174,9 +174,9 @@ Partial Module DLLGXFileAccessFkt
             i1 = 380
             ReDim SaveGxChan_Now(0)
             i1 = 390
-            ReDim SavelGxChan_Now(0)
+            ReDim iDecPoint(0)
             i1 = 400
-            ReDim SaveDeciPos(0)
+            ReDim iDataType(0)
             i1 = 410
             ReDim iGxType(0)
             ReDim SaveSstr(0)
@@ -222,24 +222,22 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 600
                     ReDim Preserve SaveGxChan_Now(icount)
                     i1 = 610
-                    ReDim Preserve SavelGxChan_Now(icount)
+                    ReDim Preserve iDecPoint(icount)
                     i1 = 620
-                    ReDim Preserve SaveDeciPos(icount)
+                    ReDim Preserve iDataType(icount)
                     i1 = 630
-                    ReDim Preserve SaveDataTyp(icount)
+                    ReDim Preserve iChannelNo(icount)
                     i1 = 640
-                    SaveDataTyp(icount) = lSaveGxChan_Now
+                    iChannelNo(icount) = lSaveGxChan_Now
 
                     i1 = 650
                     SaveGxChan_Now(icount) = CStr(iChanIdx)
                     i1 = 660
-                    ' SaveDeciPos receives the data type code and SavelGxChan_Now the decimal
-                    ' places, despite their names, and SaveDataTyp holds the derived channel
-                    ' number. The read loop below picks the reader by SaveDeciPos and scales by
-                    ' SavelGxChan_Now, so all per-channel arrays must stay on the same index.
-                    SaveDeciPos(icount) = DLLGXFileAccess.dataType
+                    ' The read loop below picks the reader by iDataType and scales by iDecPoint, so
+                    ' all per-channel arrays must stay on the same index.
+                    iDataType(icount) = DLLGXFileAccess.dataType
                     i1 = 670
-                    SavelGxChan_Now(icount) = DLLGXFileAccess.deciPos
+                    iDecPoint(icount) = DLLGXFileAccess.deciPos
                     i1 = 680
                     ReDim Preserve iGxType(icount)
 
@@ -294,19 +292,19 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 880
                         ReDim Preserve SaveGxChan_Now(icount)
                         i1 = 890
-                        ReDim Preserve SavelGxChan_Now(icount)
+                        ReDim Preserve iDecPoint(icount)
                         i1 = 900
-                        ReDim Preserve SaveDeciPos(icount)
+                        ReDim Preserve iDataType(icount)
                         i1 = 910
-                        ReDim Preserve SaveDataTyp(icount)
+                        ReDim Preserve iChannelNo(icount)
                         i1 = 920
-                        SaveDataTyp(icount) = lSaveGxChan_Now
+                        iChannelNo(icount) = lSaveGxChan_Now
                         i1 = 930
                         SaveGxChan_Now(icount) = CStr(iChanIdx)
                         i1 = 940
-                        SaveDeciPos(icount) = DLLGXFileAccess.dataType
+                        iDataType(icount) = DLLGXFileAccess.dataType
                         i1 = 950
-                        SavelGxChan_Now(icount) = DLLGXFileAccess.deciPos
+                        iDecPoint(icount) = DLLGXFileAccess.deciPos
                         i1 = 960
                         ReDim Preserve iGxType(icount)
                         i1 = 970
@@ -359,19 +357,19 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1170
                         ReDim Preserve SaveGxChan_Now(icount)
                         i1 = 1180
-                        ReDim Preserve SavelGxChan_Now(icount)
+                        ReDim Preserve iDecPoint(icount)
                         i1 = 1190
-                        ReDim Preserve SaveDeciPos(icount)
+                        ReDim Preserve iDataType(icount)
                         i1 = 1200
-                        ReDim Preserve SaveDataTyp(icount)
+                        ReDim Preserve iChannelNo(icount)
                         i1 = 1210
-                        SaveDataTyp(icount) = lSaveGxChan_Now
+                        iChannelNo(icount) = lSaveGxChan_Now
                         i1 = 1220
                         SaveGxChan_Now(icount) = CStr(iChanIdx)
                         i1 = 1230
-                        SaveDeciPos(icount) = DLLGXFileAccess.dataType
+                        iDataType(icount) = DLLGXFileAccess.dataType
                         i1 = 1240
-                        SavelGxChan_Now(icount) = DLLGXFileAccess.deciPos
+                        iDecPoint(icount) = DLLGXFileAccess.deciPos
                         i1 = 1250
                         ReDim Preserve iGxType(icount)
                         i1 = 1260
@@ -533,7 +531,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 1810
                 If bEventFile = True Then
                     i1 = 1820
-                    If SaveDeciPos(i) = 1 Then
+                    If iDataType(i) = DLLGXFA_DATATYPE_Bool Then
                         i1 = 1830
                         ' For event files each reader returns one value per sample and only the
                         ' first realNum samples are written, so ValueMin and ValueMax end up
@@ -551,7 +549,7 @@ Partial Module DLLGXFileAccessFkt
                         Next j
                         i1 = 1880
 
-                    ElseIf SaveDeciPos(i) = 2 Then
+                    ElseIf iDataType(i) = DLLGXFA_DATATYPE_Short Then
                         i1 = 1890
                         bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1900
@@ -559,7 +557,7 @@ Partial Module DLLGXFileAccessFkt
                             i1 = 1910
                             ' Raw integers are scaled by the channel's decimal places, so raw 1234
                             ' with 2 decimal places gives 12.34. Data type 1 is taken unscaled.
-                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(j)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(j)) / 10 ^ iDecPoint(i)
                             i1 = 1920
                             SavesValueT(j) = SaveSingleT(j)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
@@ -573,7 +571,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1960
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1970
-                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(j)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(j)) / 10 ^ iDecPoint(i)
                             i1 = 1980
                             SavesValueT(j) = SaveSingleT(j)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
@@ -587,7 +585,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 2020
                     k = 0
                     i1 = 2030
-                    If SaveDeciPos(i) = 1 Then
+                    If iDataType(i) = DLLGXFA_DATATYPE_Bool Then
                         i1 = 2040
                         ' For normal files the readers return two values per sample, at 2*j and
                         ' 2*j+1, which go to ValueMin and ValueMax respectively. The returned
@@ -607,7 +605,7 @@ Partial Module DLLGXFileAccessFkt
                         Next j
                         i1 = 2100
 
-                    ElseIf SaveDeciPos(i) = 2 Then
+                    ElseIf iDataType(i) = DLLGXFA_DATATYPE_Short Then
                         i1 = 2110
                         bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2120
@@ -615,9 +613,9 @@ Partial Module DLLGXFileAccessFkt
                             i1 = 2130
                             k = (j * 2)
                             i1 = 2140
-                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(k)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(k)) / 10 ^ iDecPoint(i)
                             i1 = 2150
-                            SavesValueT(j) = Convert.ToInt32(bArray3.GetValue(k + 1)) / 10 ^ SavelGxChan_Now(i)
+                            SavesValueT(j) = Convert.ToInt32(bArray3.GetValue(k + 1)) / 10 ^ iDecPoint(i)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
                             SaveDeciPosTStr(j) = SavesValueT(j).ToString
                             i1 = 2160
@@ -631,9 +629,9 @@ Partial Module DLLGXFileAccessFkt
                             i1 = 2200
                             k = (j * 2)
                             i1 = 2210
-                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(k)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(k)) / 10 ^ iDecPoint(i)
                             i1 = 2220
-                            SavesValueT(j) = Convert.ToInt32(bArray4.GetValue(k + 1)) / 10 ^ SavelGxChan_Now(i)
+                            SavesValueT(j) = Convert.ToInt32(bArray4.GetValue(k + 1)) / 10 ^ iDecPoint(i)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
                             SaveDeciPosTStr(j) = SavesValueT(j).ToString
                             i1 = 2230
@@ -750,7 +748,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 2690
                     lItem.AlarmStatus = iSt(j)
                     i1 = 2700
-                    lItem.Channel = SaveDataTyp(i)
+                    lItem.Channel = iChannelNo(i)
                     i1 = 2710
                     lItem.ChannelIndex = DLLGXFileAccess.chIdxInFile
                     i1 = 2720
@@ -762,7 +760,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 2732
                     lItem.ValueMaxObj = SaveDeciPosTStr(j)
                     i1 = 2740
-                    lItem.DecPoint = SavelGxChan_Now(i)
+                    lItem.DecPoint = iDecPoint(i)
                     i1 = 2750
                     lItem.lTimeInSec = Savelng(j)
                     i1 = 2760
