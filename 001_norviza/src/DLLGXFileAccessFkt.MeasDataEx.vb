@@ -76,8 +76,8 @@ Partial Module DLLGXFileAccessFkt
         Dim Savelng As Long()
         Dim Savelng2 As Long()
         Dim Savelng3 As Long()
-        Dim iStatus As Array
-        Dim aStatus As Array
+        Dim aAlarmData As Array
+        Dim aStatusData As Array
         Dim ex As Exception
 
         Dim i1 As Integer = 10
@@ -644,22 +644,22 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2270
                 ' Alarm and status arrays are read for dataNum samples, whatever realNum was
                 ' returned.
-                iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                aAlarmData = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2280
                 For j = 0 To iDataNum - 1
                     i1 = 2290
-                    iSt(j) = Convert.ToString(iStatus.GetValue(If(bEventFile, j, j * 2)))
+                    iSt(j) = Convert.ToString(aAlarmData.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2300
                 Next j
 
                 i1 = 2310
                 ' ** read ALARM values from file
                 i1 = 2320
-                aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                aStatusData = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2330
                 For j = 0 To iDataNum - 1
                     i1 = 2340
-                    iv(j) = Convert.ToInt32(aStatus.GetValue(If(bEventFile, j, j * 2)))
+                    iv(j) = Convert.ToInt32(aStatusData.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2350
                 Next j
                 ' ** si[ealready filled in month and day files for months and days there is no event line.
