@@ -96,9 +96,9 @@ Partial Module DLLGXFileAccessFkt
                 ' The file's own type overrides the value passed in. Because the parameter is
                 ' ByRef, the caller sees the change. Any other file type leaves the passed value
                 ' unchanged, and the optional default is True.
-                Case 1
+                Case DLLGXFA_FTYPE_Display
                     bEventFile = False
-                Case 2
+                Case DLLGXFA_FTYPE_Event
                     bEventFile = True
             End Select
 
@@ -133,13 +133,13 @@ Partial Module DLLGXFileAccessFkt
 540:            DLLGXFileAccess.chIdxInFile = CInt(sChIndex(blockIdx))
 550:            If bEventFile Then
 
-560:                If lChannelDataType(blockIdx) = 1 Then
+560:                If lChannelDataType(blockIdx) = DLLGXFA_DATATYPE_Bool Then
 570:                    bdata = DllGXFAGetBoolDataEx(iFHandle, DLLGXFileAccess.chIdxInFile, 0, totalNum, DLLGXFileAccess.realNum, bEventFile)
 580:                    For iRowIdx = 0 To iValidNum - 1
 590:                        dDatamin(iRowIdx + 1, blockIdx) = Convert.ToInt32(bdata.GetValue(iRowIdx))
 600:                        dDatamax(iRowIdx + 1, blockIdx) = dDatamin(iRowIdx + 1, blockIdx)
                         Next
-                    ElseIf lChannelDataType(blockIdx) = 2 Then
+                    ElseIf lChannelDataType(blockIdx) = DLLGXFA_DATATYPE_Short Then
 630:                    sdata = DllGXFAGetShortDataEx(iFHandle, DLLGXFileAccess.chIdxInFile, 0, totalNum, DLLGXFileAccess.realNum, bEventFile)
 640:                    For iRowIdx = 0 To iValidNum - 1
 650:                        dDatamin(iRowIdx + 1, blockIdx) = Convert.ToInt32(sdata.GetValue(iRowIdx)) / (10 ^ iDecPoint(blockIdx))
@@ -155,14 +155,14 @@ Partial Module DLLGXFileAccessFkt
                 Else
 
 760:                iMinCount = 0
-770:                If lChannelDataType(blockIdx) = 1 Then
+770:                If lChannelDataType(blockIdx) = DLLGXFA_DATATYPE_Bool Then
 780:                    bdata = DllGXFAGetBoolDataEx(iFHandle, DLLGXFileAccess.chIdxInFile, 0, totalNum, DLLGXFileAccess.realNum, bEventFile)
 790:                    For iRowIdx = 0 To iValidNum - 1
 800:                        iMinCount = iRowIdx * 2
 810:                        dDatamin(iRowIdx + 1, blockIdx) = Convert.ToInt32(bdata.GetValue(iMinCount))
 820:                        dDatamax(iRowIdx + 1, blockIdx) = Convert.ToInt32(bdata.GetValue(iMinCount + 1))
                         Next
-                    ElseIf lChannelDataType(blockIdx) = 2 Then
+                    ElseIf lChannelDataType(blockIdx) = DLLGXFA_DATATYPE_Short Then
 850:                    sdata = DllGXFAGetShortDataEx(iFHandle, DLLGXFileAccess.chIdxInFile, 0, totalNum, DLLGXFileAccess.realNum, bEventFile)
 860:                    For iRowIdx = 0 To iValidNum - 1
 870:                        iMinCount = iRowIdx * 2
