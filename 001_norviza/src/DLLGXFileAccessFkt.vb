@@ -12,7 +12,7 @@ Partial Module DLLGXFileAccessFkt
 
 
     ''' <summary>
-    ''' Start actions as GX .2 and GXGetInfo decode them; the numbering is the DXADV one (USER 0 to
+    ''' Start actions as GXGetBatchInfo and GXGetInfo decode them; the numbering is the DXADV one (USER 0 to
     ''' SYSTEM 5), not that of the DLLGXFA_ACTION_* constants.
     ''' </summary>
     Friend Enum DxSTARTACTION
