@@ -21,7 +21,7 @@ Partial Module DLLGXFileAccessFkt
         ' indices are scanned; with a list all iMin + iMax + n indices are. n is commNum clamped
         ' so a negative count adds nothing.
         Dim i, j, k, iMin, iMax, m, n, Channel, iChCalibCount, iSetCalibCount As Integer
-        Dim bIsCA As Boolean
+        Dim bEventFile As Boolean
         ' Holds the derived channel number for each selected slot k. Include and exclude entries
         ' must match this number as text, e.g. "1012", not the channel name or "01012".
         Dim iMaxChannel() As Integer
@@ -82,7 +82,7 @@ Partial Module DLLGXFileAccessFkt
 190:        dif_T = 0
 200:        iStartTime_T = 0
 210:        iEndTime_T = 0
-220:        bIsCA = False
+220:        bEventFile = False
 230:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetConnectInfo(iHandle, DLLGXFileAccess.fileSerial, DLLGXFileAccess.fileType, DLLGXFileAccess.guid(0), DLLGXFileAccess.fileguid(0),
                                                                DLLGXFileAccess.hardwareID, DLLGXFileAccess.timeChangeFlag, DLLGXFileAccess.startSerial, DLLGXFileAccess.endSerial, DLLGXFileAccess.startTimeSec, lStartTimeMsec, DLLGXFileAccess.endTimeSec,
                                                                DLLGXFileAccess.endTimeMsec, DLLGXFileAccess.startFactor, DLLGXFileAccess.endFactor)
@@ -106,12 +106,12 @@ Partial Module DLLGXFileAccessFkt
                                                                  DLLGXFileAccess.trigTimeSec, DLLGXFileAccess.trigTimeMsec)
 
 250:        Select Case DLLGXFileAccess.fileType
-                ' Any fileType other than 1 or 2 leaves bIsCA at False.
-                Case 1
-                    bIsCA = False
+                ' Any other fileType leaves bEventFile at False.
+                Case DLLGXFA_FTYPE_Display
+                    bEventFile = False
 260:
-                Case 2
-                    bIsCA = True
+                Case DLLGXFA_FTYPE_Event
+                    bEventFile = True
 270:
             End Select
 
