@@ -17,10 +17,10 @@ Partial Module DLLGXFileAccessFkt
         Dim lListCC1Data As List(Of cls_ListCC1Data)
         Dim objListCC1Data As cls_ListCC1Data
         Dim strb As StringBuilder
-        ' iMin holds measNum and iMax holds mathNum. With no filter lists only the first iMin
-        ' indices are scanned; with a list all iMin + iMax + n indices are. n is commNum clamped
-        ' so a negative count adds nothing.
-        Dim i, j, k, iMin, iMax, m, n, Channel, iChCalibCount, iSetCalibCount As Integer
+        ' With no filter lists only the first iMeasNum indices are scanned; with a list all
+        ' iMeasNum + iMathNum + iCommNum indices are. iCommNum is clamped so a negative count
+        ' adds nothing.
+        Dim i, j, k, iMeasNum, iMathNum, m, iCommNum, Channel, iChCalibCount, iSetCalibCount As Integer
         Dim bEventFile As Boolean
         ' Holds the derived channel number for each selected slot k. Include and exclude entries
         ' must match this number as text, e.g. "1012", not the channel name or "01012".
@@ -121,9 +121,9 @@ Partial Module DLLGXFileAccessFkt
 
 310:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelNumInfo(iHandle, DLLGXFileAccess.measNum, DLLGXFileAccess.mathNum, DLLGXFileAccess.commNum)
 
-320:        iMin = DLLGXFileAccess.measNum
-330:        iMax = DLLGXFileAccess.mathNum
-340:        n = CInt(IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0))
+320:        iMeasNum = DLLGXFileAccess.measNum
+330:        iMathNum = DLLGXFileAccess.mathNum
+340:        iCommNum = CInt(IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0))
 
 350:        iSetCalibCount = DLLGXFileAccess.dataNum
 360:        iChCalibCount = DLLGXFileAccess.measNum + DLLGXFileAccess.mathNum + DLLGXFileAccess.commNum
@@ -141,7 +141,7 @@ Partial Module DLLGXFileAccessFkt
 460:
 470:
 480:        If IsNothing(sIncludeChannel) And IsNothing(sExcludeChannel) Then
-490:            For i = 0 To iMin - 1
+490:            For i = 0 To iMeasNum - 1
 500:                iChIndexInFile = i
 510:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
@@ -188,7 +188,7 @@ Partial Module DLLGXFileAccessFkt
 760:            k = -1
 
 770:            list_Inc = clsConvert.ConvArray2ListObject(sIncludeChannel)
-780:            For i = 1 To iMin + iMax + n
+780:            For i = 1 To iMeasNum + iMathNum + iCommNum
 790:                iChIndexInFile = i - 1
 800:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
@@ -231,7 +231,7 @@ Partial Module DLLGXFileAccessFkt
 1050:           k = -1
 
 1060:           list_Inc = clsConvert.ConvArray2ListObject(sExcludeChannel)
-1070:           For i = 1 To iMin + iMax + n
+1070:           For i = 1 To iMeasNum + iMathNum + iCommNum
 1080:               iChIndexInFile = i - 1
 1090:               dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
