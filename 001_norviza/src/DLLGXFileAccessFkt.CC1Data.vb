@@ -24,12 +24,12 @@ Partial Module DLLGXFileAccessFkt
         Dim bEventFile As Boolean
         ' Holds the derived channel number for each selected slot k. Include and exclude entries
         ' must match this number as text, e.g. "1012", not the channel name or "01012".
-        Dim iMaxChannel() As Integer
+        Dim iChannelNo() As Integer
         Dim iStartTime_T, iEndTime_T, dif_T As Long
         Dim list_Inc As List(Of String)
         ' iCalibCount comes from DllGXFAGetChannelCalibInfo per channel. A count of 0 adds no
         ' entries, and SETCount runs from 0 to iCalibCount - 1.
-        Dim iCalibCount, lOptValueNum As Integer
+        Dim iCalibCount, iCalibMode As Integer
         ' Raw integers from the file. AddDecimal applies the channel's deciPos from iDecimalPlace
         ' at the same index.
         Dim lCalibValue, lMeasuredValue As Integer
@@ -40,9 +40,9 @@ Partial Module DLLGXFileAccessFkt
         ' an OverflowException, which is logged, and an empty list is returned.
         Dim iHandle As Integer
         Dim iDecimalPlace() As Integer
-        ' Despite its name, iSelectChannelNo stores dataType, while ChanNo_TYPE stores chType.
-        ' Both are indexed by the same k as iMaxChannel.
-        Dim iSelectChannelNo(), ChanNo_TYPE() As Integer
+        ' iDataType stores dataType and ChanNo_TYPE chType, both indexed by the same k as
+        ' iChannelNo.
+        Dim iDataType(), ChanNo_TYPE() As Integer
         Dim dbChCalibValue(), dbChCalibMeasured() As Object
         ' The channel name is filtered to the allowed characters before the case-sensitive prefix
         ' test. A name starting with "CHA" maps to 1000 plus all of its digits joined together, so
@@ -130,7 +130,7 @@ Partial Module DLLGXFileAccessFkt
 
 370:        sSelectChannelNo = New String(0) {}
 380:        iDecimalPlace = New Integer(0) {}
-390:        iSelectChannelNo = New Integer(0) {}
+390:        iDataType = New Integer(0) {}
 400:        ChanNo_TYPE = New Integer(0) {}
 410:        dbChCalibMeasured = New Object(0) {}
 420:        dbChCalibValue = New Object(0) {}
@@ -163,14 +163,14 @@ Partial Module DLLGXFileAccessFkt
 
 610:                ReDim Preserve sSelectChannelNo(k)
 620:                ReDim Preserve iDecimalPlace(k)
-630:                ReDim Preserve iSelectChannelNo(k)
+630:                ReDim Preserve iDataType(k)
 
-640:                ReDim Preserve iMaxChannel(k)
-650:                iMaxChannel(k) = Channel
+640:                ReDim Preserve iChannelNo(k)
+650:                iChannelNo(k) = Channel
 
 660:                sSelectChannelNo(k) = CStr(iChIndexInFile)
 
-670:                iSelectChannelNo(k) = DLLGXFileAccess.dataType
+670:                iDataType(k) = DLLGXFileAccess.dataType
 680:                iDecimalPlace(k) = DLLGXFileAccess.deciPos
 
 690:                ReDim Preserve ChanNo_TYPE(k)
@@ -210,13 +210,13 @@ Partial Module DLLGXFileAccessFkt
 900:                    k = k + 1
 910:                    ReDim Preserve sSelectChannelNo(k)
 920:                    ReDim Preserve iDecimalPlace(k)
-930:                    ReDim Preserve iSelectChannelNo(k)
+930:                    ReDim Preserve iDataType(k)
 
-940:                    ReDim Preserve iMaxChannel(k)
-950:                    iMaxChannel(k) = Channel
+940:                    ReDim Preserve iChannelNo(k)
+950:                    iChannelNo(k) = Channel
 
 960:                    sSelectChannelNo(k) = CStr(iChIndexInFile)
-970:                    iSelectChannelNo(k) = DLLGXFileAccess.dataType
+970:                    iDataType(k) = DLLGXFileAccess.dataType
 980:                    iDecimalPlace(k) = DLLGXFileAccess.deciPos
 990:                    ReDim Preserve ChanNo_TYPE(k)
 1000:                   ChanNo_TYPE(k) = DLLGXFileAccess.chType
@@ -252,13 +252,13 @@ Partial Module DLLGXFileAccessFkt
 1190:                   k = k + 1
 1200:                   ReDim Preserve sSelectChannelNo(k)
 1210:                   ReDim Preserve iDecimalPlace(k)
-1220:                   ReDim Preserve iSelectChannelNo(k)
+1220:                   ReDim Preserve iDataType(k)
 
-1230:                   ReDim Preserve iMaxChannel(k)
-1240:                   iMaxChannel(k) = Channel
+1230:                   ReDim Preserve iChannelNo(k)
+1240:                   iChannelNo(k) = Channel
 
 1250:                   sSelectChannelNo(k) = CStr(iChIndexInFile)
-1260:                   iSelectChannelNo(k) = DLLGXFileAccess.dataType
+1260:                   iDataType(k) = DLLGXFileAccess.dataType
 1270:                   iDecimalPlace(k) = DLLGXFileAccess.deciPos
 1280:                   ReDim Preserve ChanNo_TYPE(k)
 1290:                   ChanNo_TYPE(k) = DLLGXFileAccess.chType
@@ -278,13 +278,13 @@ Partial Module DLLGXFileAccessFkt
 1360:
 1370:       For i = 0 To m - 1
 1380:           DLLGXFileAccess.chIdxInFile = CInt(Val(sSelectChannelNo(i)))
-1390:           DLLGXFileAccess.DllGXFAGetChannelCalibInfo(iHandle, DLLGXFileAccess.chIdxInFile, lOptValueNum, iCalibCount)
+1390:           DLLGXFileAccess.DllGXFAGetChannelCalibInfo(iHandle, DLLGXFileAccess.chIdxInFile, iCalibMode, iCalibCount)
 1400:           For j = 0 To iCalibCount - 1
 1410:               objListCC1Data = New cls_ListCC1Data
 
 1420:               DLLGXFileAccess.DllGXFAGetChannelCalibValue(iHandle, DLLGXFileAccess.chIdxInFile, j, lCalibValue, lMeasuredValue)
 
-1430:               objListCC1Data.ChannelNo = iMaxChannel(i)
+1430:               objListCC1Data.ChannelNo = iChannelNo(i)
 1440:               objListCC1Data.SETCount = j
 1450:               objListCC1Data.MeasuredValue = AddDecimal(lMeasuredValue, iDecimalPlace(i))
 
