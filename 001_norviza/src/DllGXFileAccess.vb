@@ -620,14 +620,11 @@ Module DLLGXFileAccess
 		Dim ret As Integer
 		Dim tHardwareID As IntPtr
 		tHardwareID = AllocTextBuffer(DLLGXFA_CNUM_HardwareID)
-		Dim tChars As IntPtr
-		tChars = System.Runtime.InteropServices.Marshal.StringToHGlobalAuto(dy_Filename)
 		' recordGuid and datafileGuid are single Bytes passed ByRef, so the library receives the
 		' address of that one byte. Any GUID it writes lands in the bytes that follow, so the
 		' caller must pass the first element of an array with room for DLLGXFA_MSIZE_GUID bytes.
 		ret = GetConnectInfo(handle, fileSerial, fileType, recordGuid, datafileGuid, tHardwareID, timeChangeFlag, startSerial, endSerial, startTimeSec, startTimeMsec, endTimeSec, endTimeMsec, startFactor, endFactor)
 		hardwareID = System.Runtime.InteropServices.Marshal.PtrToStringUni(tHardwareID)
-		System.Runtime.InteropServices.Marshal.FreeHGlobal(tChars)
 		DllGXFAGetConnectInfo = ret
 	End Function
 
