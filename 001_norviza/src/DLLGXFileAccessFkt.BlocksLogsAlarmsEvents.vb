@@ -574,7 +574,7 @@ Partial Friend Module DLLGXFileAccessFkt
 10:     Dim oListSign As cls_ListSign
 
 20:     Dim lList As New List(Of cls_ListSign)
-        Dim signIndex As Integer
+        Dim iFileHandle As Integer
         Dim signNum As Integer
         Dim uName As String
         Dim signComment As String
@@ -597,15 +597,15 @@ Partial Friend Module DLLGXFileAccessFkt
 110:    sbLogText.Append(sFileName).AppendLine
 120:
 130:    Try
-140:        signIndex = lhandle
-150:        If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, signIndex)
-160:        DLLGXFileAccess.DllGXFAGetSignatureNum(signIndex, signNum)
+140:        iFileHandle = lhandle
+150:        If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, iFileHandle)
+160:        DLLGXFileAccess.DllGXFAGetSignatureNum(iFileHandle, signNum)
 170:        lList.Clear()
 
 
 180:        For j = 0 To signNum - 1
 190:            oListSign = New cls_ListSign
-200:            DLLGXFileAccess.DllGXFAGetSignatureInfo(signIndex, j, signStatus, uName, signComment, logTime, logTimeMSec)
+200:            DLLGXFileAccess.DllGXFAGetSignatureInfo(iFileHandle, j, signStatus, uName, signComment, logTime, logTimeMSec)
                 ' Signatures are numbered from 1, while log entries keep their 0-based index in
                 ' LogNo.
                 oListSign.SignNo = j + 1
@@ -646,7 +646,7 @@ Partial Friend Module DLLGXFileAccessFkt
 410:        Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 420:
         End Try
-430:    If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(signIndex)
+430:    If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(iFileHandle)
 440:    Return lList
     End Function
 
