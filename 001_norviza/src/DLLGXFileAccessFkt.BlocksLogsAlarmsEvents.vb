@@ -613,7 +613,7 @@ Partial Friend Module DLLGXFileAccessFkt
 220:            Select Case signStatus
                     ' Only the DLLGXFA_SIGNINSTS_* codes -1, 0 and 1 have a text. Any other status reads
                     ' "unknown", and the raw value stays in lSignStatus.
-                    Case -1
+                    Case DLLGXFA_SIGNINSTS_None
                         oListSign.sSignStatus = "Unsigned"
 230:
                     Case DLLGXFA_SIGNINSTS_Pass
