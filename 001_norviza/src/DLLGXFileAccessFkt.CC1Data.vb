@@ -17,19 +17,19 @@ Partial Module DLLGXFileAccessFkt
         Dim lListCC1Data As List(Of cls_ListCC1Data)
         Dim objListCC1Data As cls_ListCC1Data
         Dim strb As StringBuilder
-        ' iMin holds measNum and iMax holds mathNum. With no filter lists only the first iMin
-        ' indices are scanned; with a list all iMin + iMax + n indices are. n is commNum clamped
-        ' so a negative count adds nothing.
-        Dim i, j, k, iMin, iMax, m, n, Channel, iChCalibCount, iSetCalibCount As Integer
-        Dim bIsCA As Boolean
+        ' With no filter lists only the first iMeasNum indices are scanned; with a list all
+        ' iMeasNum + iMathNum + iCommNum indices are. iCommNum is clamped so a negative count
+        ' adds nothing.
+        Dim i, j, k, iMeasNum, iMathNum, m, iCommNum, Channel, iChCalibCount, iSetCalibCount As Integer
+        Dim bEventFile As Boolean
         ' Holds the derived channel number for each selected slot k. Include and exclude entries
         ' must match this number as text, e.g. "1012", not the channel name or "01012".
-        Dim iMaxChannel() As Integer
+        Dim iChannelNo() As Integer
         Dim iStartTime_T, iEndTime_T, dif_T As Long
         Dim list_Inc As List(Of String)
         ' iCalibCount comes from DllGXFAGetChannelCalibInfo per channel. A count of 0 adds no
         ' entries, and SETCount runs from 0 to iCalibCount - 1.
-        Dim iCalibCount, lOptValueNum As Integer
+        Dim iCalibCount, iCalibMode As Integer
         ' Raw integers from the file. AddDecimal applies the channel's deciPos from iDecimalPlace
         ' at the same index.
         Dim lCalibValue, lMeasuredValue As Integer
@@ -40,9 +40,9 @@ Partial Module DLLGXFileAccessFkt
         ' an OverflowException, which is logged, and an empty list is returned.
         Dim iHandle As Integer
         Dim iDecimalPlace() As Integer
-        ' Despite its name, iSelectChannelNo stores dataType, while ChanNo_TYPE stores chType.
-        ' Both are indexed by the same k as iMaxChannel.
-        Dim iSelectChannelNo(), ChanNo_TYPE() As Integer
+        ' iDataType stores dataType and ChanNo_TYPE chType, both indexed by the same k as
+        ' iChannelNo.
+        Dim iDataType(), ChanNo_TYPE() As Integer
         Dim dbChCalibValue(), dbChCalibMeasured() As Object
         ' The channel name is filtered to the allowed characters before the case-sensitive prefix
         ' test. A name starting with "CHA" maps to 1000 plus all of its digits joined together, so
@@ -82,7 +82,7 @@ Partial Module DLLGXFileAccessFkt
 190:        dif_T = 0
 200:        iStartTime_T = 0
 210:        iEndTime_T = 0
-220:        bIsCA = False
+220:        bEventFile = False
 230:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetConnectInfo(iHandle, DLLGXFileAccess.fileSerial, DLLGXFileAccess.fileType, DLLGXFileAccess.guid(0), DLLGXFileAccess.fileguid(0),
                                                                DLLGXFileAccess.hardwareID, DLLGXFileAccess.timeChangeFlag, DLLGXFileAccess.startSerial, DLLGXFileAccess.endSerial, DLLGXFileAccess.startTimeSec, lStartTimeMsec, DLLGXFileAccess.endTimeSec,
                                                                DLLGXFileAccess.endTimeMsec, DLLGXFileAccess.startFactor, DLLGXFileAccess.endFactor)
@@ -106,12 +106,12 @@ Partial Module DLLGXFileAccessFkt
                                                                  DLLGXFileAccess.trigTimeSec, DLLGXFileAccess.trigTimeMsec)
 
 250:        Select Case DLLGXFileAccess.fileType
-                ' Any fileType other than 1 or 2 leaves bIsCA at False.
-                Case 1
-                    bIsCA = False
+                ' Any other fileType leaves bEventFile at False.
+                Case DLLGXFA_FTYPE_Display
+                    bEventFile = False
 260:
-                Case 2
-                    bIsCA = True
+                Case DLLGXFA_FTYPE_Event
+                    bEventFile = True
 270:
             End Select
 
@@ -121,16 +121,16 @@ Partial Module DLLGXFileAccessFkt
 
 310:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelNumInfo(iHandle, DLLGXFileAccess.measNum, DLLGXFileAccess.mathNum, DLLGXFileAccess.commNum)
 
-320:        iMin = DLLGXFileAccess.measNum
-330:        iMax = DLLGXFileAccess.mathNum
-340:        n = CInt(IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0))
+320:        iMeasNum = DLLGXFileAccess.measNum
+330:        iMathNum = DLLGXFileAccess.mathNum
+340:        iCommNum = CInt(IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0))
 
 350:        iSetCalibCount = DLLGXFileAccess.dataNum
 360:        iChCalibCount = DLLGXFileAccess.measNum + DLLGXFileAccess.mathNum + DLLGXFileAccess.commNum
 
 370:        sSelectChannelNo = New String(0) {}
 380:        iDecimalPlace = New Integer(0) {}
-390:        iSelectChannelNo = New Integer(0) {}
+390:        iDataType = New Integer(0) {}
 400:        ChanNo_TYPE = New Integer(0) {}
 410:        dbChCalibMeasured = New Object(0) {}
 420:        dbChCalibValue = New Object(0) {}
@@ -141,7 +141,7 @@ Partial Module DLLGXFileAccessFkt
 460:
 470:
 480:        If IsNothing(sIncludeChannel) And IsNothing(sExcludeChannel) Then
-490:            For i = 0 To iMin - 1
+490:            For i = 0 To iMeasNum - 1
 500:                iChIndexInFile = i
 510:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
@@ -163,14 +163,14 @@ Partial Module DLLGXFileAccessFkt
 
 610:                ReDim Preserve sSelectChannelNo(k)
 620:                ReDim Preserve iDecimalPlace(k)
-630:                ReDim Preserve iSelectChannelNo(k)
+630:                ReDim Preserve iDataType(k)
 
-640:                ReDim Preserve iMaxChannel(k)
-650:                iMaxChannel(k) = Channel
+640:                ReDim Preserve iChannelNo(k)
+650:                iChannelNo(k) = Channel
 
 660:                sSelectChannelNo(k) = CStr(iChIndexInFile)
 
-670:                iSelectChannelNo(k) = DLLGXFileAccess.dataType
+670:                iDataType(k) = DLLGXFileAccess.dataType
 680:                iDecimalPlace(k) = DLLGXFileAccess.deciPos
 
 690:                ReDim Preserve ChanNo_TYPE(k)
@@ -188,7 +188,7 @@ Partial Module DLLGXFileAccessFkt
 760:            k = -1
 
 770:            list_Inc = clsConvert.ConvArray2ListObject(sIncludeChannel)
-780:            For i = 1 To iMin + iMax + n
+780:            For i = 1 To iMeasNum + iMathNum + iCommNum
 790:                iChIndexInFile = i - 1
 800:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
@@ -210,13 +210,13 @@ Partial Module DLLGXFileAccessFkt
 900:                    k = k + 1
 910:                    ReDim Preserve sSelectChannelNo(k)
 920:                    ReDim Preserve iDecimalPlace(k)
-930:                    ReDim Preserve iSelectChannelNo(k)
+930:                    ReDim Preserve iDataType(k)
 
-940:                    ReDim Preserve iMaxChannel(k)
-950:                    iMaxChannel(k) = Channel
+940:                    ReDim Preserve iChannelNo(k)
+950:                    iChannelNo(k) = Channel
 
 960:                    sSelectChannelNo(k) = CStr(iChIndexInFile)
-970:                    iSelectChannelNo(k) = DLLGXFileAccess.dataType
+970:                    iDataType(k) = DLLGXFileAccess.dataType
 980:                    iDecimalPlace(k) = DLLGXFileAccess.deciPos
 990:                    ReDim Preserve ChanNo_TYPE(k)
 1000:                   ChanNo_TYPE(k) = DLLGXFileAccess.chType
@@ -231,7 +231,7 @@ Partial Module DLLGXFileAccessFkt
 1050:           k = -1
 
 1060:           list_Inc = clsConvert.ConvArray2ListObject(sExcludeChannel)
-1070:           For i = 1 To iMin + iMax + n
+1070:           For i = 1 To iMeasNum + iMathNum + iCommNum
 1080:               iChIndexInFile = i - 1
 1090:               dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
@@ -252,13 +252,13 @@ Partial Module DLLGXFileAccessFkt
 1190:                   k = k + 1
 1200:                   ReDim Preserve sSelectChannelNo(k)
 1210:                   ReDim Preserve iDecimalPlace(k)
-1220:                   ReDim Preserve iSelectChannelNo(k)
+1220:                   ReDim Preserve iDataType(k)
 
-1230:                   ReDim Preserve iMaxChannel(k)
-1240:                   iMaxChannel(k) = Channel
+1230:                   ReDim Preserve iChannelNo(k)
+1240:                   iChannelNo(k) = Channel
 
 1250:                   sSelectChannelNo(k) = CStr(iChIndexInFile)
-1260:                   iSelectChannelNo(k) = DLLGXFileAccess.dataType
+1260:                   iDataType(k) = DLLGXFileAccess.dataType
 1270:                   iDecimalPlace(k) = DLLGXFileAccess.deciPos
 1280:                   ReDim Preserve ChanNo_TYPE(k)
 1290:                   ChanNo_TYPE(k) = DLLGXFileAccess.chType
@@ -278,13 +278,13 @@ Partial Module DLLGXFileAccessFkt
 1360:
 1370:       For i = 0 To m - 1
 1380:           DLLGXFileAccess.chIdxInFile = CInt(Val(sSelectChannelNo(i)))
-1390:           DLLGXFileAccess.DllGXFAGetChannelCalibInfo(iHandle, DLLGXFileAccess.chIdxInFile, lOptValueNum, iCalibCount)
+1390:           DLLGXFileAccess.DllGXFAGetChannelCalibInfo(iHandle, DLLGXFileAccess.chIdxInFile, iCalibMode, iCalibCount)
 1400:           For j = 0 To iCalibCount - 1
 1410:               objListCC1Data = New cls_ListCC1Data
 
 1420:               DLLGXFileAccess.DllGXFAGetChannelCalibValue(iHandle, DLLGXFileAccess.chIdxInFile, j, lCalibValue, lMeasuredValue)
 
-1430:               objListCC1Data.ChannelNo = iMaxChannel(i)
+1430:               objListCC1Data.ChannelNo = iChannelNo(i)
 1440:               objListCC1Data.SETCount = j
 1450:               objListCC1Data.MeasuredValue = AddDecimal(lMeasuredValue, iDecimalPlace(i))
 

@@ -34,7 +34,7 @@ Partial Module DLLGXFileAccessFkt
         Dim lItem As cls_ListMeasurementValues
         Dim sLogMessage As StringBuilder
 
-        Dim tempOfNumElem1 As Integer
+        Dim iDataNum As Integer
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
@@ -48,7 +48,7 @@ Partial Module DLLGXFileAccessFkt
         Dim EvList As List(Of cls_ListEvents)
         Dim EvItem As cls_ListEvents
         Dim icount As Integer
-        Dim SaveDataTyp As Integer() = Nothing
+        Dim iChannelNo As Integer() = Nothing
         Dim iSamplingClock As Long
         Dim lSec As Long
         Dim lMSecStep As Long
@@ -58,14 +58,14 @@ Partial Module DLLGXFileAccessFkt
         Dim sDeviceName As String
         Dim bArray, bArray3, bArray4 As Array
         Dim lSaveGxChan_Now As Integer
-        Dim SavelGxChan_Now() As Integer
+        Dim iDecPoint() As Integer
         Dim iChanCount As Integer
-        Dim SaveDeciPos() As Integer
+        Dim iDataType() As Integer
         Dim iGxType() As Integer
-        Dim iChanNo As Integer
-        Dim iwBn As Integer
+        Dim iCommNum As Integer
+        Dim iMathNum As Integer
         Dim iAnzahl As Integer
-        Dim iEndMsec As Integer
+        Dim iEndDataIdx As Integer
         Dim SaveDeciPosint() As Object
         Dim SaveSstr() As Object
         Dim sSaveGxChan_Now2 As String
@@ -76,8 +76,8 @@ Partial Module DLLGXFileAccessFkt
         Dim Savelng As Long()
         Dim Savelng2 As Long()
         Dim Savelng3 As Long()
-        Dim iStatus As Array
-        Dim aStatus As Array
+        Dim aAlarmData As Array
+        Dim aStatusData As Array
         Dim ex As Exception
 
         Dim i1 As Integer = 10
@@ -88,7 +88,7 @@ Partial Module DLLGXFileAccessFkt
         i1 = 30
         sLogMessage.Append(sFileName).AppendLine()
         i1 = 40
-        Dim bdemov As Boolean
+        Dim bEventFile As Boolean
         Dim iFileHandle As Integer = 0
         i1 = 50
         i1 = 60
@@ -125,10 +125,10 @@ Partial Module DLLGXFileAccessFkt
             i1 = 210
             lMSecStep = 0
             i1 = 220
-            ' bdemov follows the file type, not demo mode. It is True only for a circular file and
+            ' bEventFile follows the file type, not demo mode. It is True only for an event file and
             ' is passed to every data reader; masking of values and events is controlled by
             ' bDemoVersion instead.
-            bdemov = False
+            bEventFile = False
 
             i1 = 240
 
@@ -138,11 +138,11 @@ Partial Module DLLGXFileAccessFkt
 
             i1 = 260
             Select Case DLLGXFileAccess.fileType
-                Case 1
-                    bdemov = False ' normal
+                Case DLLGXFA_FTYPE_Display
+                    bEventFile = False
                     i1 = 270
-                Case 2
-                    bdemov = True ' circular
+                Case DLLGXFA_FTYPE_Event
+                    bEventFile = True
                     i1 = 280
             End Select
             i1 = 290
@@ -160,12 +160,12 @@ Partial Module DLLGXFileAccessFkt
             iAnzahl = DLLGXFileAccess.measNum
 
             i1 = 340
-            iwBn = DLLGXFileAccess.mathNum
+            iMathNum = DLLGXFileAccess.mathNum
             i1 = 350
             ' A negative commNum counts as zero in the channel loops.
-            iChanNo = IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0)
+            iCommNum = IIf(DLLGXFileAccess.commNum >= 0, DLLGXFileAccess.commNum, 0)
             i1 = 360
-            tempOfNumElem1 = DLLGXFileAccess.dataNum
+            iDataNum = DLLGXFileAccess.dataNum
 
             i1 = 370
             ' last reading device
@@ -174,9 +174,9 @@ Partial Module DLLGXFileAccessFkt
             i1 = 380
             ReDim SaveGxChan_Now(0)
             i1 = 390
-            ReDim SavelGxChan_Now(0)
+            ReDim iDecPoint(0)
             i1 = 400
-            ReDim SaveDeciPos(0)
+            ReDim iDataType(0)
             i1 = 410
             ReDim iGxType(0)
             ReDim SaveSstr(0)
@@ -191,7 +191,7 @@ Partial Module DLLGXFileAccessFkt
             If IsNothing(sIncludeChannel) And IsNothing(sExcludeChannel) Then
                 i1 = 480
                 ' Get data for channels
-                For i = 0 To iwBn + iAnzahl + iChanNo - 1
+                For i = 0 To iMathNum + iAnzahl + iCommNum - 1
                     i1 = 490
                     iChanIdx = i
                     i1 = 500
@@ -222,24 +222,22 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 600
                     ReDim Preserve SaveGxChan_Now(icount)
                     i1 = 610
-                    ReDim Preserve SavelGxChan_Now(icount)
+                    ReDim Preserve iDecPoint(icount)
                     i1 = 620
-                    ReDim Preserve SaveDeciPos(icount)
+                    ReDim Preserve iDataType(icount)
                     i1 = 630
-                    ReDim Preserve SaveDataTyp(icount)
+                    ReDim Preserve iChannelNo(icount)
                     i1 = 640
-                    SaveDataTyp(icount) = lSaveGxChan_Now
+                    iChannelNo(icount) = lSaveGxChan_Now
 
                     i1 = 650
                     SaveGxChan_Now(icount) = CStr(iChanIdx)
                     i1 = 660
-                    ' SaveDeciPos receives the data type code and SavelGxChan_Now the decimal
-                    ' places, despite their names, and SaveDataTyp holds the derived channel
-                    ' number. The read loop below picks the reader by SaveDeciPos and scales by
-                    ' SavelGxChan_Now, so all per-channel arrays must stay on the same index.
-                    SaveDeciPos(icount) = DLLGXFileAccess.dataType
+                    ' The read loop below picks the reader by iDataType and scales by iDecPoint, so
+                    ' all per-channel arrays must stay on the same index.
+                    iDataType(icount) = DLLGXFileAccess.dataType
                     i1 = 670
-                    SavelGxChan_Now(icount) = DLLGXFileAccess.deciPos
+                    iDecPoint(icount) = DLLGXFileAccess.deciPos
                     i1 = 680
                     ReDim Preserve iGxType(icount)
 
@@ -262,7 +260,7 @@ Partial Module DLLGXFileAccessFkt
                 ChanList = mod_globalvariable.clsConvert.ConvArray2ListObject(sIncludeChannel)
                 i1 = 750
                 ' Get data for channels
-                For i = 1 To iwBn + iAnzahl + iChanNo
+                For i = 1 To iMathNum + iAnzahl + iCommNum
                     i1 = 760
 
                     iChanIdx = i - 1
@@ -294,19 +292,19 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 880
                         ReDim Preserve SaveGxChan_Now(icount)
                         i1 = 890
-                        ReDim Preserve SavelGxChan_Now(icount)
+                        ReDim Preserve iDecPoint(icount)
                         i1 = 900
-                        ReDim Preserve SaveDeciPos(icount)
+                        ReDim Preserve iDataType(icount)
                         i1 = 910
-                        ReDim Preserve SaveDataTyp(icount)
+                        ReDim Preserve iChannelNo(icount)
                         i1 = 920
-                        SaveDataTyp(icount) = lSaveGxChan_Now
+                        iChannelNo(icount) = lSaveGxChan_Now
                         i1 = 930
                         SaveGxChan_Now(icount) = CStr(iChanIdx)
                         i1 = 940
-                        SaveDeciPos(icount) = DLLGXFileAccess.dataType
+                        iDataType(icount) = DLLGXFileAccess.dataType
                         i1 = 950
-                        SavelGxChan_Now(icount) = DLLGXFileAccess.deciPos
+                        iDecPoint(icount) = DLLGXFileAccess.deciPos
                         i1 = 960
                         ReDim Preserve iGxType(icount)
                         i1 = 970
@@ -327,7 +325,7 @@ Partial Module DLLGXFileAccessFkt
                 ChanList = mod_globalvariable.clsConvert.ConvArray2ListObject(sExcludeChannel)
                 ' Get data for channels
                 i1 = 1040
-                For i = 1 To iwBn + iAnzahl + iChanNo
+                For i = 1 To iMathNum + iAnzahl + iCommNum
                     i1 = 1050
                     iChanIdx = i - 1
                     i1 = 1060
@@ -359,19 +357,19 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1170
                         ReDim Preserve SaveGxChan_Now(icount)
                         i1 = 1180
-                        ReDim Preserve SavelGxChan_Now(icount)
+                        ReDim Preserve iDecPoint(icount)
                         i1 = 1190
-                        ReDim Preserve SaveDeciPos(icount)
+                        ReDim Preserve iDataType(icount)
                         i1 = 1200
-                        ReDim Preserve SaveDataTyp(icount)
+                        ReDim Preserve iChannelNo(icount)
                         i1 = 1210
-                        SaveDataTyp(icount) = lSaveGxChan_Now
+                        iChannelNo(icount) = lSaveGxChan_Now
                         i1 = 1220
                         SaveGxChan_Now(icount) = CStr(iChanIdx)
                         i1 = 1230
-                        SaveDeciPos(icount) = DLLGXFileAccess.dataType
+                        iDataType(icount) = DLLGXFileAccess.dataType
                         i1 = 1240
-                        SavelGxChan_Now(icount) = DLLGXFileAccess.deciPos
+                        iDecPoint(icount) = DLLGXFileAccess.deciPos
                         i1 = 1250
                         ReDim Preserve iGxType(icount)
                         i1 = 1260
@@ -387,7 +385,7 @@ Partial Module DLLGXFileAccessFkt
             sDeviceName = ""
             i1 = 1320
             ' dataNum is passed to every reader as the end position, with reading starting at 0.
-            iEndMsec = tempOfNumElem1
+            iEndDataIdx = iDataNum
             i1 = 1330
             sDeviceStartTimeMSec = ""
 
@@ -399,36 +397,36 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1350
             ' ReDim with upper bound dataNum gives dataNum + 1 elements. Only indices 0 to dataNum
             ' - 1 are filled, so the returned date and time arrays end with one empty entry.
-            ReDim SaveSingleT(tempOfNumElem1)
+            ReDim SaveSingleT(iDataNum)
             i1 = 1360
-            ReDim SavesValueT(tempOfNumElem1)
+            ReDim SavesValueT(iDataNum)
             i1 = 1351
-            ReDim SavesValueTStr(tempOfNumElem1)
+            ReDim SavesValueTStr(iDataNum)
             i1 = 1361
-            ReDim SaveDeciPosTStr(tempOfNumElem1)
+            ReDim SaveDeciPosTStr(iDataNum)
             i1 = 1370
-            ReDim Savelng(tempOfNumElem1)
+            ReDim Savelng(iDataNum)
             i1 = 1380
-            ReDim Savelng2(tempOfNumElem1)
+            ReDim Savelng2(iDataNum)
             i1 = 1381
-            ReDim Savelng3(tempOfNumElem1)
+            ReDim Savelng3(iDataNum)
 
             i1 = 1390
             ' These ByRef arrays replace whatever arrays the caller passed in.
-            ReDim sDate(tempOfNumElem1)
+            ReDim sDate(iDataNum)
             i1 = 1400
-            ReDim sTime(tempOfNumElem1)
+            ReDim sTime(iDataNum)
             i1 = 1410
-            ReDim sTimeEasy(tempOfNumElem1)
+            ReDim sTimeEasy(iDataNum)
             i1 = 1420
-            ReDim sTimeMsec(tempOfNumElem1)
+            ReDim sTimeMsec(iDataNum)
             i1 = 1430
             i1 = 1440
-            ReDim sDateTime(tempOfNumElem1)
+            ReDim sDateTime(iDataNum)
             i1 = 1450
-            ReDim iSt(tempOfNumElem1)
+            ReDim iSt(iDataNum)
             i1 = 1460
-            ReDim iv(tempOfNumElem1)
+            ReDim iv(iDataNum)
             i1 = 1470
             i1 = 1480
             i1 = 1490
@@ -471,7 +469,7 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1590
             ' Index 0 was filled above from the file's start time, and each further sample follows
             ' one scan interval later.
-            For i = 1 To tempOfNumElem1 - 1
+            For i = 1 To iDataNum - 1
                 i1 = 1600
                 Savelng3(i) = Savelng3(i - 1) + iSamplingClock
                 i1 = 1610
@@ -515,13 +513,13 @@ Partial Module DLLGXFileAccessFkt
 
             i1 = 1760
             i1 = 1770
-            ReDim SaveSingleT(tempOfNumElem1)
+            ReDim SaveSingleT(iDataNum)
             i1 = 1780
-            ReDim SavesValueT(tempOfNumElem1)
+            ReDim SavesValueT(iDataNum)
             i1 = 1771
-            ReDim SavesValueTStr(tempOfNumElem1)
+            ReDim SavesValueTStr(iDataNum)
             i1 = 1781
-            ReDim SaveDeciPosTStr(tempOfNumElem1)
+            ReDim SaveDeciPosTStr(iDataNum)
             i1 = 1790
 
             ' ** outer loop is for Channel
@@ -531,14 +529,14 @@ Partial Module DLLGXFileAccessFkt
                 ' error. It holds the zero-based file index stored as text in SaveGxChan_Now.
                 DLLGXFileAccess.chIdxInFile = Val(SaveGxChan_Now(i))
                 i1 = 1810
-                If bdemov = True Then
+                If bEventFile = True Then
                     i1 = 1820
-                    If SaveDeciPos(i) = 1 Then
+                    If iDataType(i) = DLLGXFA_DATATYPE_Bool Then
                         i1 = 1830
-                        ' For circular files each reader returns one value per sample and only the
+                        ' For event files each reader returns one value per sample and only the
                         ' first realNum samples are written, so ValueMin and ValueMax end up
                         ' equal.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1840
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1850
@@ -551,15 +549,15 @@ Partial Module DLLGXFileAccessFkt
                         Next j
                         i1 = 1880
 
-                    ElseIf SaveDeciPos(i) = 2 Then
+                    ElseIf iDataType(i) = DLLGXFA_DATATYPE_Short Then
                         i1 = 1890
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1900
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1910
                             ' Raw integers are scaled by the channel's decimal places, so raw 1234
                             ' with 2 decimal places gives 12.34. Data type 1 is taken unscaled.
-                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(j)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(j)) / 10 ^ iDecPoint(i)
                             i1 = 1920
                             SavesValueT(j) = SaveSingleT(j)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
@@ -569,11 +567,11 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1940
                     Else
                         i1 = 1950
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1960
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1970
-                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(j)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(j)) / 10 ^ iDecPoint(i)
                             i1 = 1980
                             SavesValueT(j) = SaveSingleT(j)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
@@ -587,14 +585,14 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 2020
                     k = 0
                     i1 = 2030
-                    If SaveDeciPos(i) = 1 Then
+                    If iDataType(i) = DLLGXFA_DATATYPE_Bool Then
                         i1 = 2040
                         ' For normal files the readers return two values per sample, at 2*j and
                         ' 2*j+1, which go to ValueMin and ValueMax respectively. The returned
                         ' array must therefore hold at least 2*dataNum entries.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2050
-                        For j = 0 To tempOfNumElem1 - 1
+                        For j = 0 To iDataNum - 1
                             i1 = 2060
                             k = (j * 2)
                             i1 = 2070
@@ -607,17 +605,17 @@ Partial Module DLLGXFileAccessFkt
                         Next j
                         i1 = 2100
 
-                    ElseIf SaveDeciPos(i) = 2 Then
+                    ElseIf iDataType(i) = DLLGXFA_DATATYPE_Short Then
                         i1 = 2110
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2120
-                        For j = 0 To tempOfNumElem1 - 1
+                        For j = 0 To iDataNum - 1
                             i1 = 2130
                             k = (j * 2)
                             i1 = 2140
-                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(k)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(k)) / 10 ^ iDecPoint(i)
                             i1 = 2150
-                            SavesValueT(j) = Convert.ToInt32(bArray3.GetValue(k + 1)) / 10 ^ SavelGxChan_Now(i)
+                            SavesValueT(j) = Convert.ToInt32(bArray3.GetValue(k + 1)) / 10 ^ iDecPoint(i)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
                             SaveDeciPosTStr(j) = SavesValueT(j).ToString
                             i1 = 2160
@@ -625,15 +623,15 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2170
                     Else
                         i1 = 2180
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2190
-                        For j = 0 To tempOfNumElem1 - 1
+                        For j = 0 To iDataNum - 1
                             i1 = 2200
                             k = (j * 2)
                             i1 = 2210
-                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(k)) / 10 ^ SavelGxChan_Now(i)
+                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(k)) / 10 ^ iDecPoint(i)
                             i1 = 2220
-                            SavesValueT(j) = Convert.ToInt32(bArray4.GetValue(k + 1)) / 10 ^ SavelGxChan_Now(i)
+                            SavesValueT(j) = Convert.ToInt32(bArray4.GetValue(k + 1)) / 10 ^ iDecPoint(i)
                             SavesValueTStr(j) = SaveSingleT(j).ToString
                             SaveDeciPosTStr(j) = SavesValueT(j).ToString
                             i1 = 2230
@@ -646,27 +644,27 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2270
                 ' Alarm and status arrays are read for dataNum samples, whatever realNum was
                 ' returned.
-                iStatus = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                aAlarmData = DllGXFAGetAlarmDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2280
-                For j = 0 To tempOfNumElem1 - 1
+                For j = 0 To iDataNum - 1
                     i1 = 2290
-                    iSt(j) = Convert.ToString(iStatus.GetValue(If(bdemov, j, j * 2)))
+                    iSt(j) = Convert.ToString(aAlarmData.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2300
                 Next j
 
                 i1 = 2310
                 ' ** read ALARM values from file
                 i1 = 2320
-                aStatus = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndMsec, DLLGXFileAccess.realNum, bdemov)
+                aStatusData = DllGXFAGetStatusEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                 i1 = 2330
-                For j = 0 To tempOfNumElem1 - 1
+                For j = 0 To iDataNum - 1
                     i1 = 2340
-                    iv(j) = Convert.ToInt32(aStatus.GetValue(If(bdemov, j, j * 2)))
+                    iv(j) = Convert.ToInt32(aStatusData.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2350
                 Next j
                 ' ** si[ealready filled in month and day files for months and days there is no event line.
                 i1 = 2360
-                For j = 0 To tempOfNumElem1 - 1
+                For j = 0 To iDataNum - 1
                     i1 = 2370
                     lItem = New cls_ListMeasurementValues
                     i1 = 2380
@@ -750,7 +748,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 2690
                     lItem.AlarmStatus = iSt(j)
                     i1 = 2700
-                    lItem.Channel = SaveDataTyp(i)
+                    lItem.Channel = iChannelNo(i)
                     i1 = 2710
                     lItem.ChannelIndex = DLLGXFileAccess.chIdxInFile
                     i1 = 2720
@@ -762,7 +760,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 2732
                     lItem.ValueMaxObj = SaveDeciPosTStr(j)
                     i1 = 2740
-                    lItem.DecPoint = SavelGxChan_Now(i)
+                    lItem.DecPoint = iDecPoint(i)
                     i1 = 2750
                     lItem.lTimeInSec = Savelng(j)
                     i1 = 2760
