@@ -79,7 +79,7 @@ Partial Module DLLGXFileAccessFkt
                 dy_iErrStatus = DllGXFAOpenFile(sFileName, lHandleLcal)
             End If
 120:        dy_iErrStatus = DllGXFAGetUserActionInfo(lHandleLcal, startAction, stopAction, startUser, stopUser)
-130:        sBatchStartUser = DllDXFileAccess.fkt_StrFilter(startUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+130:        sBatchStartUser = DllDXFileAccess.fkt_StrFilter(startUser, sRecorderTextChars, True)
 
 140:        Select Case startAction
                 Case DxSTARTACTION.DXSTARTACTION_USER
@@ -106,7 +106,7 @@ Partial Module DLLGXFileAccessFkt
                     sBatchstartAction = "[UNKNOWN-" & startAction & "]"
 210:
             End Select
-220:        sBatchStopUser = DllDXFileAccess.fkt_StrFilter(stopUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+220:        sBatchStopUser = DllDXFileAccess.fkt_StrFilter(stopUser, sRecorderTextChars, True)
 
 230:        Select Case stopAction
                 ' Same labels as the start action, except that the first case is "[AUTO]" instead
@@ -139,7 +139,7 @@ Partial Module DLLGXFileAccessFkt
                                                 lBatchLotNo, lBatchDigit)
 
 320:        lBatchFlag = batchUsedFlag
-330:        sBatchName = DllDXFileAccess.fkt_StrFilter(batchName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+330:        sBatchName = DllDXFileAccess.fkt_StrFilter(batchName, sRecorderTextChars, True)
 340:        lBatchNo = lBatchLotNo
 350:        Temp = ""
             Temp1 = ""
@@ -161,10 +161,10 @@ Partial Module DLLGXFileAccessFkt
 460:                LLstLotData.lBatchLotNoDigit = lBatchDigit
 470:                LLstLotData.sBatchName = sBatchName
 480:                LLstLotData.lBatchCommentNo = i + 1
-490:                LLstLotData.sbatchCoomentUser = DllDXFileAccess.fkt_StrFilter(batchUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+490:                LLstLotData.sbatchCoomentUser = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
 500:                LLstLotData.lBatchCommentTimeInSec = batchTimeSec.low
 510:                LLstLotData.lBatchCommentTimeInMSec = batchTimeMsec
-520:                LLstLotData.sBatchComment = DllDXFileAccess.fkt_StrFilter(batchComment, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+520:                LLstLotData.sBatchComment = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
 530:                LLstLotData.lBatchTextNo = 0
 540:                LLstLotData.sbatchText = ""
 550:                LLstLotData.sBatchTextTitel = ""
@@ -175,18 +175,18 @@ Partial Module DLLGXFileAccessFkt
                         ' output parameters. Any further comments appear only in the returned
                         ' list.
                         Case 0
-580:                        sBatchComment1 = DllDXFileAccess.fkt_StrFilter(batchComment, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-590:                        sBatchCMMTusername1 = DllDXFileAccess.fkt_StrFilter(batchUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+580:                        sBatchComment1 = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
+590:                        sBatchCMMTusername1 = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
 600:                        sBatchCMMTTime1 = DateTime.ToString
 610:
                         Case 1
-620:                        sBatchComment2 = DllDXFileAccess.fkt_StrFilter(batchComment, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-630:                        sBatchCMMTusername2 = DllDXFileAccess.fkt_StrFilter(batchUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+620:                        sBatchComment2 = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
+630:                        sBatchCMMTusername2 = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
 640:                        sBatchCMMTTime2 = DateTime.ToString
 650:
                         Case 2
-660:                        sBatchComment3 = DllDXFileAccess.fkt_StrFilter(batchComment, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-670:                        sBatchCMMTusername3 = DllDXFileAccess.fkt_StrFilter(batchUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+660:                        sBatchComment3 = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
+670:                        sBatchCMMTusername3 = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
 680:                        sBatchCMMTTime3 = DateTime.ToString
 690:
                     End Select
@@ -207,35 +207,35 @@ Partial Module DLLGXFileAccessFkt
 830:                LLstLotData.lBatchCommentTimeInMSec = 0
 840:                LLstLotData.sBatchComment = ""
 850:                LLstLotData.lBatchTextNo = i + 1
-860:                LLstLotData.sbatchText = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-870:                LLstLotData.sBatchTextTitel = DllDXFileAccess.fkt_StrFilter(batchTitle, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+860:                LLstLotData.sbatchText = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
+870:                LLstLotData.sBatchTextTitel = DllDXFileAccess.fkt_StrFilter(batchTitle, sRecorderTextChars, True)
 880:                LLstLot.Add(LLstLotData)
 890:                Select Case i
                         ' Only texts 1 to 8 have output parameters. Text rows beyond the eighth
                         ' appear only in the list, numbered i + 1 in lBatchTextNo.
                         Case 0
-                            sBatchText1 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText1 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 900:
                         Case 1
-                            sBatchText2 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText2 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 910:
                         Case 2
-                            sBatchText3 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText3 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 920:
                         Case 3
-                            sBatchText4 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText4 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 930:
                         Case 4
-                            sBatchText5 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText5 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 940:
                         Case 5
-                            sBatchText6 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText6 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 950:
                         Case 6
-                            sBatchText7 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText7 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 960:
                         Case 7
-                            sBatchText8 = DllDXFileAccess.fkt_StrFilter(batchText, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                            sBatchText8 = DllDXFileAccess.fkt_StrFilter(batchText, sRecorderTextChars, True)
 970:
                     End Select
 980:
@@ -320,7 +320,7 @@ Partial Module DLLGXFileAccessFkt
 150:        dChannelMin = linearMin
 160:        dChannelMax = linearMax
 170:        lChannelColor = chColor
-180:        sChannelName = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+180:        sChannelName = DllDXFileAccess.fkt_StrFilter(channelName, sRecorderTextChars, True)
 190:        If sChannelName.StartsWith("CHA") Then
 200:            iChannelNo = CShort(1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 210:
@@ -331,9 +331,9 @@ Partial Module DLLGXFileAccessFkt
 240:            iChannelNo = CShort(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 250:
             End If
-260:        sChannelTag = DllDXFileAccess.fkt_StrFilter(tagNo, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-270:        sChannelTagComment = DllDXFileAccess.fkt_StrFilter(tagComment, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-280:        sChannelUnit = DllDXFileAccess.fkt_StrFilter(unit, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+260:        sChannelTag = DllDXFileAccess.fkt_StrFilter(tagNo, sRecorderTextChars, True)
+270:        sChannelTagComment = DllDXFileAccess.fkt_StrFilter(tagComment, sRecorderTextChars, True)
+280:        sChannelUnit = DllDXFileAccess.fkt_StrFilter(unit, sRecorderTextChars, True)
 290:        lChannellogMin = logMin
 300:        lChannellogMax = logMax
 310:        lChannellinScl = scaleFmt

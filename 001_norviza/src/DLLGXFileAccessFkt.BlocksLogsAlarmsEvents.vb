@@ -732,7 +732,7 @@ Partial Friend Module DLLGXFileAccessFkt
 50:         If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, intern_Handle)
 60:         DLLGXFileAccess.DllGXFAGetAlarmInfo(intern_Handle, alarmNo, alarmSerial, alarmChIdx, alarmStatus, level, alarmType, dataIndex, alarmTimeSec, alarmTimeMsec)
 70:         DLLGXFileAccess.DllGXFAGetChannelInfo(intern_Handle, alarmChIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
-80:         lAlarmChannelNo = fkt_getlChannelNo(DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+80:         lAlarmChannelNo = fkt_getlChannelNo(DllDXFileAccess.fkt_StrFilter(channelName, sRecorderTextChars, True))
 90:         lAlarmStartNo = dataIndex
 100:        ConvertRecorderTimeInSecToDateTime(alarmTimeSec.low, alarmTimeMsec, dtTime, sAlarmStartDate, sAlarmStartTime, "")
 110:        sub_GXAlarmText(level, alarmType, alarmStatus, lAlarmLevel, sAlarmType, sAlarmTypeShort, sAlarmAction)
@@ -771,7 +771,7 @@ Partial Friend Module DLLGXFileAccessFkt
 80:             aActualAlarm = New cls_ListAlarmValues
 90:             DLLGXFileAccess.DllGXFAGetAlarmInfo(intern_Handle, ia, alarmSerial, alarmChIdx, alarmStatus, level, alarmType, dataIndex, alarmTimeSec, alarmTimeMsec)
 100:            DLLGXFileAccess.DllGXFAGetChannelInfo(intern_Handle, alarmChIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
-110:            aActualAlarm.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+110:            aActualAlarm.sAlarmChannelName = DllDXFileAccess.fkt_StrFilter(channelName, sRecorderTextChars, True)
 120:            aActualAlarm.lAlarmChannelNo = fkt_getlChannelNo(aActualAlarm.sAlarmChannelName)
 130:            aActualAlarm.lAlarmStartNo = dataIndex
 140:            aActualAlarm.lAlarmStartTimeInSec = ConvertRecorderTimeInSecToDateTime(alarmTimeSec.low, alarmTimeMsec, dtTime, aActualAlarm.sAlarmStartDate, aActualAlarm.sAlarmStartTime, aActualAlarm.sAlarmStartTimeWithMsec)
@@ -827,8 +827,8 @@ Partial Friend Module DLLGXFileAccessFkt
 70:         lEventScanNo = dataIndex
             ' msgNo is zero-based in the file, and the number shown is one-based.
 80:         lEventMessageNo = msgNo + 1
-90:         sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(message, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
-100:        sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+90:         sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(message, sRecorderTextChars, True))
+100:        sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(messageUser, sRecorderTextChars, True))
 110:        lEventUserInfo = action
 120:        sEventDataType = fkt_getsActionType(action)
 130:        sEventActDataType = sEventDataType
@@ -875,8 +875,8 @@ Partial Friend Module DLLGXFileAccessFkt
 110:            aActualEvent.lEventScanNo = dataIndex
 120:            aActualEvent.lActDataSerial = msgSerial
 130:            aActualEvent.lEventMessageNo = msgNo + 1
-140:            aActualEvent.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(message, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
-150:            aActualEvent.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(messageUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True))
+140:            aActualEvent.sEventStr = Trim(DllDXFileAccess.fkt_StrFilter(message, sRecorderTextChars, True))
+150:            aActualEvent.sEventUser = Trim(DllDXFileAccess.fkt_StrFilter(messageUser, sRecorderTextChars, True))
 160:            aActualEvent.lEventUserInfo = action
 170:            aActualEvent.sEventActDataType = fkt_getsActionType(action)
 180:            ConvertRecorderTimeInSecToDateTime(dataTimeSec.low, dataTimeMsec, dtTime, aActualEvent.sEventDate, aActualEvent.sEventTime, aActualEvent.sEventTimeWithMsec)

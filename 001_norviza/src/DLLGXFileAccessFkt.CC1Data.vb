@@ -146,7 +146,7 @@ Partial Module DLLGXFileAccessFkt
 510:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
                                                                           DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
-520:                sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+520:                sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
 530:                If sDescription.StartsWith("CHA") Then
 540:                    Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
@@ -193,7 +193,7 @@ Partial Module DLLGXFileAccessFkt
 800:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
                                                                           DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
-810:                sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+810:                sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
 820:                If sDescription.StartsWith("CHA") Then
 830:                    Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
@@ -236,7 +236,7 @@ Partial Module DLLGXFileAccessFkt
 1090:               dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
                                                                           DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
-1100:               sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+1100:               sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 1110:               If sDescription.StartsWith("CHA") Then
 1120:                   Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
 1130:

@@ -198,7 +198,7 @@ Partial Module DLLGXFileAccessFkt
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, iChanIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
 
                     i1 = 510
-                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
                     i1 = 520
                     If sSaveGxChan_Now2.StartsWith("CHA") Then
@@ -267,7 +267,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 770
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, iChanIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
                     i1 = 780
-                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
                     i1 = 790
                     If sSaveGxChan_Now2.StartsWith("CHA") Then
@@ -331,7 +331,7 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 1060
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, iChanIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
                     i1 = 1070
-                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
                     i1 = 1080
                     If sSaveGxChan_Now2.StartsWith("CHA") Then

@@ -187,7 +187,7 @@ Partial Module DLLGXFileAccessFkt
 200:            ReDim Preserve arGroupChannelCount(iGroupIndex)
 210:            ReDim Preserve arGroupChannel(iGroupIndex)
 180:            If grpValidFlag <> 0 Then
-220:                arGroupName(iGroupIndex) = DllDXFileAccess.fkt_StrFilter(groupName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+220:                arGroupName(iGroupIndex) = DllDXFileAccess.fkt_StrFilter(groupName, sRecorderTextChars, True)
                     'Gruppennamen aktualisieren
 230:                arGroupChannelCount(iGroupIndex) = chNumInGrp
                     'und die Anzahl der Kanäle
@@ -206,7 +206,7 @@ Partial Module DLLGXFileAccessFkt
 310:                If chIdxInFile >= 0 Then
 320:                    iChanIdxInFile = chIdxInFile
 330:                    dy_iErrStatus = DllGXFAGetChannelInfo(iFileHandle, chIdxInFile, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
-340:                    sChannelName = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+340:                    sChannelName = DllDXFileAccess.fkt_StrFilter(channelName, sRecorderTextChars, True)
 350:                    iChanKundenNr = Val(DllDXFileAccess.fkt_StrFilter(channelName, "0123456789", True))
 360:                    arGroupChannel(iGroupIndex) = arGroupChannel(iGroupIndex) & iChanKundenNr & ","
 370:
@@ -282,7 +282,7 @@ Partial Module DLLGXFileAccessFkt
 170:            dy_iErrStatus = DllGXFAGetGroupInfo(iFileHandle, iGroupIndex, grpValidFlag, grpNo, chNumInGrp, groupName)
 180:            If grpValidFlag <> 0 Then
 240:                oGroupInfo.lGroupNo = iGroupIndex + 1
-250:                oGroupInfo.sGroupName = DllDXFileAccess.fkt_StrFilter(groupName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+250:                oGroupInfo.sGroupName = DllDXFileAccess.fkt_StrFilter(groupName, sRecorderTextChars, True)
 
 260:                oGroupInfo.lGroupChannelCount = chNumInGrp
 270:
@@ -297,7 +297,7 @@ Partial Module DLLGXFileAccessFkt
 310:                If chIdxInFile >= 0 Then
 320:                    iChanIdxInFile = chIdxInFile
 330:                    dy_iErrStatus = DllGXFAGetChannelInfo(iFileHandle, chIdxInFile, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
-340:                    sChannelName = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+340:                    sChannelName = DllDXFileAccess.fkt_StrFilter(channelName, sRecorderTextChars, True)
 350:                    iChanKundenNr = Val(DllDXFileAccess.fkt_StrFilter(channelName, "0123456789", True))
 360:                    sChannelNameNamelist = sChannelNameNamelist & sChannelName & ","
 361:                    sChannelNamelist = sChannelNamelist & iChanKundenNr & ","
@@ -426,7 +426,7 @@ Partial Module DLLGXFileAccessFkt
                     sFileType = "?:" & fileType
 110:
             End Select
-120:        sSerialNo = DllDXFileAccess.fkt_StrFilter(hardwareID, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+120:        sSerialNo = DllDXFileAccess.fkt_StrFilter(hardwareID, sRecorderTextChars, True)
 130:        sTimeCorrect = CStr(timeChangeFlag)
 140:        lStartSerial = startSerial.low
 150:        lEndSerial = endSerial.low
@@ -482,8 +482,8 @@ Partial Module DLLGXFileAccessFkt
 
 360:        dy_iErrStatus = DllGXFAGetCommonInfo(lHandleLcal, modeCode, fileHeader, dataNum, scanInterval, dstFlag, gxTimeZone, logDigit, _
                                                  crcStatus, trigIdx, trigTimeSec, trigTimeMsec)
-370:        sDeviceType = DllDXFileAccess.fkt_StrFilter(modeCode, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-380:        sFileMessage = DllDXFileAccess.fkt_StrFilter(fileHeader, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+370:        sDeviceType = DllDXFileAccess.fkt_StrFilter(modeCode, sRecorderTextChars, True)
+380:        sFileMessage = DllDXFileAccess.fkt_StrFilter(fileHeader, sRecorderTextChars, True)
 390:        lValidDataCount = dataNum
 400:        lCRCStatus = crcStatus
 410:        lTimeZone = gxTimeZone
@@ -497,8 +497,8 @@ Partial Module DLLGXFileAccessFkt
 470:        sSampleRate = (scanInterval / 1000).ToString("0.000")
 
 480:        dy_iErrStatus = DllGXFAGetUserActionInfo(lHandleLcal, startAction, stopAction, startUser, stopUser)
-490:        sStartUser = DllDXFileAccess.fkt_StrFilter(startUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-500:        sStopUser = DllDXFileAccess.fkt_StrFilter(stopUser, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+490:        sStartUser = DllDXFileAccess.fkt_StrFilter(startUser, sRecorderTextChars, True)
+500:        sStopUser = DllDXFileAccess.fkt_StrFilter(stopUser, sRecorderTextChars, True)
 510:        Select Case startAction
                 ' The same labels as GXGetBatchInfo; an unlisted code keeps its number.
                 Case DxSTARTACTION.DXSTARTACTION_USER
@@ -540,7 +540,7 @@ Partial Module DLLGXFileAccessFkt
 570:            dy_iErrStatus = DllGXFAGetGroupInfo(lHandleLcal, iGroupIndex, grpValidFlag, grpNo, chNumInGrp, groupName)
 580:            If grpValidFlag <> 0 Then
                     ' Each valid group adds "name [channel count]" and two spaces.
-590:                sGroupName = sGroupName & DllDXFileAccess.fkt_StrFilter(groupName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True) & " [" & chNumInGrp & "]  "
+590:                sGroupName = sGroupName & DllDXFileAccess.fkt_StrFilter(groupName, sRecorderTextChars, True) & " [" & chNumInGrp & "]  "
                 End If
             Next
 
@@ -671,8 +671,8 @@ Partial Module DLLGXFileAccessFkt
 120:            dy_iErrStatus = DllGXFAGetChannelInfo(lHandleLcal, iChanIdx, chType, dataType, deciPos, scaleFmt, linearMin, linearMax, _
                                                       logMin, logMax, chColor, channelName, tagNo, tagComment, unit, low, high)
 130:            sElements(iChanIdx, 0) = CStr(iChanIdx)
-140:            sElements(iChanIdx, 1) = DllDXFileAccess.fkt_StrFilter(channelName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
-150:            sElements(iChanIdx, 2) = DllDXFileAccess.fkt_StrFilter(unit, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+140:            sElements(iChanIdx, 1) = DllDXFileAccess.fkt_StrFilter(channelName, sRecorderTextChars, True)
+150:            sElements(iChanIdx, 2) = DllDXFileAccess.fkt_StrFilter(unit, sRecorderTextChars, True)
 160:            sElements(iChanIdx, 3) = CStr(deciPos)
 170:            sElements(iChanIdx, 4) = CStr(dataType)
 180:            sElements(iChanIdx, 5) = CStr(scaleFmt)
@@ -722,7 +722,7 @@ Partial Module DLLGXFileAccessFkt
                     ' The Ex form of the call also returns the user's ID and password.
 140:                dy_iErrStatus = DllGXFAGetLoginUserInfoEx(lHandleLcal, iUserIdx, iLoginMode, iSigninAuth, sName, sID, sPW, iPwdStatus, iAccountSts, iAccountLevel)
 150:                bReturn = bReturn And (dy_iErrStatus = DLLGXFA_ERR_Success)
-160:                sUserName(iUserIdx) = DllDXFileAccess.fkt_StrFilter(sName, "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZÄÖÜöäüß° _%()/*-+.@ ", True)
+160:                sUserName(iUserIdx) = DllDXFileAccess.fkt_StrFilter(sName, sRecorderTextChars, True)
                     ' ID and password are taken as written; the name filter would change them.
 170:                sUserID(iUserIdx) = sID
 180:                sUserPW(iUserIdx) = sPW
