@@ -38,13 +38,13 @@ Partial Module DLLGXFileAccessFkt
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim iSt() As Byte
+        Dim iAlarmStatus() As Byte
         Dim dtst As DateTime
         Dim sDeviceStartTimeMSec As String
-        Dim SaveSingleT As Double()
-        Dim SavesValueT As Double()
-        Dim SaveDeciPosTStr As String()
-        Dim SavesValueTStr As String()
+        Dim dValueMin As Double()
+        Dim dValueMax As Double()
+        Dim sValueMax As String()
+        Dim sValueMin As String()
         Dim EvList As List(Of cls_ListEvents)
         Dim EvItem As cls_ListEvents
         Dim icount As Integer
@@ -56,7 +56,7 @@ Partial Module DLLGXFileAccessFkt
         Dim iSec As Long
         Dim ChanList As List(Of String)
         Dim sDeviceName As String
-        Dim bArray, bArray3, bArray4 As Array
+        Dim aBoolData, aShortData, aLongData As Array
         Dim lSaveGxChan_Now As Integer
         Dim iDecPoint() As Integer
         Dim iChanCount As Integer
@@ -72,10 +72,10 @@ Partial Module DLLGXFileAccessFkt
         Dim SaveGxChan_Now() As String
         Dim sDateTime() As String
         Dim iStartMsec As Integer
-        Dim iv() As Integer
-        Dim Savelng As Long()
-        Dim Savelng2 As Long()
-        Dim Savelng3 As Long()
+        Dim iStatus() As Integer
+        Dim lTimeInSec As Long()
+        Dim lTimeInMSec As Long()
+        Dim lTimeInSecMsec As Long()
         Dim aAlarmData As Array
         Dim aStatusData As Array
         Dim ex As Exception
@@ -397,19 +397,19 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1350
             ' ReDim with upper bound dataNum gives dataNum + 1 elements. Only indices 0 to dataNum
             ' - 1 are filled, so the returned date and time arrays end with one empty entry.
-            ReDim SaveSingleT(iDataNum)
+            ReDim dValueMin(iDataNum)
             i1 = 1360
-            ReDim SavesValueT(iDataNum)
+            ReDim dValueMax(iDataNum)
             i1 = 1351
-            ReDim SavesValueTStr(iDataNum)
+            ReDim sValueMin(iDataNum)
             i1 = 1361
-            ReDim SaveDeciPosTStr(iDataNum)
+            ReDim sValueMax(iDataNum)
             i1 = 1370
-            ReDim Savelng(iDataNum)
+            ReDim lTimeInSec(iDataNum)
             i1 = 1380
-            ReDim Savelng2(iDataNum)
+            ReDim lTimeInMSec(iDataNum)
             i1 = 1381
-            ReDim Savelng3(iDataNum)
+            ReDim lTimeInSecMsec(iDataNum)
 
             i1 = 1390
             ' These ByRef arrays replace whatever arrays the caller passed in.
@@ -424,9 +424,9 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1440
             ReDim sDateTime(iDataNum)
             i1 = 1450
-            ReDim iSt(iDataNum)
+            ReDim iAlarmStatus(iDataNum)
             i1 = 1460
-            ReDim iv(iDataNum)
+            ReDim iStatus(iDataNum)
             i1 = 1470
             i1 = 1480
             i1 = 1490
@@ -436,9 +436,9 @@ Partial Module DLLGXFileAccessFkt
             ' to three digits, then stored as a Long. For example 1000 s and 250 ms give 1000250.
             ' Adding the scan interval to this value treats the interval as milliseconds: with an
             ' interval of 500 the next values are 1000750 and 1001250.
-            Savelng3(0) = lSec.ToString & lMSecStep.ToString("000")
+            lTimeInSecMsec(0) = lSec.ToString & lMSecStep.ToString("000")
             i1 = 1510
-            Savelng2(0) = lMSecStep
+            lTimeInMSec(0) = lMSecStep
             i1 = 1520
             iSec = lSec
             i1 = 1530
@@ -459,9 +459,9 @@ Partial Module DLLGXFileAccessFkt
             sTimeMsec(0) = iMSec.ToString("000")
 
             i1 = 1672
-            ' Savelng holds the seconds part, which is the combined value without its last three
+            ' lTimeInSec holds the seconds part, which is the combined value without its last three
             ' digits.
-            Savelng(0) = Savelng3(0).ToString.Substring(0, Savelng3(0).ToString.Length - 3)
+            lTimeInSec(0) = lTimeInSecMsec(0).ToString.Substring(0, lTimeInSecMsec(0).ToString.Length - 3)
             i1 = 1580
             sTime(0) = sTimeEasy(0) & "." & sTimeMsec(0)
 
@@ -471,14 +471,14 @@ Partial Module DLLGXFileAccessFkt
             ' one scan interval later.
             For i = 1 To iDataNum - 1
                 i1 = 1600
-                Savelng3(i) = Savelng3(i - 1) + iSamplingClock
+                lTimeInSecMsec(i) = lTimeInSecMsec(i - 1) + iSamplingClock
                 i1 = 1610
                 ' Splitting the decimal text back apart takes the seconds from all but the last
                 ' three digits and the milliseconds from those three, so 1001250 yields 1001 s and
                 ' 250 ms. The carry into the next second happens in the addition above, not here.
-                iSec = Left(Savelng3(i).ToString, Savelng3(i).ToString.Length - 3)
+                iSec = Left(lTimeInSecMsec(i).ToString, lTimeInSecMsec(i).ToString.Length - 3)
                 i1 = 1620
-                iMSec = Right(Savelng3(i).ToString, 3)
+                iMSec = Right(lTimeInSecMsec(i).ToString, 3)
                 i1 = 1630
                 dtst = DllMXFileAccess.DisplayTimeMX(iSec, iMSec, "", "", "", "", "")
 
@@ -494,9 +494,9 @@ Partial Module DLLGXFileAccessFkt
                 sTime(i) = sTimeEasy(i).ToString & "." & iMSec.ToString("000")
 
                 i1 = 1682
-                Savelng(i) = Savelng3(i).ToString.Substring(0, Savelng3(i).ToString.Length - 3)
+                lTimeInSec(i) = lTimeInSecMsec(i).ToString.Substring(0, lTimeInSecMsec(i).ToString.Length - 3)
                 i1 = 1690
-                Savelng2(i) = iMSec
+                lTimeInMSec(i) = iMSec
                 i1 = 1700
             Next
             i1 = 1710
@@ -513,13 +513,13 @@ Partial Module DLLGXFileAccessFkt
 
             i1 = 1760
             i1 = 1770
-            ReDim SaveSingleT(iDataNum)
+            ReDim dValueMin(iDataNum)
             i1 = 1780
-            ReDim SavesValueT(iDataNum)
+            ReDim dValueMax(iDataNum)
             i1 = 1771
-            ReDim SavesValueTStr(iDataNum)
+            ReDim sValueMin(iDataNum)
             i1 = 1781
-            ReDim SaveDeciPosTStr(iDataNum)
+            ReDim sValueMax(iDataNum)
             i1 = 1790
 
             ' ** outer loop is for Channel
@@ -536,46 +536,46 @@ Partial Module DLLGXFileAccessFkt
                         ' For event files each reader returns one value per sample and only the
                         ' first realNum samples are written, so ValueMin and ValueMax end up
                         ' equal.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                        aBoolData = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1840
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1850
-                            SaveSingleT(j) = Convert.ToInt32(bArray.GetValue(j))
+                            dValueMin(j) = Convert.ToInt32(aBoolData.GetValue(j))
                             i1 = 1860
-                            SavesValueT(j) = SaveSingleT(j)
-                            SavesValueTStr(j) = SaveSingleT(j).ToString
-                            SaveDeciPosTStr(j) = SavesValueT(j).ToString
+                            dValueMax(j) = dValueMin(j)
+                            sValueMin(j) = dValueMin(j).ToString
+                            sValueMax(j) = dValueMax(j).ToString
                             i1 = 1870
                         Next j
                         i1 = 1880
 
                     ElseIf iDataType(i) = DLLGXFA_DATATYPE_Short Then
                         i1 = 1890
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                        aShortData = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1900
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1910
                             ' Raw integers are scaled by the channel's decimal places, so raw 1234
                             ' with 2 decimal places gives 12.34. Data type 1 is taken unscaled.
-                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(j)) / 10 ^ iDecPoint(i)
+                            dValueMin(j) = Convert.ToInt32(aShortData.GetValue(j)) / 10 ^ iDecPoint(i)
                             i1 = 1920
-                            SavesValueT(j) = SaveSingleT(j)
-                            SavesValueTStr(j) = SaveSingleT(j).ToString
-                            SaveDeciPosTStr(j) = SavesValueT(j).ToString
+                            dValueMax(j) = dValueMin(j)
+                            sValueMin(j) = dValueMin(j).ToString
+                            sValueMax(j) = dValueMax(j).ToString
                             i1 = 1930
                         Next j
                         i1 = 1940
                     Else
                         i1 = 1950
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                        aLongData = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 1960
                         For j = 0 To DLLGXFileAccess.realNum - 1
                             i1 = 1970
-                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(j)) / 10 ^ iDecPoint(i)
+                            dValueMin(j) = Convert.ToInt32(aLongData.GetValue(j)) / 10 ^ iDecPoint(i)
                             i1 = 1980
-                            SavesValueT(j) = SaveSingleT(j)
-                            SavesValueTStr(j) = SaveSingleT(j).ToString
-                            SaveDeciPosTStr(j) = SavesValueT(j).ToString
+                            dValueMax(j) = dValueMin(j)
+                            sValueMin(j) = dValueMin(j).ToString
+                            sValueMax(j) = dValueMax(j).ToString
                             i1 = 1990
                         Next j
                         i1 = 2000
@@ -590,50 +590,50 @@ Partial Module DLLGXFileAccessFkt
                         ' For normal files the readers return two values per sample, at 2*j and
                         ' 2*j+1, which go to ValueMin and ValueMax respectively. The returned
                         ' array must therefore hold at least 2*dataNum entries.
-                        bArray = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                        aBoolData = DllGXFAGetBoolDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2050
                         For j = 0 To iDataNum - 1
                             i1 = 2060
                             k = (j * 2)
                             i1 = 2070
-                            SaveSingleT(j) = Convert.ToInt32(bArray.GetValue(k))
+                            dValueMin(j) = Convert.ToInt32(aBoolData.GetValue(k))
                             i1 = 2080
-                            SavesValueT(j) = Convert.ToInt32(bArray.GetValue(k + 1))
-                            SavesValueTStr(j) = SaveSingleT(j).ToString
-                            SaveDeciPosTStr(j) = SavesValueT(j).ToString
+                            dValueMax(j) = Convert.ToInt32(aBoolData.GetValue(k + 1))
+                            sValueMin(j) = dValueMin(j).ToString
+                            sValueMax(j) = dValueMax(j).ToString
                             i1 = 2090
                         Next j
                         i1 = 2100
 
                     ElseIf iDataType(i) = DLLGXFA_DATATYPE_Short Then
                         i1 = 2110
-                        bArray3 = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                        aShortData = DllGXFAGetShortDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2120
                         For j = 0 To iDataNum - 1
                             i1 = 2130
                             k = (j * 2)
                             i1 = 2140
-                            SaveSingleT(j) = Convert.ToInt32(bArray3.GetValue(k)) / 10 ^ iDecPoint(i)
+                            dValueMin(j) = Convert.ToInt32(aShortData.GetValue(k)) / 10 ^ iDecPoint(i)
                             i1 = 2150
-                            SavesValueT(j) = Convert.ToInt32(bArray3.GetValue(k + 1)) / 10 ^ iDecPoint(i)
-                            SavesValueTStr(j) = SaveSingleT(j).ToString
-                            SaveDeciPosTStr(j) = SavesValueT(j).ToString
+                            dValueMax(j) = Convert.ToInt32(aShortData.GetValue(k + 1)) / 10 ^ iDecPoint(i)
+                            sValueMin(j) = dValueMin(j).ToString
+                            sValueMax(j) = dValueMax(j).ToString
                             i1 = 2160
                         Next j
                         i1 = 2170
                     Else
                         i1 = 2180
-                        bArray4 = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
+                        aLongData = DllGXFAGetLongDataEx(iFileHandle, DLLGXFileAccess.chIdxInFile, 0, iEndDataIdx, DLLGXFileAccess.realNum, bEventFile)
                         i1 = 2190
                         For j = 0 To iDataNum - 1
                             i1 = 2200
                             k = (j * 2)
                             i1 = 2210
-                            SaveSingleT(j) = Convert.ToInt32(bArray4.GetValue(k)) / 10 ^ iDecPoint(i)
+                            dValueMin(j) = Convert.ToInt32(aLongData.GetValue(k)) / 10 ^ iDecPoint(i)
                             i1 = 2220
-                            SavesValueT(j) = Convert.ToInt32(bArray4.GetValue(k + 1)) / 10 ^ iDecPoint(i)
-                            SavesValueTStr(j) = SaveSingleT(j).ToString
-                            SaveDeciPosTStr(j) = SavesValueT(j).ToString
+                            dValueMax(j) = Convert.ToInt32(aLongData.GetValue(k + 1)) / 10 ^ iDecPoint(i)
+                            sValueMin(j) = dValueMin(j).ToString
+                            sValueMax(j) = dValueMax(j).ToString
                             i1 = 2230
                         Next j
                         i1 = 2240
@@ -648,7 +648,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2280
                 For j = 0 To iDataNum - 1
                     i1 = 2290
-                    iSt(j) = Convert.ToString(aAlarmData.GetValue(If(bEventFile, j, j * 2)))
+                    iAlarmStatus(j) = Convert.ToString(aAlarmData.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2300
                 Next j
 
@@ -659,7 +659,7 @@ Partial Module DLLGXFileAccessFkt
                 i1 = 2330
                 For j = 0 To iDataNum - 1
                     i1 = 2340
-                    iv(j) = Convert.ToInt32(aStatusData.GetValue(If(bEventFile, j, j * 2)))
+                    iStatus(j) = Convert.ToInt32(aStatusData.GetValue(If(bEventFile, j, j * 2)))
                     i1 = 2350
                 Next j
                 ' ** si[ealready filled in month and day files for months and days there is no event line.
@@ -710,13 +710,13 @@ Partial Module DLLGXFileAccessFkt
                     ' fields keep the values read.
                     If bDemoVersion And j Mod 5 = 0 Then
                         i1 = 2540
-                        SaveSingleT(j) = 0
+                        dValueMin(j) = 0
                         i1 = 2550
-                        SavesValueT(j) = 0
+                        dValueMax(j) = 0
                         i1 = 2541
-                        SavesValueTStr(j) = "DEMO"
+                        sValueMin(j) = "DEMO"
                         i1 = 2551
-                        SaveDeciPosTStr(j) = "DEMO"
+                        sValueMax(j) = "DEMO"
                         i1 = 2560
                         sDate(j) = "DEMO"
                         i1 = 2570
@@ -726,7 +726,7 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2590
                         sTimeEasy(j) = "DEMO"
                         i1 = 2600
-                        iSt(j) = 0
+                        iAlarmStatus(j) = 0
                         i1 = 2610
                     End If
                     i1 = 2620
@@ -746,27 +746,27 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 2680
                     End If
                     i1 = 2690
-                    lItem.AlarmStatus = iSt(j)
+                    lItem.AlarmStatus = iAlarmStatus(j)
                     i1 = 2700
                     lItem.Channel = iChannelNo(i)
                     i1 = 2710
                     lItem.ChannelIndex = DLLGXFileAccess.chIdxInFile
                     i1 = 2720
-                    lItem.ValueMin = SaveSingleT(j)
+                    lItem.ValueMin = dValueMin(j)
                     i1 = 2730
-                    lItem.ValueMax = SavesValueT(j)
+                    lItem.ValueMax = dValueMax(j)
                     i1 = 2722
-                    lItem.ValueMinObj = SavesValueTStr(j)
+                    lItem.ValueMinObj = sValueMin(j)
                     i1 = 2732
-                    lItem.ValueMaxObj = SaveDeciPosTStr(j)
+                    lItem.ValueMaxObj = sValueMax(j)
                     i1 = 2740
                     lItem.DecPoint = iDecPoint(i)
                     i1 = 2750
-                    lItem.lTimeInSec = Savelng(j)
+                    lItem.lTimeInSec = lTimeInSec(j)
                     i1 = 2760
-                    lItem.lTimeInMSec = Savelng2(j)
+                    lItem.lTimeInMSec = lTimeInMSec(j)
                     i1 = 2762
-                    lItem.lTimeInSecMsec = Savelng3(j)
+                    lItem.lTimeInSecMsec = lTimeInSecMsec(j)
                     i1 = 2770
                     lItem.sDate = sDate(j)
                     i1 = 2780
