@@ -315,7 +315,7 @@ Partial Friend Module DLLGXFileAccessFkt
         Dim sLogsubstr As String
         Dim uName As String
         Dim sLogStrEn As String
-        Dim alarmHandle As Integer
+        Dim iFileHandle As Integer
         Dim logSerial As Integer
         Dim logTimeMSec As Integer
         ' Only logTime.low is passed to the time conversion below; the high part is not read.
@@ -325,7 +325,7 @@ Partial Friend Module DLLGXFileAccessFkt
         Dim pReadTime As DateTime
         ' Takes the entry count from DllGXFAGetLogNum and bounds the loop, so a count of 0 gives
         ' an empty list.
-        Dim recTimeOffset As Integer
+        Dim iLogNum As Integer
 
         sLogsubstr = ""
         uName = ""
@@ -335,25 +335,25 @@ Partial Friend Module DLLGXFileAccessFkt
 50:     sbLogText.Append(sFileName).AppendLine
 60:
 70:     Try
-80:         recTimeOffset = 0
-110:        alarmHandle = lhandle
-120:        If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, alarmHandle)
+80:         iLogNum = 0
+110:        iFileHandle = lhandle
+120:        If lhandle = 0 Then DLLGXFileAccess.DllGXFAOpenFile(sFileName, iFileHandle)
             'Message Number
-130:        DLLGXFileAccess.DllGXFAGetLogNum(alarmHandle, DLLGXFileAccess.messageNum)
-140:        recTimeOffset = DLLGXFileAccess.messageNum
+130:        DLLGXFileAccess.DllGXFAGetLogNum(iFileHandle, DLLGXFileAccess.messageNum)
+140:        iLogNum = DLLGXFileAccess.messageNum
 
 150:        lList.Clear()
 
-160:        For i = 0 To recTimeOffset - 1
+160:        For i = 0 To iLogNum - 1
 170:            oListLog = New cls_ListLog
-180:            DllGXFAGetLogInfo(alarmHandle, i, logSerial, logTime, logTimeMSec, logFactor, DLLGXFileAccess.action, uName, subLogNum)
+180:            DllGXFAGetLogInfo(iFileHandle, i, logSerial, logTime, logTimeMSec, logFactor, DLLGXFileAccess.action, uName, subLogNum)
 
                 ' Reset for each entry, so an entry without sub-logs gets an empty text. Otherwise
                 ' the filtered sub-log texts are joined in order as "first | second | third".
                 oListLog.sLogSubStr = ""
 190:            If subLogNum > 0 Then
 200:                For j = 0 To subLogNum - 1
-210:                    DllGXFAGetSubLogInfo(alarmHandle, i, j, sLogsubstr)
+210:                    DllGXFAGetSubLogInfo(iFileHandle, i, j, sLogsubstr)
 220:                    If j = 0 Then
 230:                        oListLog.sLogSubStr = DllDXFileAccess.fkt_StrFilter(sLogsubstr, " " & vbCrLf & vbTab, False)
 240:
@@ -370,31 +370,31 @@ Partial Friend Module DLLGXFileAccessFkt
 320:            oListLog.lLogFactor = logFactor
 330:            Select Case logFactor
                     ' The raw code stays in lLogFactor. Codes outside 0 to 8 read "unknown".
-                    Case 0
+                    Case DLLGXFA_LOGFACTOR_None
                         oListLog.sLogFactor = "None"
 340:
-                    Case 1
+                    Case DLLGXFA_LOGFACTOR_Key
                         oListLog.sLogFactor = "Key entry"
 350:
-                    Case 2
+                    Case DLLGXFA_LOGFACTOR_Remote
                         oListLog.sLogFactor = "Remote entry"
 360:
-                    Case 3
+                    Case DLLGXFA_LOGFACTOR_Com
                         oListLog.sLogFactor = "Communication entry"
 370:
-                    Case 4
+                    Case DLLGXFA_LOGFACTOR_Event
                         oListLog.sLogFactor = "Event entry"
 380:
-                    Case 5
+                    Case DLLGXFA_LOGFACTOR_System
                         oListLog.sLogFactor = "System entry"
 381:
-                    Case 6
+                    Case DLLGXFA_LOGFACTOR_Serial
                         oListLog.sLogFactor = "Serial entry"
 382:
-                    Case 7
+                    Case DLLGXFA_LOGFACTOR_External
                         oListLog.sLogFactor = "External entry"
 390:
-                    Case 8
+                    Case DLLGXFA_LOGFACTOR_PCSoft
                         oListLog.sLogFactor = "PC Software entry"
 400:
                     Case Else
@@ -408,139 +408,139 @@ Partial Friend Module DLLGXFileAccessFkt
 450:            Select Case DLLGXFileAccess.action
                     ' The raw code stays in lLogAction. There is no Case Else, so a code outside 0
                     ' to 66 leaves sLogAction as cls_ListLog set it.
-                    Case 0 'PowerOn
+                    Case DLLGXFA_LOGEXEC_PowerOn
                         oListLog.sLogAction = "Power on"
-                    Case 1 'PowerOff
+                    Case DLLGXFA_LOGEXEC_PowerOff
                         oListLog.sLogAction = "Power off"
-                    Case 2 'Login
+                    Case DLLGXFA_LOGEXEC_Login
                         oListLog.sLogAction = "Login"
-                    Case 3 'Logout
+                    Case DLLGXFA_LOGEXEC_Logout
                         oListLog.sLogAction = "Logout"
-                    Case 4 'NewTime
+                    Case DLLGXFA_LOGEXEC_NewTime
                         oListLog.sLogAction = "New time"
-                    Case 5 'ChangeTime
+                    Case DLLGXFA_LOGEXEC_TimeChange
                         oListLog.sLogAction = "Change time"
-                    Case 6 'ChangeSntpTime
+                    Case DLLGXFA_LOGEXEC_SNTPTimeChange
                         oListLog.sLogAction = "Change SNTP time"
-                    Case 7 'DstStart
+                    Case DLLGXFA_LOGEXEC_DSTStart
                         oListLog.sLogAction = "DST start"
-                    Case 8 'DstEnd
+                    Case DLLGXFA_LOGEXEC_DSTEnd
                         oListLog.sLogAction = "DST end"
-                    Case 9 'StartToChangeTime
+                    Case DLLGXFA_LOGEXEC_TimeChangeStart
                         oListLog.sLogAction = "Start to change time"
-                    Case 10 'TerminateToChgTime
+                    Case DLLGXFA_LOGEXEC_TimeChangeEnd
                         oListLog.sLogAction = "Terminate to change time"
-                    Case 11 'ErrorAction
+                    Case DLLGXFA_LOGEXEC_Error
                         oListLog.sLogAction = "Error"
-                    Case 12 'CorrectAD
+                    Case DLLGXFA_LOGEXEC_ADCorrect
                         oListLog.sLogAction = "Correct A/D"
-                    Case 13 'DisableUser
+                    Case DLLGXFA_LOGEXEC_DisableUser
                         oListLog.sLogAction = "Disable user"
-                    Case 14 'MoveMode
+                    Case DLLGXFA_LOGEXEC_MoveMode
                         oListLog.sLogAction = "Move mode"
-                    Case 15 'ChangePassword
+                    Case DLLGXFA_LOGEXEC_ChangePassword
                         oListLog.sLogAction = "Change password"
-                    Case 16 'IllegalAccessAck
+                    Case DLLGXFA_LOGEXEC_IllegalAccessAck
                         oListLog.sLogAction = "Illegal access ack"
-                    Case 17 'AlarmAck
+                    Case DLLGXFA_LOGEXEC_AlarmAck
                         oListLog.sLogAction = "Alarm ack"
-                    Case 18 'WriteMsg
+                    Case DLLGXFA_LOGEXEC_WriteMessage
                         oListLog.sLogAction = "Write message"
-                    Case 19 'StartToRec
+                    Case DLLGXFA_LOGEXEC_RecordStart
                         oListLog.sLogAction = "Start to record"
-                    Case 20 'StopRec
+                    Case DLLGXFA_LOGEXEC_RecordStop
                         oListLog.sLogAction = "Stop to record"
-                    Case 21 'ManualSample
+                    Case DLLGXFA_LOGEXEC_ManualSample
                         oListLog.sLogAction = "Manual sample"
-                    Case 22 'StartToMath
+                    Case DLLGXFA_LOGEXEC_MathStart
                         oListLog.sLogAction = "Start to math"
-                    Case 23 'StopMath
+                    Case DLLGXFA_LOGEXEC_MathStop
                         oListLog.sLogAction = "Stop to math"
-                    Case 24 'ResetMath
+                    Case DLLGXFA_LOGEXEC_MathReset
                         oListLog.sLogAction = "Reset math"
-                    Case 25 'MathMissAck
+                    Case DLLGXFA_LOGEXEC_MathMissAck
                         oListLog.sLogAction = "Math miss ack"
-                    Case 26 'StartToMail
+                    Case DLLGXFA_LOGEXEC_MailStart
                         oListLog.sLogAction = "Start to mail"
-                    Case 27 'StopMail
+                    Case DLLGXFA_LOGEXEC_MailStop
                         oListLog.sLogAction = "Stop to mail"
-                    Case 28 'ManualReset
+                    Case DLLGXFA_LOGEXEC_ModbusManReset
                         oListLog.sLogAction = "Manual reset Modbus"
-                    Case 29 'SaveDisp
+                    Case DLLGXFA_LOGEXEC_SaveDispData
                         oListLog.sLogAction = "Save display data"
-                    Case 30 'SaveEvent
+                    Case DLLGXFA_LOGEXEC_SaveEventData
                         oListLog.sLogAction = "Save event data"
-                    Case 31 'SaveManual
+                    Case DLLGXFA_LOGEXEC_SaveManualData
                         oListLog.sLogAction = "Save manual data"
-                    Case 32 'SnapShot
+                    Case DLLGXFA_LOGEXEC_SnapShot
                         oListLog.sLogAction = "Snap shot"
-                    Case 33 'SetBatchNo
+                    Case DLLGXFA_LOGEXEC_SetBatchNo
                         oListLog.sLogAction = "Set batchNo"
-                    Case 34 'SetLotNo
+                    Case DLLGXFA_LOGEXEC_SetLotNo
                         oListLog.sLogAction = "Set lotNo"
-                    Case 35 'SetBatchTextField
+                    Case DLLGXFA_LOGEXEC_SetBatchTextField
                         oListLog.sLogAction = "Set batch text field"
-                    Case 36 'ChangeDispRate
+                    Case DLLGXFA_LOGEXEC_ExchangeDispRate
                         oListLog.sLogAction = "Change display rate"
-                    Case 37 'ResetTimer
+                    Case DLLGXFA_LOGEXEC_TimerReset
                         oListLog.sLogAction = "Reset timer"
-                    Case 38 'ResetMatchTimer
+                    Case DLLGXFA_LOGEXEC_MatchTimerReset
                         oListLog.sLogAction = "Reset match timer"
-                    Case 39 'WriteComCha
+                    Case DLLGXFA_LOGEXEC_WriteCommCh
                         oListLog.sLogAction = "Write communicate channel"
-                    Case 40 'WriteDOCha
+                    Case DLLGXFA_LOGEXEC_WriteDOCh
                         oListLog.sLogAction = "Write DO channel"
-                    Case 41 'WriteIVCha
+                    Case DLLGXFA_LOGEXEC_WriteSWCh
                         oListLog.sLogAction = "Write int-switch channel"
-                    Case 42 'SaveConfig
+                    Case DLLGXFA_LOGEXEC_SaveConf
                         oListLog.sLogAction = "Save configuration"
-                    Case 43 'LoadConfig
+                    Case DLLGXFA_LOGEXEC_LoadConf
                         oListLog.sLogAction = "Load configuration"
-                    Case 44 'GenerateKey
+                    Case DLLGXFA_LOGEXEC_GenerateKey
                         oListLog.sLogAction = "Generate key"
-                    Case 45 'InstallCert
+                    Case DLLGXFA_LOGEXEC_InstallCertification
                         oListLog.sLogAction = "Install certification"
-                    Case 46 'CreateCert
+                    Case DLLGXFA_LOGEXEC_CreateCertification
                         oListLog.sLogAction = "Create certification"
-                    Case 47 'TouchPanel
+                    Case DLLGXFA_LOGEXEC_AdjustTouchPanel
                         oListLog.sLogAction = "Adjust touch panel"
-                    Case 48 'Initialize
+                    Case DLLGXFA_LOGEXEC_Initialize
                         oListLog.sLogAction = "Initialize"
-                    Case 49 'ChangeSetting
+                    Case DLLGXFA_LOGEXEC_ChangeSetting
                         oListLog.sLogAction = "Change setting"
-                    Case 50 'ChangeAlarmSetting
+                    Case DLLGXFA_LOGEXEC_ChangeAlarmSetting
                         oListLog.sLogAction = "Change alarm setting"
-                    Case 51 'ChangeAlarmDelaySetting
+                    Case DLLGXFA_LOGEXEC_ChangeAlarmDelay
                         oListLog.sLogAction = "Change alarm delay setting"
-                    Case 52 'CalCorrectMPSetting
+                    Case DLLGXFA_LOGEXEC_CCMODEPNTSET
                         oListLog.sLogAction = "Calibration Correction Mode Point setting"
-                    Case 53 'CalCorrectValueSetting
+                    Case DLLGXFA_LOGEXEC_CCVALUESET
                         oListLog.sLogAction = "Calibration Correction Value setting"
-                    Case 54 'ChangeSaveDirectory
+                    Case DLLGXFA_LOGEXEC_ChangeDirectory
                         oListLog.sLogAction = "Change the save directory"
-                    Case 55 'ChangeRecipientEmailAddress
+                    Case DLLGXFA_LOGEXEC_ChangeMailToAddr
                         oListLog.sLogAction = "Change the recipient email address"
-                    Case 56 'ChangeSettingOfUserLogin
+                    Case DLLGXFA_LOGEXEC_ChangeUserLogin
                         oListLog.sLogAction = "Change the setting of user login"
-                    Case 57 'UpdateModule
+                    Case DLLGXFA_LOGEXEC_ModuleUpdate
                         oListLog.sLogAction = "Update module"
-                    Case 58 'CuttingModule
+                    Case DLLGXFA_LOGEXEC_ModuleCutting
                         oListLog.sLogAction = "Cutting moduble"
-                    Case 59 'InstallModule
+                    Case DLLGXFA_LOGEXEC_ModuleInstall
                         oListLog.sLogAction = "Install moduble"
-                    Case 60 'ModuleInfo
+                    Case DLLGXFA_LOGEXEC_ModuleInfo
                         oListLog.sLogAction = "Moduble information"
-                    Case 61 'ActivateModule
+                    Case DLLGXFA_LOGEXEC_ModuleActivate
                         oListLog.sLogAction = "Activate moduble"
-                    Case 62 'Reconstruction
+                    Case DLLGXFA_LOGEXEC_Reconstruction
                         oListLog.sLogAction = "Reconstruction"
-                    Case 63 'Signin
+                    Case DLLGXFA_LOGEXEC_Signin
                         oListLog.sLogAction = "Signin"
-                    Case 64 'Update
+                    Case DLLGXFA_LOGEXEC_Update
                         oListLog.sLogAction = "Update"
-                    Case 65 'ChangeSenderEmailAddress
+                    Case DLLGXFA_LOGEXEC_ChangeMailFromAddr
                         oListLog.sLogAction = "Change the sender email address"
-                    Case 66 'ChangeTitle
+                    Case DLLGXFA_LOGEXEC_ChangeTitle
                         oListLog.sLogAction = "Change title"
 1590:
                 End Select
@@ -562,7 +562,7 @@ Partial Friend Module DLLGXFileAccessFkt
 1720:       Call clsLog.Eventlog(sbLogText, cls_LogEvents.EventPriority.Events0Main, EventLogEntryType.Error, True)
 1730:
         End Try
-1740:   If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(alarmHandle)
+1740:   If lhandle = 0 Then DLLGXFileAccess.DllGXFACloseFile(iFileHandle)
 1750:   Return lList
     End Function
 
