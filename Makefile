@@ -5,11 +5,11 @@ export LANG = C.UTF-8
 export MONO_IOMAP = all
 
 test: build
-	xvfb-run -a dotnet test 001_norviza/tests
-	xvfb-run -a dotnet test 002_galrania/tests
+	xvfb-run -a dotnet test norviza/tests
+	xvfb-run -a dotnet test galrania/tests
 
 build:
-	dotnet build 001_norviza/example
-	dotnet build 002_galrania/example
+	dotnet build norviza/example
+	dotnet build galrania/example
 
 .PHONY: test build
