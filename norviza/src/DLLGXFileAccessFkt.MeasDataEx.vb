@@ -57,7 +57,7 @@ Partial Module DLLGXFileAccessFkt
         Dim ChanList As List(Of String)
         Dim sDeviceName As String
         Dim aBoolData, aShortData, aLongData As Array
-        Dim lSaveGxChan_Now As Integer
+        Dim lChannelNo As Integer
         Dim iDecPoint() As Integer
         Dim iChanCount As Integer
         Dim iDataType() As Integer
@@ -68,8 +68,8 @@ Partial Module DLLGXFileAccessFkt
         Dim iEndDataIdx As Integer
         Dim SaveDeciPosint() As Object
         Dim SaveSstr() As Object
-        Dim sSaveGxChan_Now2 As String
-        Dim SaveGxChan_Now() As String
+        Dim sChannelName As String
+        Dim sChanIdxInFile() As String
         Dim sDateTime() As String
         Dim iStartMsec As Integer
         Dim iStatus() As Integer
@@ -172,7 +172,7 @@ Partial Module DLLGXFileAccessFkt
             iChanCount = DLLGXFileAccess.measNum + DLLGXFileAccess.mathNum + DLLGXFileAccess.commNum
 
             i1 = 380
-            ReDim SaveGxChan_Now(0)
+            ReDim sChanIdxInFile(0)
             i1 = 390
             ReDim iDecPoint(0)
             i1 = 400
@@ -198,21 +198,21 @@ Partial Module DLLGXFileAccessFkt
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, iChanIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
 
                     i1 = 510
-                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
+                    sChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
                     i1 = 520
-                    If sSaveGxChan_Now2.StartsWith("CHA") Then
+                    If sChannelName.StartsWith("CHA") Then
                         i1 = 530
                         ' channel is in first group 1000-1999
-                        lSaveGxChan_Now = 1000 + Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = 1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 540
-                    ElseIf sSaveGxChan_Now2.StartsWith("CHC") Then
+                    ElseIf sChannelName.StartsWith("CHC") Then
                         i1 = 550
-                        lSaveGxChan_Now = 2000 + Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = 2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 560
                     Else
                         i1 = 570
-                        lSaveGxChan_Now = Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 580
                     End If
 
@@ -220,7 +220,7 @@ Partial Module DLLGXFileAccessFkt
                     icount = icount + 1
 
                     i1 = 600
-                    ReDim Preserve SaveGxChan_Now(icount)
+                    ReDim Preserve sChanIdxInFile(icount)
                     i1 = 610
                     ReDim Preserve iDecPoint(icount)
                     i1 = 620
@@ -228,10 +228,10 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 630
                     ReDim Preserve iChannelNo(icount)
                     i1 = 640
-                    iChannelNo(icount) = lSaveGxChan_Now
+                    iChannelNo(icount) = lChannelNo
 
                     i1 = 650
-                    SaveGxChan_Now(icount) = CStr(iChanIdx)
+                    sChanIdxInFile(icount) = CStr(iChanIdx)
                     i1 = 660
                     ' The read loop below picks the reader by iDataType and scales by iDecPoint, so
                     ' all per-channel arrays must stay on the same index.
@@ -267,30 +267,30 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 770
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, iChanIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
                     i1 = 780
-                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
+                    sChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
                     i1 = 790
-                    If sSaveGxChan_Now2.StartsWith("CHA") Then
+                    If sChannelName.StartsWith("CHA") Then
                         i1 = 800
                         ' channel is in first group 1000-1999
-                        lSaveGxChan_Now = 1000 + Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = 1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 810
-                    ElseIf sSaveGxChan_Now2.StartsWith("CHC") Then
+                    ElseIf sChannelName.StartsWith("CHC") Then
                         i1 = 820
-                        lSaveGxChan_Now = 2000 + Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = 2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 830
                     Else
                         i1 = 840
-                        lSaveGxChan_Now = Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 850
                     End If
                     i1 = 860
                     ' ** <<< test if in include list
-                    If ChanList.Contains(lSaveGxChan_Now.ToString) Then
+                    If ChanList.Contains(lChannelNo.ToString) Then
                         i1 = 870
                         icount = icount + 1
                         i1 = 880
-                        ReDim Preserve SaveGxChan_Now(icount)
+                        ReDim Preserve sChanIdxInFile(icount)
                         i1 = 890
                         ReDim Preserve iDecPoint(icount)
                         i1 = 900
@@ -298,9 +298,9 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 910
                         ReDim Preserve iChannelNo(icount)
                         i1 = 920
-                        iChannelNo(icount) = lSaveGxChan_Now
+                        iChannelNo(icount) = lChannelNo
                         i1 = 930
-                        SaveGxChan_Now(icount) = CStr(iChanIdx)
+                        sChanIdxInFile(icount) = CStr(iChanIdx)
                         i1 = 940
                         iDataType(icount) = DLLGXFileAccess.dataType
                         i1 = 950
@@ -331,31 +331,31 @@ Partial Module DLLGXFileAccessFkt
                     i1 = 1060
                     dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iFileHandle, iChanIdx, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos, DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor, DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
                     i1 = 1070
-                    sSaveGxChan_Now2 = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
+                    sChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
                     i1 = 1080
-                    If sSaveGxChan_Now2.StartsWith("CHA") Then
+                    If sChannelName.StartsWith("CHA") Then
                         i1 = 1090
                         ' channel is in first group 1000-1999
-                        lSaveGxChan_Now = 1000 + Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = 1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 1100
-                    ElseIf sSaveGxChan_Now2.StartsWith("CHC") Then
+                    ElseIf sChannelName.StartsWith("CHC") Then
                         i1 = 1110
-                        lSaveGxChan_Now = 2000 + Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = 2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 1120
                     Else
                         i1 = 1130
-                        lSaveGxChan_Now = Val(DllDXFileAccess.fkt_StrFilter(sSaveGxChan_Now2, "0123456789", True))
+                        lChannelNo = Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True))
                         i1 = 1140
                     End If
                     i1 = 1150
                     ' A channel is kept when its derived number is not in the list, so an empty
                     ' exclude array keeps every channel.
-                    If ChanList.Contains(lSaveGxChan_Now.ToString) = False Then
+                    If ChanList.Contains(lChannelNo.ToString) = False Then
                         i1 = 1160
                         icount = icount + 1
                         i1 = 1170
-                        ReDim Preserve SaveGxChan_Now(icount)
+                        ReDim Preserve sChanIdxInFile(icount)
                         i1 = 1180
                         ReDim Preserve iDecPoint(icount)
                         i1 = 1190
@@ -363,9 +363,9 @@ Partial Module DLLGXFileAccessFkt
                         i1 = 1200
                         ReDim Preserve iChannelNo(icount)
                         i1 = 1210
-                        iChannelNo(icount) = lSaveGxChan_Now
+                        iChannelNo(icount) = lChannelNo
                         i1 = 1220
-                        SaveGxChan_Now(icount) = CStr(iChanIdx)
+                        sChanIdxInFile(icount) = CStr(iChanIdx)
                         i1 = 1230
                         iDataType(icount) = DLLGXFileAccess.dataType
                         i1 = 1240
@@ -392,7 +392,7 @@ Partial Module DLLGXFileAccessFkt
             i1 = 1340
             ' The channel count comes from the array length, not from the file's counts, so it
             ' reflects any include or exclude filtering.
-            iChanCount = SaveGxChan_Now.Length
+            iChanCount = sChanIdxInFile.Length
 
             i1 = 1350
             ' ReDim with upper bound dataNum gives dataNum + 1 elements. Only indices 0 to dataNum
@@ -526,8 +526,8 @@ Partial Module DLLGXFileAccessFkt
             For i = 0 To iChanCount - 1
                 i1 = 1800
                 ' chIdxInFile is a shared field set here, read by every reader call and logged on
-                ' error. It holds the zero-based file index stored as text in SaveGxChan_Now.
-                DLLGXFileAccess.chIdxInFile = Val(SaveGxChan_Now(i))
+                ' error. It holds the zero-based file index stored as text in sChanIdxInFile.
+                DLLGXFileAccess.chIdxInFile = Val(sChanIdxInFile(i))
                 i1 = 1810
                 If bEventFile = True Then
                     i1 = 1820
