@@ -41,7 +41,7 @@ Partial Module DLLGXFileAccessFkt
                                    ByRef sBatchCMMTTime3 As String) As List(Of cls_ListBatchData)
         ' Local named like its type. It receives the converted comment time and is reused for the
         ' list date and time strings and for the output time of comments 1 to 3.
-        Dim DateTime As DateTime
+        Dim dtCommentTime As DateTime
         ' Lot number from the library. It is also returned through lBatchNo and copied into every
         ' row.
         Dim lBatchLotNo As Integer
@@ -154,9 +154,9 @@ Partial Module DLLGXFileAccessFkt
 400:                LLstLotData = New cls_ListBatchData
 410:                dy_iErrStatus = DllGXFAGetBatchComment(lHandleLcal, i, _
                                                            batchTimeSec, batchTimeMsec, batchUser, batchComment)
-420:                ConvertRecorderTimeInSecToDateTime(batchTimeSec.low, batchTimeMsec, DateTime, Temp, Temp1, "")
-430:                LLstLotData.sBatchCommentDate = DateTime.ToShortDateString
-440:                LLstLotData.sBatchCommentTime = DateTime.ToLongTimeString
+420:                ConvertRecorderTimeInSecToDateTime(batchTimeSec.low, batchTimeMsec, dtCommentTime, Temp, Temp1, "")
+430:                LLstLotData.sBatchCommentDate = dtCommentTime.ToShortDateString
+440:                LLstLotData.sBatchCommentTime = dtCommentTime.ToLongTimeString
 450:                LLstLotData.lBatchLotNo = lBatchNo
 460:                LLstLotData.lBatchLotNoDigit = lBatchDigit
 470:                LLstLotData.sBatchName = sBatchName
@@ -177,17 +177,17 @@ Partial Module DLLGXFileAccessFkt
                         Case 0
 580:                        sBatchComment1 = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
 590:                        sBatchCMMTusername1 = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
-600:                        sBatchCMMTTime1 = DateTime.ToString
+600:                        sBatchCMMTTime1 = dtCommentTime.ToString
 610:
                         Case 1
 620:                        sBatchComment2 = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
 630:                        sBatchCMMTusername2 = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
-640:                        sBatchCMMTTime2 = DateTime.ToString
+640:                        sBatchCMMTTime2 = dtCommentTime.ToString
 650:
                         Case 2
 660:                        sBatchComment3 = DllDXFileAccess.fkt_StrFilter(batchComment, sRecorderTextChars, True)
 670:                        sBatchCMMTusername3 = DllDXFileAccess.fkt_StrFilter(batchUser, sRecorderTextChars, True)
-680:                        sBatchCMMTTime3 = DateTime.ToString
+680:                        sBatchCMMTTime3 = dtCommentTime.ToString
 690:
                     End Select
 700:
