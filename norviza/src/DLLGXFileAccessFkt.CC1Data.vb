@@ -25,7 +25,7 @@ Partial Module DLLGXFileAccessFkt
         ' Holds the derived channel number for each selected slot k. Include and exclude entries
         ' must match this number as text, e.g. "1012", not the channel name or "01012".
         Dim iChannelNo() As Integer
-        Dim iStartTime_T, iEndTime_T, dif_T As Long
+        Dim iStartTime_T, iStartMsec_T, dif_T As Long
         Dim list_Inc As List(Of String)
         ' iCalibCount comes from DllGXFAGetChannelCalibInfo per channel. A count of 0 adds no
         ' entries, and SETCount runs from 0 to iCalibCount - 1.
@@ -40,15 +40,15 @@ Partial Module DLLGXFileAccessFkt
         ' an OverflowException, which is logged, and an empty list is returned.
         Dim iHandle As Integer
         Dim iDecimalPlace() As Integer
-        ' iDataType stores dataType and ChanNo_TYPE chType, both indexed by the same k as
+        ' iDataType stores dataType and iChannelType chType, both indexed by the same k as
         ' iChannelNo.
-        Dim iDataType(), ChanNo_TYPE() As Integer
+        Dim iDataType(), iChannelType() As Integer
         Dim dbChCalibValue(), dbChCalibMeasured() As Object
         ' The channel name is filtered to the allowed characters before the case-sensitive prefix
         ' test. A name starting with "CHA" maps to 1000 plus all of its digits joined together, so
         ' "CHA1-2" gives 1012. "CHC" adds 2000 instead, and any other name gives its digits alone.
         ' A name with no digits gives 0, or 1000 or 2000 with a prefix.
-        Dim sDescription As String
+        Dim sChannelName As String
         Dim lStartTimeMsec As Integer
 
 10:
@@ -81,7 +81,7 @@ Partial Module DLLGXFileAccessFkt
 180:
 190:        dif_T = 0
 200:        iStartTime_T = 0
-210:        iEndTime_T = 0
+210:        iStartMsec_T = 0
 220:        bEventFile = False
 230:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetConnectInfo(iHandle, DLLGXFileAccess.fileSerial, DLLGXFileAccess.fileType, DLLGXFileAccess.guid(0), DLLGXFileAccess.fileguid(0),
                                                                DLLGXFileAccess.hardwareID, DLLGXFileAccess.timeChangeFlag, DLLGXFileAccess.startSerial, DLLGXFileAccess.endSerial, DLLGXFileAccess.startTimeSec, lStartTimeMsec, DLLGXFileAccess.endTimeSec,
@@ -117,7 +117,7 @@ Partial Module DLLGXFileAccessFkt
 
 280:        dif_T = DLLGXFileAccess.scanInterval
 290:        iStartTime_T = DLLGXFileAccess.startTimeSec.low
-300:        iEndTime_T = lStartTimeMsec
+300:        iStartMsec_T = lStartTimeMsec
 
 310:        dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelNumInfo(iHandle, DLLGXFileAccess.measNum, DLLGXFileAccess.mathNum, DLLGXFileAccess.commNum)
 
@@ -131,7 +131,7 @@ Partial Module DLLGXFileAccessFkt
 370:        sSelectChannelNo = New String(0) {}
 380:        iDecimalPlace = New Integer(0) {}
 390:        iDataType = New Integer(0) {}
-400:        ChanNo_TYPE = New Integer(0) {}
+400:        iChannelType = New Integer(0) {}
 410:        dbChCalibMeasured = New Object(0) {}
 420:        dbChCalibValue = New Object(0) {}
 
@@ -146,16 +146,16 @@ Partial Module DLLGXFileAccessFkt
 510:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
                                                                           DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
-520:                sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
+520:                sChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
-530:                If sDescription.StartsWith("CHA") Then
-540:                    Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+530:                If sChannelName.StartsWith("CHA") Then
+540:                    Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 550:
-                    ElseIf sDescription.StartsWith("CHC") Then
-560:                    Channel = CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+                    ElseIf sChannelName.StartsWith("CHC") Then
+560:                    Channel = CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 570:
                     Else
-580:                    Channel = CInt(Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+580:                    Channel = CInt(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 590:
                     End If
 
@@ -173,8 +173,8 @@ Partial Module DLLGXFileAccessFkt
 670:                iDataType(k) = DLLGXFileAccess.dataType
 680:                iDecimalPlace(k) = DLLGXFileAccess.deciPos
 
-690:                ReDim Preserve ChanNo_TYPE(k)
-700:                ChanNo_TYPE(k) = DLLGXFileAccess.chType
+690:                ReDim Preserve iChannelType(k)
+700:                iChannelType(k) = DLLGXFileAccess.chType
 
 710:                ReDim Preserve dbChCalibMeasured(k)
 720:                ReDim Preserve dbChCalibValue(k)
@@ -193,16 +193,16 @@ Partial Module DLLGXFileAccessFkt
 800:                dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
                                                                           DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
-810:                sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
+810:                sChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
 
-820:                If sDescription.StartsWith("CHA") Then
-830:                    Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+820:                If sChannelName.StartsWith("CHA") Then
+830:                    Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 840:
-                    ElseIf sDescription.StartsWith("CHC") Then
-850:                    Channel = CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+                    ElseIf sChannelName.StartsWith("CHC") Then
+850:                    Channel = CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 860:
                     Else
-870:                    Channel = CInt(Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+870:                    Channel = CInt(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 880:
                     End If
 
@@ -218,8 +218,8 @@ Partial Module DLLGXFileAccessFkt
 960:                    sSelectChannelNo(k) = CStr(iChIndexInFile)
 970:                    iDataType(k) = DLLGXFileAccess.dataType
 980:                    iDecimalPlace(k) = DLLGXFileAccess.deciPos
-990:                    ReDim Preserve ChanNo_TYPE(k)
-1000:                   ChanNo_TYPE(k) = DLLGXFileAccess.chType
+990:                    ReDim Preserve iChannelType(k)
+1000:                   iChannelType(k) = DLLGXFileAccess.chType
 1010:
                     End If
 1020:
@@ -236,15 +236,15 @@ Partial Module DLLGXFileAccessFkt
 1090:               dy_iErrStatus = DLLGXFileAccess.DllGXFAGetChannelInfo(iHandle, iChIndexInFile, DLLGXFileAccess.chType, DLLGXFileAccess.dataType, DLLGXFileAccess.deciPos,
                                                                           DLLGXFileAccess.scaleFmt, DLLGXFileAccess.linearMin, DLLGXFileAccess.linearMax, DLLGXFileAccess.logMin, DLLGXFileAccess.logMax, DLLGXFileAccess.chColor,
                                                                           DLLGXFileAccess.channelName, DLLGXFileAccess.tagNo, DLLGXFileAccess.tagComment, DLLGXFileAccess.unit, DLLGXFileAccess.low, DLLGXFileAccess.high)
-1100:               sDescription = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
-1110:               If sDescription.StartsWith("CHA") Then
-1120:                   Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+1100:               sChannelName = DllDXFileAccess.fkt_StrFilter(DLLGXFileAccess.channelName, sRecorderTextChars, True)
+1110:               If sChannelName.StartsWith("CHA") Then
+1120:                   Channel = CInt(1000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 1130:
-                    ElseIf sDescription.StartsWith("CHC") Then
-1140:                   Channel = CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+                    ElseIf sChannelName.StartsWith("CHC") Then
+1140:                   Channel = CInt(2000 + Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 1150:
                     Else
-1160:                   Channel = CInt(Val(DllDXFileAccess.fkt_StrFilter(sDescription, "0123456789", True)))
+1160:                   Channel = CInt(Val(DllDXFileAccess.fkt_StrFilter(sChannelName, "0123456789", True)))
 1170:
                     End If
 
@@ -260,8 +260,8 @@ Partial Module DLLGXFileAccessFkt
 1250:                   sSelectChannelNo(k) = CStr(iChIndexInFile)
 1260:                   iDataType(k) = DLLGXFileAccess.dataType
 1270:                   iDecimalPlace(k) = DLLGXFileAccess.deciPos
-1280:                   ReDim Preserve ChanNo_TYPE(k)
-1290:                   ChanNo_TYPE(k) = DLLGXFileAccess.chType
+1280:                   ReDim Preserve iChannelType(k)
+1290:                   iChannelType(k) = DLLGXFileAccess.chType
 1300:
                     End If
 1310:
