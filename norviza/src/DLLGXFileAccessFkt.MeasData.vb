@@ -33,7 +33,7 @@ Partial Module DLLGXFileAccessFkt
         Dim bdata As Array, ldata As Array, sdata As Array
         Dim blockIdx As Integer
         ' Set to UBound(sChIndex) - 1, so the last element of sChIndex is never read as a channel.
-        Dim lmaxInterval As Short
+        Dim lLastChannel As Short
         Dim lStatusData() As Integer
         Dim lAlarmData() As Integer
         Dim iRowIdx As Integer, iMinCount As Integer, totalNum As Integer
@@ -44,7 +44,7 @@ Partial Module DLLGXFileAccessFkt
         ' example, 1000 s and 250 ms become 1000250. Adding a scan interval of 500 gives 1000750,
         ' which splits back into 1000 s and 750 ms. Adding 500 again gives 1001250, so the
         ' millisecond overflow carries into the seconds without extra code.
-        Dim lFileSerial() As Long
+        Dim lTimeSecMsec() As Long
         Dim lTimeInSec() As Long
         Dim alarmdata As Array
         Dim statusdata As Array
@@ -109,22 +109,22 @@ Partial Module DLLGXFileAccessFkt
 280:        startTimeMsec = iStartMsec
 
             ' Get maximal interval which could be considered
-290:        lmaxInterval = CShort(UBound(sChIndex) - 1)
+290:        lLastChannel = CShort(UBound(sChIndex) - 1)
 300:        totalNum = iValidNum
 
 320:        ReDim lAlarmData(totalNum)
 340:        ReDim lStatusData(totalNum)
 360:        ReDim iEventData(totalNum)
-370:        ReDim lFileSerial(iValidNum)
+370:        ReDim lTimeSecMsec(iValidNum)
 380:        ReDim lTimeInSec(iValidNum)
-390:        ReDim lFileSerial(totalNum)
+390:        ReDim lTimeSecMsec(totalNum)
 400:        ReDim lTimeInSec(totalNum)
 
 420:        ReDim byteValue(totalNum)
 430:        ReDim events(totalNum)
 
             ' Get each measurement channel data and fill in to the table
-500:        For blockIdx = 1 To lmaxInterval
+500:        For blockIdx = 1 To lLastChannel
 
 510:            If IsNothing(sChIndex(blockIdx)) OrElse CDbl(sChIndex(blockIdx)) = -1 Then
 520:                Exit For
@@ -195,7 +195,7 @@ Partial Module DLLGXFileAccessFkt
 1110:           dDatamax(0, blockIdx) = Val(sChIndex(blockIdx))
             Next
 
-1180:       lFileSerial(0) = CLng(startTimeSec.ToString & startTimeMsec.ToString("000"))
+1180:       lTimeSecMsec(0) = CLng(startTimeSec.ToString & startTimeMsec.ToString("000"))
 
 1200:       iCurriTimeSec = startTimeSec
 1210:       iCurriTimeMsec = startTimeMsec
@@ -211,9 +211,9 @@ Partial Module DLLGXFileAccessFkt
 
             ' count up from first calculated value and set the Milliseconds to successive values
 1270:       For blockIdx = 1 To iValidNum - 1
-1280:           lFileSerial(blockIdx) = lFileSerial(blockIdx - 1) + scanInterval
-1290:           iCurriTimeSec = CLng(Left(lFileSerial(blockIdx).ToString, lFileSerial(blockIdx).ToString.Length - 3))
-1300:           iCurriTimeMsec = CLng(Right(lFileSerial(blockIdx).ToString, 3))
+1280:           lTimeSecMsec(blockIdx) = lTimeSecMsec(blockIdx - 1) + scanInterval
+1290:           iCurriTimeSec = CLng(Left(lTimeSecMsec(blockIdx).ToString, lTimeSecMsec(blockIdx).ToString.Length - 3))
+1300:           iCurriTimeMsec = CLng(Right(lTimeSecMsec(blockIdx).ToString, 3))
 1310:           datetimeValue = DllMXFileAccess.DisplayTimeMX(CInt(iCurriTimeSec), CInt(iCurriTimeMsec), "", "", "", "", "")
 
 1320:           sDate(blockIdx) = datetimeValue.ToShortDateString
